@@ -1,0 +1,3 @@
+Partial Public Class IXREMEXView : Inherits System.Windows.Forms.UserControl
+
+End Class
