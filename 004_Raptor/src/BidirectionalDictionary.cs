@@ -11,8 +11,7 @@ namespace Raptor
     public class BidirectionalDictionary<K, V> : System.Collections.Generic.Dictionary<K, V>
     {
         /// <summary>
-        /// The reverse map. Entries added after construction go only into this dictionary, so
-        /// GetKey sees only what the inverse itself holds.
+        /// The reverse map, kept in step by Add, so GetKey finds every value added.
         /// </summary>
         public BidirectionalDictionary<V, K> Inverted
         {
@@ -29,6 +28,15 @@ namespace Raptor
         BidirectionalDictionary (BidirectionalDictionary<V, K> original)
         {
             this.Inverted = original;
+        }
+
+        /// <summary>
+        /// Adds the pair to this map and its reverse to Inverted (collection initialisers call this).
+        /// </summary>
+        public new void Add(K key, V value)
+        {
+            base.Add(key, value);
+            ((System.Collections.Generic.Dictionary<V, K>)Inverted).Add(value, key);
         }
 
         /// <summary>
