@@ -489,7 +489,7 @@ Partial Public Class IXREMEXView
         ypos = GraphBox.Top + GraphBox.Height + 2
 
         Dim sFormat, sLabel As String
-        Dim xpos As Double
+        Dim xpos As Single
         Dim oversize As Boolean = False
 
         xpos = ScaleX(MaxX)
@@ -614,12 +614,12 @@ Partial Public Class IXREMEXView
                 xpos = ScaleX(ObwXdbStartFreq)
                 q = ScaleX(ObwXdbStopFreq)
                 formGraphics.DrawLine(GridPen, xpos, sStart, xpos, sStop)
-                formGraphics.DrawLine(GridPen, q, sStart, q, sStop)
+                formGraphics.DrawLine(GridPen, CSng(q), sStart, CSng(q), sStop)
             Else
                 xpos = ScaleX(FreqCenter - ChannelPowerWidth / 2)
                 q = ScaleX(FreqCenter + ChannelPowerWidth / 2)
                 formGraphics.DrawLine(GridPen, xpos, sStart, xpos, sStop)
-                formGraphics.DrawLine(GridPen, q, sStart, q, sStop)
+                formGraphics.DrawLine(GridPen, CSng(q), sStart, CSng(q), sStop)
             End If
 
             'If we are in ACPR then draw the adjacent channel markers
@@ -632,22 +632,22 @@ Partial Public Class IXREMEXView
                 xpos = ScaleX(FreqCenter - ChannelSpacing - AdjChannelPowerWidth / 2)
                 q = ScaleX(FreqCenter - ChannelSpacing + AdjChannelPowerWidth / 2)
                 formGraphics.DrawLine(GridPen, xpos, sStart, xpos, sStop)
-                formGraphics.DrawLine(GridPen, q, sStart, q, sStop)
+                formGraphics.DrawLine(GridPen, CSng(q), sStart, CSng(q), sStop)
                 xpos = ScaleX(FreqCenter + ChannelSpacing - AdjChannelPowerWidth / 2)
                 q = ScaleX(FreqCenter + ChannelSpacing + AdjChannelPowerWidth / 2)
                 formGraphics.DrawLine(GridPen, xpos, sStart, xpos, sStop)
-                formGraphics.DrawLine(GridPen, q, sStart, q, sStop)
+                formGraphics.DrawLine(GridPen, CSng(q), sStart, CSng(q), sStop)
 
                 'Draw in the alternate channels
                 GridPen.Color = Color.Blue
                 xpos = ScaleX(FreqCenter - 2 * ChannelSpacing - AltChannelPowerWidth / 2)
                 q = ScaleX(FreqCenter - 2 * ChannelSpacing + AltChannelPowerWidth / 2)
                 formGraphics.DrawLine(GridPen, xpos, sStart, xpos, sStop)
-                formGraphics.DrawLine(GridPen, q, sStart, q, sStop)
+                formGraphics.DrawLine(GridPen, CSng(q), sStart, CSng(q), sStop)
                 xpos = ScaleX(FreqCenter + 2 * ChannelSpacing - AltChannelPowerWidth / 2)
                 q = ScaleX(FreqCenter + 2 * ChannelSpacing + AltChannelPowerWidth / 2)
                 formGraphics.DrawLine(GridPen, xpos, sStart, xpos, sStop)
-                formGraphics.DrawLine(GridPen, q, sStart, q, sStop)
+                formGraphics.DrawLine(GridPen, CSng(q), sStart, CSng(q), sStop)
             End If
 
         End If

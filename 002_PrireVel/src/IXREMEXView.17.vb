@@ -5,12 +5,6 @@ Imports PrireVel.IXREMEX
 Partial Public Class IXREMEXView
    Inherits System.Windows.Forms.UserControl
 
-   Public WithEvents MkrItem1 As System.Windows.Forms.MenuItem
-   Public WithEvents MkrItem2 As System.Windows.Forms.MenuItem
-   Public WithEvents MkrItem3 As System.Windows.Forms.MenuItem
-   Public WithEvents MkrItem4 As System.Windows.Forms.MenuItem
-   Public WithEvents MkrItem5 As System.Windows.Forms.MenuItem
-   Public WithEvents MkrItem6 As System.Windows.Forms.MenuItem
 
    ''' <summary>
    ''' sender must be a MenuItem in a ContextMenu. The check mark is matched to ActiveTrace by

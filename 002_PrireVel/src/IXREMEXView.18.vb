@@ -12,7 +12,7 @@ Partial Public Class IXREMEXView
     ''' One entry per marker. State holds MarkerStates bit flags, Trace is a 0-based trace index,
     ''' and ref is the 1-based number of the reference marker, or -1 when none was found.
     ''' </summary>
-    Private Structure MarkerDef
+    Public Structure MarkerDef
         Public Freq As Double
         Public Point As Single
         Public Power As Double
@@ -32,7 +32,7 @@ Partial Public Class IXREMEXView
         Public Mode As String
     End Structure
 
-    Private Structure MarkerDef_EM
+    Public Structure MarkerDef_EM
         Public Freq As Double
         Public Point As Single
         Public Power As Single
@@ -58,7 +58,7 @@ Partial Public Class IXREMEXView
         DragOverlay = 4
     End Enum
 
-    Private Structure Notation
+    Public Structure Notation
         Public Top As Single
         Public Freq As Single
         Public Height As Integer

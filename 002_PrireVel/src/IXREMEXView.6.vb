@@ -16,7 +16,7 @@ Partial Public Class IXREMEXView
     Public Function ExtractParameterTrace2(ByVal Trace2Data As String, ByVal sPName As String, Optional ByVal Resolution As Integer = -1, Optional ByVal Multiplier As Double = 1, Optional ByVal Units As String = "") As String
         Dim MyParam As String
         Dim MyValue As String
-        Dim InstrPos As Long
+        Dim InstrPos As Integer
         Dim EndPos As Long
         Dim sData As String
         Dim myResolution As Double
@@ -71,7 +71,7 @@ Partial Public Class IXREMEXView
     End Function
 
     Public Function InsertParameter(ByVal sPName As String, ByVal sValue As String, Optional ByVal AppendIfMissing As Boolean = False) As Boolean
-        Dim StartPos As Long
+        Dim StartPos As Integer
         Dim EndPos As Long
         Dim bIsFreqChanged As Boolean = False
         Dim iLoopCount As Integer = 0

@@ -277,14 +277,6 @@ Partial Public Class IXREMEXView
 
 #Region "Markers properties-k"
 
-    Friend WithEvents TraceMenu As System.Windows.Forms.ContextMenu
-    Friend WithEvents MkrTraceMenu As System.Windows.Forms.ContextMenu
-    Friend WithEvents TraceItem1 As System.Windows.Forms.MenuItem
-    Friend WithEvents TraceItem2 As System.Windows.Forms.MenuItem
-    Friend WithEvents TraceItem3 As System.Windows.Forms.MenuItem
-    Friend WithEvents TraceItem4 As System.Windows.Forms.MenuItem
-    Friend WithEvents TraceItem5 As System.Windows.Forms.MenuItem
-    Friend WithEvents TraceItem6 As System.Windows.Forms.MenuItem
 #End Region
 
     Private lastButton As System.Windows.Forms.ToolBarButton

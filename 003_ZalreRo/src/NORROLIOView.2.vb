@@ -17,32 +17,14 @@ Imports TraceEdit
 Imports Checksum
 Imports RaptorDataSource
 
-Partial Public Class NORROLIOView
+Partial Public Class SMCAAView
 	Inherits System.Windows.Forms.UserControl
 
-    Private xLbl As String
-    Private yLbl As String
-
-    Private bDrawXLabels As Boolean
-    Private bXGridLines As Boolean
-    Private bYGridLines As Boolean
-    Private bAutoScale As Boolean
-    Private bWeightAverage As Boolean
-    Private IsRaptor As Boolean
-    Private HaveData As Boolean
-    Private cGridColor As Color
-    Private cTextColor As Color
-    Private bTraceSmoothing As Boolean
-    Private bTraceMath As Boolean
-    Private SmoothingPercent As Single
-    Private ApertureValue As Single
-
-    Private Overlays() As OverlayStructure
 
     ''' <summary>
     ''' Converts reflection data (Real, Img as the parts of the reflection coefficient) into the
     ''' values plotted for iMode. ZData receives the unsmoothed copy and YData the possibly smoothed
-    ''' one. The RL and RL_N_SWR modes also rescale the distance axis in gBox and MyData.
+    ''' one. The DistRL and DistSWR modes also rescale the distance axis in gBox and MyData.
     ''' </summary>
     Private Sub LoadYData(iMode As Integer, Real() As Double, Img() As Double, ByRef YData() As Double, ByRef ZData() As Double, ByRef gBox As GraphBox, Optional ApplicationVersion As Double = 3)
         'Load the YData
@@ -50,18 +32,16 @@ Partial Public Class NORROLIOView
         Dim i As Integer
         Dim gamma As Double
         Select Case iMode
-            Case DrawModes.ComboMode
+            Case DrawModes.Real
                 ' Assigning an array copies the reference, so YData becomes the same array as
                 ' Real. The ReDim above is dropped, and the smoothing below writes into Real as
                 ' well.
                 YData = Real
-            Case DrawModes.TimeMode
-                YData = Real
-            Case DrawModes.Phase
+            Case DrawModes.Time
                 YData = Real
             Case DrawModes.Imaginary
                 YData = Img
-            Case DrawModes.Angle
+            Case DrawModes.Phase
                 Dim rad2deg As Double
                 rad2deg = 180 / PI
                 ' Points whose real part is 0 are skipped and keep the 0 left by the ReDim.
@@ -77,7 +57,7 @@ Partial Public Class NORROLIOView
                         YData(i) = angle
                     End If
                 Next
-            Case DrawModes.Mag
+            Case DrawModes.LinearMag
                 For i = 0 To UBound(Real)
                     YData(i) = Sqrt(Real(i) * Real(i) + Img(i) * Img(i))
                 Next i
@@ -91,12 +71,12 @@ Partial Public Class NORROLIOView
                     If YData(i) < -120 Then YData(i) = -120
                 Next i
 
-            Case DrawModes.Magtest
+            Case DrawModes.milliRho
                 For i = 0 To UBound(Real)
                     gamma = Sqrt(Real(i) * Real(i) + Img(i) * Img(i))
                     YData(i) = gamma * 1000
                 Next i
-            Case DrawModes.Mag_paralell
+            Case DrawModes.RealImp
                 For i = 0 To UBound(Real)
                     Dim zz, Zreal As Double
                     Dim Zimg As Double
@@ -115,7 +95,7 @@ Partial Public Class NORROLIOView
 
                     YData(i) = zz
                 Next i
-            Case DrawModes.Mag_reactance
+            Case DrawModes.ImaginaryImp
                 For i = 0 To UBound(Real)
                     Dim zz, Zreal As Double
                     Dim z0sens As Integer
@@ -129,7 +109,7 @@ Partial Public Class NORROLIOView
                     YData(i) = zz
 
                 Next i
-            Case DrawModes.MagZsens
+            Case DrawModes.ZMagnitude
                 For i = 0 To UBound(Real)
                     Dim z0sens As Integer
                     z0sens = raptorAdapter.ReferenceImpedance
@@ -141,7 +121,7 @@ Partial Public Class NORROLIOView
 
                 Next
             ' SWR = (1 + |gamma|) / (1 - |gamma|), for example |gamma| = 0.5 gives 3.
-            Case DrawModes.SWR
+            Case DrawModes.VSWR
                 For i = 0 To UBound(Real)
                     Dim gammamag As Double
                     ' Because of the Abs, a Raptor magnitude above 1 still gives a finite positive
@@ -162,7 +142,7 @@ Partial Public Class NORROLIOView
                         End If
                     End If
                 Next i
-            Case DrawModes.LinMag
+            Case DrawModes.CableLoss
                 For i = 0 To UBound(Real)
                     gamma = Sqrt(Real(i) * Real(i) + Img(i) * Img(i))
                     ' Half the dB return loss, for example |gamma| = 0.1 gives 10.
@@ -170,9 +150,7 @@ Partial Public Class NORROLIOView
                     If YData(i) < -120 Then YData(i) = -120
                 Next i
 
-            Case DrawModes.DistRL
-                YData = Real
-            Case DrawModes.LogMagDualTrace
+            Case DrawModes.ReturnLoss
                 For i = 0 To UBound(Real)
                     gamma = Sqrt(Real(i) * Real(i) + Img(i) * Img(i))
                     YData(i) = -20 * Log10(gamma)
@@ -180,7 +158,7 @@ Partial Public Class NORROLIOView
                     ' by a zero magnitude.
                     If YData(i) > 120 Then YData(i) = 120
                 Next
-            Case DrawModes.RL
+            Case DrawModes.DistRL
                 If (IsRaptor) Then
                     For i = 0 To UBound(Real)
                         gamma = Sqrt(Real(i) * Real(i) + Img(i) * Img(i))
@@ -256,20 +234,20 @@ Partial Public Class NORROLIOView
                     MyData.DistUnits = DistUnits
                 End If
 
-            Case DrawModes.RLAmp
+            Case DrawModes.TwoPortGain
                 For i = 0 To UBound(Real)
                     YData(i) = 10 * Log10(Real(i) * Real(i) + Img(i) * Img(i))
                 Next i
-            Case DrawModes.RLAmp_2
+            Case DrawModes.LogMag2
                 For i = 0 To UBound(Real)
                     YData(i) = 10 * Log10(Real(i) * Real(i) + Img(i) * Img(i)) / 2
                 Next i
-            Case DrawModes.Complexation_That_Totally_Wrong
+            Case DrawModes.TwoPortRho
                 For i = 0 To UBound(Real)
                     YData(i) = Sqrt(Real(i) * Real(i) + Img(i) * Img(i))
 
                 Next i
-            Case DrawModes.RL_N_SWR
+            Case DrawModes.DistSWR
                 If (IsRaptor) Then
                     For i = 0 To UBound(Img)
                         Dim gammamag As Double
@@ -343,14 +321,14 @@ Partial Public Class NORROLIOView
                     End If
                     MyData.DistUnits = DistUnits
                 End If
-            Case DrawModes.Permittivity
+            Case DrawModes.TwoPortDual
                 For i = 0 To UBound(Real)
                     gamma = Sqrt(Real(i) * Real(i) + Img(i) * Img(i))
                     ' Same as LogMag with the opposite sign, so values are usually negative dB.
                     YData(i) = 20 * Log10(gamma)
                     If YData(i) < -120 Then YData(i) = -120
                 Next i
-            Case DrawModes.RL_Phase
+            Case DrawModes.TwoPortPhase
                 Dim rad2deg As Double
                 rad2deg = 180 / PI
                 For i = 0 To UBound(Real)

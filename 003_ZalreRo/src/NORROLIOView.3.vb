@@ -2,20 +2,11 @@ Imports System.ComponentModel
 Imports System.Text.RegularExpressions
 Imports ZalreRo.modPlots
 
-Partial Public Class NORROLIOView
+Partial Public Class SMCAAView
     Inherits System.Windows.Forms.UserControl
 
 #Region "#Variables and definitions"
 
-    Public titleBox As Rectangle
-    Public subTitleBox As Rectangle
-    Private IsResizing As Boolean
-
-    Friend WithEvents NodeTip As System.Windows.Forms.ToolTip
-    Friend WithEvents menuUpperLimit As System.Windows.Forms.MenuItem
-    Friend WithEvents menuLowerLimit As System.Windows.Forms.MenuItem
-    Friend WithEvents txtMarkerEntry As System.Windows.Forms.TextBox
-    Friend WithEvents txtFocusShift As System.Windows.Forms.TextBox
 
     Private Delegate Sub RaptorGraphScale(ByRef gBox As GraphBox, ByVal SetFromDefault As Boolean)
 
@@ -40,7 +31,7 @@ Partial Public Class NORROLIOView
         Smith
     End Enum
 
-    Private Structure GraphBox
+    Public Structure GraphBox
         Dim GraphType As DrawModes
         Dim YData As Double()
         Dim ZData As Double() 'imaginary component of complex data
@@ -131,7 +122,7 @@ Partial Public Class NORROLIOView
             Dim factor As Double = 1
             If MyData.iDrawComplexMode = DrawModes.DistRL Or MyData.iDrawComplexMode = DrawModes.DistSWR Then
                 If DistUnits = DistanceUnits.Time Then
-                    Dim lrVF As Single = rVal(ExtractParameter(TraceData, "PROP_VEL", ConversionTypes.VNACALPARAM, 0.001, ""))
+                    Dim lrVF As Single = rVal(ExtractParameter(TraceData, "PROP_VEL", 3, 0.001, ""))
                     ' A zero or negative velocity factor would turn every entered position into 0,
                     ' so 1 is used instead.
                     If lrVF <= 0 Then
@@ -213,7 +204,7 @@ Partial Public Class NORROLIOView
         Try
             Dim boxType As BoxTypes
             Dim iBoxSelect = BoxNumber(e.X, e.Y, boxType)
-            If Not boxType = NORROLIOView.BoxTypes.None Then
+            If Not boxType = SMCAAView.BoxTypes.None Then
                 ' After a click inside a graph, exactly one of the four graph boxes is active.
                 ' BoxNumber sets boxType and returns the box index, which also serves as the
                 ' channel and MarkerList index.
@@ -339,7 +330,7 @@ Partial Public Class NORROLIOView
         Else
             If MyData.MarkerList.Item(MyData.ActiveChannel).State(markerNumber).IsOn = False Then
                 If AppVersion < MarkerAppVersionCutoff Then
-                    MyData.Markers(markerNumber).State = (MyData.Markers(markerNumber).State And NORROLIOView.MarkerState.VNA4_MKR_FLAG_ON_OFF)
+                    MyData.Markers(markerNumber).State = (MyData.Markers(markerNumber).State And SMCAAView.MarkerState.VNA4_MKR_FLAG_ON_OFF)
                 Else
                     MyData.MarkerList.Item(MyData.ActiveChannel).State(markerNumber).IsOn = True
                 End If
@@ -518,15 +509,8 @@ Partial Public Class NORROLIOView
     End Sub
 
 
-    Private ChangeTextClr As Color
-    Private InActiveMkrColor As System.Drawing.Color
-    Private ActiveMkrColor As System.Drawing.Color
-    Private UpperLimitLineColor As System.Drawing.Color
-    Private LowerLimitLineColor As System.Drawing.Color
-    Private TraceAColor As System.Drawing.Color
     Private TraceBColor As System.Drawing.Color
     Private TraceCColor As System.Drawing.Color
-    Private ChildWindowBackClr As System.Drawing.Color
     ''' <summary>
     ''' Rereads the registry colours and rebuilds the control so they take effect.
     ''' </summary>

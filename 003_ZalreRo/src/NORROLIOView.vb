@@ -2,63 +2,10 @@ Imports System.Runtime.InteropServices
 Imports System.Drawing.Printing
 Imports System.Xml.Serialization
 
-Partial Public Class NORROLIOView
+Partial Public Class SMCAAView
   Inherits UserControl
 
   'New Global that should be updated with each new marker execution model.
-  Private MarkerAppVersionCutoff As Double  'App Version where marker model changed from version 2 to 3.  The version 3 change was in the Ver 2 to Ver 3 of the file format
-
-  ''' <summary>
-  ''' Compared with MarkerAppVersionCutoff throughout to choose the older flat marker arrays or
-  ''' the per-channel MarkerList.
-  ''' </summary>
-  Private AppVersion As Double
-
-  'The new graphics layer
-  Dim ctlGraphics As Graphics
-
-  'When user hits a enter when doing a marker entry, don't let the Key Up event update the position
-  Dim markerEntryKeypress As Boolean
-
-  'Marker Tables
-  Dim PrintTableRows As Integer    'number of entries to skip when drawing table rows
-
-  'Preview Related Variables
-  Private iPreviewMode As Integer
-
-  Private bShowMarkerTable As Boolean
-  Private bSnaptoPoint As Boolean
-
-  Private iMarkerRows As Integer
-  ''' <summary>
-  ''' Needs room for up to 8 entries, the table's row cap.
-  ''' </summary>
-  Private VisibleMarkerRows() As Integer
-  Private bCompressMarkerTable As Boolean
-
-  Private MarkerUbound As Short
-
-  'Merged Variables
-  Dim BoxCount As Integer
-
-  Dim MyData As DataStructure
-  Private GraphBoxes() As GraphBox
-
-  Dim cTableFore As Color
-  Dim cTableBack As Color
-  Dim cTableHilite As Color
-
-  Dim MyTarget As MyBox
-
-  Private MFreqLeft, MDeltaLeft, MFreqTop, MFreqRH, MFreqWidth As Integer
-
-  Dim TraceData As String
-
-  Dim DistUnits As DistanceUnits
-
-  Private IsSPHVnaMode As Boolean
-
-  Private raptorAdapter As Raptor.RaptorDataAdapter
 
   ''' <summary>
   ''' The local f in SetMarker2Freq and ReadMarkerValues shadows this field, so those methods

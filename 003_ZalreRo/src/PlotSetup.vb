@@ -362,8 +362,8 @@ Public Class PlotSetup
         End With
 
         'Set Graph Boundaries
-        adapter.SetGraphTop(0, Raptor.GraphType.VSWR, CSng(txtVSWRTop.Text.Trim).ToString("#0.0000", nfi))
-        adapter.SetGraphBottom(0, Raptor.GraphType.VSWR, CSng(txtVSWRBottom.Text.Trim).ToString("#0.0000", nfi))
+        adapter.SetGraphTop(0, Raptor.GraphType.SWR, CSng(txtVSWRTop.Text.Trim).ToString("#0.0000", nfi))
+        adapter.SetGraphBottom(0, Raptor.GraphType.SWR, CSng(txtVSWRBottom.Text.Trim).ToString("#0.0000", nfi))
 
 
         adapter.SetGraphTop(0, Raptor.GraphType.ReturnLoss, CSng(txtRLTop.Text.Trim).ToString("#0.0000", nfi))
@@ -381,11 +381,11 @@ Public Class PlotSetup
         sphScales.GD_S11_MAG_TOP = 1000 * CSng(txtGDTop.Text.Trim)
         sphScales.GD_S11_MAG_BOTTOM = 1000 * CSng(txtGDBottom.Text.Trim)
 
-        adapter.SetGraphTop(0, Raptor.GraphType.DistanceRL, CSng(txtDTFRLTop.Text.Trim).ToString("#0.0000", nfi))
-        adapter.SetGraphBottom(0, Raptor.GraphType.DistanceRL, CSng(txtDTFRLBottom.Text.Trim).ToString("#0.0000", nfi))
+        adapter.SetGraphTop(0, Raptor.GraphType.DTFReturnLoss, CSng(txtDTFRLTop.Text.Trim).ToString("#0.0000", nfi))
+        adapter.SetGraphBottom(0, Raptor.GraphType.DTFReturnLoss, CSng(txtDTFRLBottom.Text.Trim).ToString("#0.0000", nfi))
 
-        adapter.SetGraphTop(0, Raptor.GraphType.DistanceVSWR, CSng(txtDTFSWRTop.Text.Trim).ToString("#0.0000", nfi))
-        adapter.SetGraphBottom(0, Raptor.GraphType.DistanceVSWR, CSng(txtDTFSWRBottom.Text.Trim).ToString("#0.0000", nfi))
+        adapter.SetGraphTop(0, Raptor.GraphType.DistSWR, CSng(txtDTFSWRTop.Text.Trim).ToString("#0.0000", nfi))
+        adapter.SetGraphBottom(0, Raptor.GraphType.DistSWR, CSng(txtDTFSWRBottom.Text.Trim).ToString("#0.0000", nfi))
 
         sphScales.IG_MAG_TOP = CSng(txt2GainTop.Text.Trim)
         sphScales.IG_MAG_BOTTOM = CSng(txt2GainBottom.Text.Trim)
@@ -694,8 +694,8 @@ Public Class PlotSetup
     Private Sub LoadTopBottom()
         'LOAD DEVICE DATA FROM RAPTOR DATA ADAPTER
         'VSWR
-        txtVSWRTop.Text = adapter.GetGraphTop(0, Raptor.GraphType.VSWR).ToString
-        txtVSWRBottom.Text = adapter.GetGraphBottom(0, Raptor.GraphType.VSWR).ToString
+        txtVSWRTop.Text = adapter.GetGraphTop(0, Raptor.GraphType.SWR).ToString
+        txtVSWRBottom.Text = adapter.GetGraphBottom(0, Raptor.GraphType.SWR).ToString
         txtVSWRTop.Enabled = chkVSWR.Enabled
         txtVSWRBottom.Enabled = chkVSWR.Enabled
 
@@ -724,14 +724,14 @@ Public Class PlotSetup
         txtGDBottom.Enabled = chkGroupDelay.Enabled
 
         'DTF Return Loss
-        txtDTFRLTop.Text = adapter.GetGraphTop(0, Raptor.GraphType.DistanceRL).ToString
-        txtDTFRLBottom.Text = adapter.GetGraphBottom(0, Raptor.GraphType.DistanceRL).ToString
+        txtDTFRLTop.Text = adapter.GetGraphTop(0, Raptor.GraphType.DTFReturnLoss).ToString
+        txtDTFRLBottom.Text = adapter.GetGraphBottom(0, Raptor.GraphType.DTFReturnLoss).ToString
         txtDTFRLTop.Enabled = chkDTFRL.Enabled
         txtDTFRLBottom.Enabled = chkDTFRL.Enabled
 
         'DTF VSWR
-        txtDTFSWRTop.Text = adapter.GetGraphTop(0, Raptor.GraphType.DistanceVSWR).ToString
-        txtDTFSWRBottom.Text = adapter.GetGraphBottom(0, Raptor.GraphType.DistanceVSWR).ToString
+        txtDTFSWRTop.Text = adapter.GetGraphTop(0, Raptor.GraphType.DistSWR).ToString
+        txtDTFSWRBottom.Text = adapter.GetGraphBottom(0, Raptor.GraphType.DistSWR).ToString
         txtDTFSWRTop.Enabled = chkDTFSWR.Enabled
         txtDTFSWRBottom.Enabled = chkDTFSWR.Enabled
 

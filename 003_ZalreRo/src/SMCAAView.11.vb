@@ -432,7 +432,7 @@ Partial Public Class SMCAAView
 	Private Sub DrawData(WhichBox As Integer)
 		If GraphBoxes(WhichBox).GraphType = DrawModes.Smith Then
 			DrawSmithChart(WhichBox)
-		ElseIf GraphBoxes(WhichBox).GraphType <> DrawModes.None Then 
+		ElseIf GraphBoxes(WhichBox).GraphType <> DrawModes.Unknown Then 
 			DrawLinearGraph(WhichBox)
 		End If
 	End Sub

@@ -6,7 +6,6 @@ Partial Public Class SMCAAView
 
     Dim SmoothingBox As MyBox
     Dim ApertureBox As MyBox
-    Dim cGhostTrace As System.Drawing.Color
 
     Friend WithEvents lblSmoothing As Label
     Friend WithEvents lblAperture As Label

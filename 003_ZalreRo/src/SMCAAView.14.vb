@@ -87,8 +87,8 @@ Partial Public Class SMCAAView
                     PopupLineMenu.Show(Me, Point)
                 Else
                     'The following menu items are shut off for no marker table
-                    menuDataDisplayDialog.Enabled = iMouseMode <> MouseModes.None
-                    MenuMarkersHead.Enabled = iMouseMode <> MouseModes.None
+                    menuDataDisplayDialog.Enabled = iMouseMode <> MouseModes.NoFunction
+                    MenuMarkersHead.Enabled = iMouseMode <> MouseModes.NoFunction
                     menuViewMarkerTable.Enabled = BoxCount = 1
                     menuViewMarkerTable.Checked = bShowMarkerTable
                     menuMarkerPreset.Enabled = BoxCount = 1
@@ -99,12 +99,12 @@ Partial Public Class SMCAAView
                     menuMarkerLine.Checked = (iMarkerType = MarkerTypes.Line)
                     menuMarkerInverted.Checked = (iMarkerType = MarkerTypes.Triangle)
 
-                    menuViewLimitLines.Enabled = iMouseMode <> MouseModes.None
+                    menuViewLimitLines.Enabled = iMouseMode <> MouseModes.NoFunction
                     menuUpperLimit.Checked = GraphBoxes(MyData.ActiveChannel).bShowUpperLimit
                     menuLowerLimit.Checked = GraphBoxes(MyData.ActiveChannel).bShowLowerLimit
                     menuExpandPlot.Enabled = BoxCount <> 1
 
-                    MenuMouseFunctions.Enabled = iMouseMode <> MouseModes.None
+                    MenuMouseFunctions.Enabled = iMouseMode <> MouseModes.NoFunction
                     menuMouseDistance.Checked = iMouseMode = MouseModes.Distance
                     menuMousePosition.Checked = iMouseMode = MouseModes.Position
                     menuMouseZoom.Checked = iMouseMode = MouseModes.Zoom
@@ -113,7 +113,7 @@ Partial Public Class SMCAAView
                     menuMouseRealImg.Enabled = BoxType = BoxTypes.Smith
                     menuMouseSmithCoords.Checked = MyData.bSmithCoords
                     menuMouseRealImg.Checked = Not MyData.bSmithCoords
-                    menuUndoZoom.Enabled = BoxType <> BoxTypes.None And iMouseMode <> MouseModes.None 'If both are nonzero
+                    menuUndoZoom.Enabled = BoxType <> BoxTypes.None And iMouseMode <> MouseModes.NoFunction 'If both are nonzero
                     ' Only font sizes 14, 10, 9, 8 and 7 have menu items. Any other size leaves
                     ' all five unchecked.
                     menuTextLargest.Checked = (iFontSize = 14)

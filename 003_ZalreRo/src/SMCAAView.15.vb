@@ -10,24 +10,6 @@ Imports Microsoft.VisualBasic.FileIO
 Partial Public Class SMCAAView
     Inherits UserControl
 
-    Private AppVersion As Double
-    Private ctlBitmap As Bitmap
-    Private ctlGraphics As Graphics
-    Private bAutoScale, bPrintMeasureInfo, bPrintDeviceInfo, bDefaultToLandscape, bColorPrint As Boolean
-    Private RLMagTop, RLMagBot As Single
-    Private sphScales As SuperH.GraphScales
-    Private iPreviewMode As Integer ' 0 - Render directly, 1 - renders onto a bitmap
-    Private MyData As DataStructure ' Class global data for the trace file
-    Private CheckSumFailed As Boolean
-    Private UnsupportedMeasurement As Boolean
-    Private TraceData As String
-    Private CurrentFile As String
-    Private f As Integer
-    Friend WithEvents MyDoc As System.Drawing.Printing.PrintDocument
-
-#If CONFIG <> "ASCOM" Then
-    Private raptorAdapter As RaptorDataAdapter
-#End If
 
     'grab raptor data
     Private Sub RaptorCAAGetDefaultScaleFromFile(ByRef gBox As GraphBox, ByVal SetFromDefault As Boolean)
@@ -66,8 +48,8 @@ Partial Public Class SMCAAView
                 gBox.DefMaxY = 1000
                 gBox.DefMinY = 0
             Case DrawModes.VSWR
-                gBox.DefMaxY = raptorAdapter.GetGraphTop(ch, GraphType.VSWR)
-                gBox.DefMinY = raptorAdapter.GetGraphBottom(ch, GraphType.VSWR)
+                gBox.DefMaxY = raptorAdapter.GetGraphTop(ch, GraphType.SWR)
+                gBox.DefMinY = raptorAdapter.GetGraphBottom(ch, GraphType.SWR)
             Case DrawModes.CableLoss
                 gBox.DefMaxY = raptorAdapter.GetGraphTop(ch, GraphType.CableLoss)
                 gBox.DefMinY = raptorAdapter.GetGraphBottom(ch, GraphType.CableLoss)
@@ -79,13 +61,13 @@ Partial Public Class SMCAAView
                 gBox.DefMinY = raptorAdapter.VNAGraphBottom(ch)
             Case DrawModes.Rho
                 ' Rho always reads channel 0 of the VSWR scale, not the clamped ch.
-                gBox.DefMaxY = rVal(raptorAdapter.GetGraphTop(0, GraphType.VSWR)) / 1000
+                gBox.DefMaxY = rVal(raptorAdapter.GetGraphTop(0, GraphType.SWR)) / 1000
                 ' Converts SWR to reflection coefficient with rho = (SWR - 1) / (SWR + 1). The
                 ' adapter value is scaled by 1000, so 1500 becomes 1.5, which gives 0.5 / 2.5 =
                 ' 0.2.
                 gBox.DefMaxY = (gBox.DefMaxY - 1) / (gBox.DefMaxY + 1)
 
-                gBox.DefMinY = rVal(raptorAdapter.GetGraphBottom(0, GraphType.VSWR)) / 1000
+                gBox.DefMinY = rVal(raptorAdapter.GetGraphBottom(0, GraphType.SWR)) / 1000
                 gBox.DefMinY = (gBox.DefMinY - 1) / (gBox.DefMinY + 1)
 
             Case DrawModes.GroupDelay
@@ -96,8 +78,8 @@ Partial Public Class SMCAAView
                 gBox.DefMaxY = rVal(raptorAdapter.GetGraphTop(0, GraphType.ReturnLoss))
                 gBox.DefMinY = rVal(raptorAdapter.GetGraphBottom(0, GraphType.ReturnLoss))
             Case DrawModes.DistRL
-                gBox.DefMaxY = raptorAdapter.GetGraphTop(ch, GraphType.RL_Dist)
-                gBox.DefMinY = raptorAdapter.GetGraphBottom(ch, GraphType.RL_Dist)
+                gBox.DefMaxY = raptorAdapter.GetGraphTop(ch, GraphType.DTFReturnLoss)
+                gBox.DefMinY = raptorAdapter.GetGraphBottom(ch, GraphType.DTFReturnLoss)
 
                 gBox.DefMaxX = MyData.Distance(UBound(MyData.Distance))
                 gBox.DefMinX = MyData.Distance(0)

@@ -311,7 +311,7 @@ Partial Public Class SMCAAView
                 markerSettings1.DisplayPosition = (markerAbscissa) * point_factor
                 markerSettings1.Initialized = True
                 markerSettings1.Enabled = True
-                If markerSettings1.GraphType = Raptor.GraphType.SmithChart Then
+                If markerSettings1.GraphType = Raptor.GraphType.Smith Then
                     Dim compValue As Numerics.Complex = GetSmithChartAmplValue(i, False)
                     markerSettings1.YValue = FormatComplex(compValue)
                     markerSettings1.DisplayYValue = FormatComplex(GetSmithChartAmplDisplayValue(i))
@@ -336,7 +336,7 @@ Partial Public Class SMCAAView
                 markerSettings1.DisplayPosition = (markerAbscissa) * point_factor
                 markerSettings1.Initialized = True
                 markerSettings1.Enabled = True
-                If markerSettings1.GraphType = Raptor.GraphType.SmithChart Then
+                If markerSettings1.GraphType = Raptor.GraphType.Smith Then
                     Dim compValue As Numerics.Complex = GetSmithChartAmplValue(i, True)
                     markerSettings1.YValue = FormatComplex(compValue)
                     markerSettings1.DisplayYValue = FormatComplex(GetSmithChartAmplDisplayValue(i))
@@ -386,7 +386,7 @@ Partial Public Class SMCAAView
 
         ' Both lists go to whichever line mode is active, and the other mode's point lists are
         ' left as they were.
-        If (LimitLineControl1.ActiveLineMode = LimitLineControl.LineMode.SEGMENTED) Then
+        If (LimitLineControl1.ActiveLineMode = LimitLineControl.LineMode.Segments) Then
             LimitLineControl1.UpperSegmentedLimitPoints = upperLimitPoints1
             LimitLineControl1.LowerSegmentedLimitPoints = lowerLimitPoints1
         Else
@@ -569,7 +569,7 @@ Partial Public Class SMCAAView
                 ' The folder is stored only after the dialog returns OK. SetValue needs
                 ' currentFolderRegKey to be open for writing, otherwise it throws and the generic
                 ' error message is shown.
-                currentFolderRegKey.SetValue("Folder", Path.GetDirectoryName(SaveFileDialog.FileName))
+                currentFolderRegKey.SetValue("Folder", IO.Path.GetDirectoryName(SaveFileDialog.FileName))
             End If
         Catch ex As Exception
             MessageBox.Show("An error occurred while generating the Preset file.")
@@ -665,7 +665,7 @@ Partial Public Class SMCAAView
 
                 End If
                 ' The folder is remembered even when a mismatch message was shown.
-                currentFolderRegKey.SetValue("Folder", Path.GetDirectoryName(ofd.FileName))
+                currentFolderRegKey.SetValue("Folder", IO.Path.GetDirectoryName(ofd.FileName))
             End If
         Catch ex As Exception
             ' An exception partway through the loop leaves the markers from earlier iterations
@@ -726,7 +726,7 @@ Partial Public Class SMCAAView
                     ' nLimitLine, which selects the line: 0 is upper and 1 is lower.
                     preset.AddLimitLineElement(sLimitLineName, bLimitLineActive, CInt(gb.LimitNodeCount(nLimitLine)), gb.LimitLines, gb.LimitNodeCount, nLimitLine)
                 Next
-                currentFolderRegKey.SetValue("Folder", Path.GetDirectoryName(SaveFileDialog.FileName))
+                currentFolderRegKey.SetValue("Folder", IO.Path.GetDirectoryName(SaveFileDialog.FileName))
             End If
 
         Catch ex As Exception

@@ -451,7 +451,7 @@ Partial Public Class SMCAAView
         ' Only the first of boxes 0 to 3 that contains the menu point and holds a graph is
         ' unzoomed.
         For zz1 = 0 To 3
-            If (InBox(DistX0, DistY0, GraphBoxes(zz1).Location) And GraphBoxes(zz1).GraphType <> GraphTypes.bmtNone) Then
+            If (InBox(DistX0, DistY0, GraphBoxes(zz1).Location) And GraphBoxes(zz1).GraphType <> DrawModes.Unknown) Then
                 UndoZoom(zz1)
                 Exit For
             End If

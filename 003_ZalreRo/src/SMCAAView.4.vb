@@ -6,7 +6,6 @@ Partial Public Class SMCAAView
     Inherits System.Windows.Forms.UserControl
 
 
-    Private f As Integer
 
 
     ''' <summary>
@@ -42,7 +41,7 @@ Partial Public Class SMCAAView
             ' error leaves the earlier values unchanged.
             If String.IsNullOrEmpty(sOperatorName) Then sOperatorName = CStr(regKey.GetValue("Operator Name", String.Empty))
             If String.IsNullOrEmpty(sTowerName) Then sTowerName = CStr(regKey.GetValue("Tower Name", String.Empty))
-            iMarkerType = CType(regKey.GetValue("Marker Type", MarkerTypes.Analog), MarkerTypes)
+            iMarkerType = CType(regKey.GetValue("Marker Type", MarkerTypes.Triangle), MarkerTypes)
             regKey.Close()
         Catch ex As Exception
 
@@ -405,7 +404,7 @@ Partial Public Class SMCAAView
         If isDualOverlay Then
             DualOverlay.bShowOverlay = True
             DualOverlay.Name = Filename
-            LoadOverlayData(DrawModes.DualPort, DualOverlay, True)
+            LoadOverlayData(DrawModes.TwoPortDual, DualOverlay, True)
         End If
 
 

@@ -14,14 +14,6 @@ Partial Public Class SMCAAView
     Private TraceAColor As Color
     Private ChildWindowBackClr As Color
     Private ChangeTextClr As Color
-    Private cBackground As Color
-    Private cPlotFrame As Color
-    Private cActivePlotFrame As Color
-    Private cTextColor As Color
-    Private cTableFore As Color
-    Private cTableBack As Color
-    Private cTableHilite As Color
-    Private cLimitLines As Color
     Private MyTarget As MyBox
 
     Private Sub SetUpControl()

@@ -206,7 +206,7 @@ Partial Public Class SMCAAView
             ReDim Overlay.YData(DataPoints)
             ReDim Overlay.Freq(DataPoints)
             ReDim Overlay.S11iRhoMag(DataPoints)
-            If iMode = ViewModes.Raw_Vrms Or iMode = ViewModes.Raw_Watts Then
+            If iMode = DrawModes.DistRL Or iMode = DrawModes.DistSWR Then
                 StartFreq = CSng(rVal(ExtractParameter(TraceData, "DIST_START", -1, 1, "")) / 1000)
                 StopFreq = CSng(rVal(ExtractParameter(TraceData, "DIST_STOP", -1, 1, "")) / 1000)
             Else
@@ -268,10 +268,10 @@ Partial Public Class SMCAAView
             End While
 
             ' These modes are derived from S21. All other modes use S11.
-            If iMode = ViewModes.ANT_Delay Or iMode = ViewModes.ANT_IL Or iMode = ViewModes.VSWR Then
-                LoadYData(iMode, Overlay.S21Real, Overlay.S21Img, Overlay.YData, Overlay.ZData, , Overlay.AppVersion)
+            If iMode = DrawModes.TwoPortGroupDelay Or iMode = DrawModes.TwoPortGain Or iMode = DrawModes.TwoPortDual Then
+                LoadYData(iMode, Overlay.S21Real, Overlay.S21Img, Overlay.YData, Overlay.ZData, New GraphBox, Overlay.AppVersion)
             Else
-                LoadYData(iMode, Overlay.S11Real, Overlay.S11Img, Overlay.YData, Overlay.ZData, , Overlay.AppVersion)
+                LoadYData(iMode, Overlay.S11Real, Overlay.S11Img, Overlay.YData, Overlay.ZData, New GraphBox, Overlay.AppVersion)
             End If
 
 

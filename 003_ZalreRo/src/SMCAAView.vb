@@ -59,7 +59,6 @@ Partial Public Class SMCAAView
     ''' </summary>
     Dim currentFolderRegKey As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\CYRIREX\CurrentApp")
     Dim IsRaptor As Boolean = True
-    Delegate Function RaptorGraphScale(ByVal num As Integer) As Preset.GraphScale
     ''' <summary>
     ''' The delegate is bound once at construction. Calls through RaptorGetGraphScale reach
     ''' RaptorCAAGetDefaultScaleFromFile unless the field is reassigned.
@@ -79,7 +78,7 @@ Partial Public Class SMCAAView
     ''' Although the literals are numbers, the declared key type is String, so lookups must use the
     ''' string form of the graph number, e.g. "17" for ReturnLoss.
     ''' </summary>
-    Dim raptorGraphToDrawModeMap As New Dictionary(Of String, DrawModes)({{2, DrawModes.VSWR}, {17, DrawModes.ReturnLoss}, {18, DrawModes.DistRL}, {19, DrawModes.CableLoss}, {3, DrawModes.Phase}, {4, DrawModes.Smith}, {1, DrawModes.LogMag}, {20, DrawModes.DistSWR}, {8, DrawModes.Real}, {9, DrawModes.Imaginary}, {10, DrawModes.RealImp}, {11, DrawModes.ImaginaryImp}, {16, DrawModes.ZMagnitude}, {15, DrawModes.LinearMag}, {5, DrawModes.InvSmith}, {12, DrawModes.LogMag2}})
+    Dim raptorGraphToDrawModeMap As New Dictionary(Of String, DrawModes) From {{2, DrawModes.VSWR}, {17, DrawModes.ReturnLoss}, {18, DrawModes.DistRL}, {19, DrawModes.CableLoss}, {3, DrawModes.Phase}, {4, DrawModes.Smith}, {1, DrawModes.LogMag}, {20, DrawModes.DistSWR}, {8, DrawModes.Real}, {9, DrawModes.Imaginary}, {10, DrawModes.RealImp}, {11, DrawModes.ImaginaryImp}, {16, DrawModes.ZMagnitude}, {15, DrawModes.LinearMag}, {5, DrawModes.InvSmith}, {12, DrawModes.LogMag2}}
     Public sOperatorName As String = ""
     Public sTowerName As String = ""
     Public sTitle As String = ""

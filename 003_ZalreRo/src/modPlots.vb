@@ -11,7 +11,7 @@ Imports System.Text
 Imports System.Numerics
 Imports Checksum
 
-Module modPlots
+Public Module modPlots
     Public Enum MarkerTypes
         Line = 0
         Triangle = 1
@@ -467,7 +467,7 @@ Module modPlots
                 p = InStr(p + 1, TraceData, "=", vbTextCompare) + 1
                 ' The value runs to the next CR; with no CR after it strValue stays empty and only
                 ' the units come back.
-                p1 = InStr(p, TraceData, vbCr)
+                p1 = InStr(CInt(p), TraceData, vbCr)
                 If p1 > p Then
                     strValue = Mid(TraceData, p, p1 - p)
                     ' A non-numeric value is returned as found, with units, and without Multiplier
@@ -532,7 +532,7 @@ Module modPlots
         ' Returns True only when the name was found.
         If p > 0 Then
             p = InStr(p + 1, TraceData, "=", vbTextCompare)
-            p1 = InStr(p, TraceData, vbCr)
+            p1 = InStr(CInt(p), TraceData, vbCr)
             ' Only the text between "=" and the next CR is replaced, so the line ending stays;
             ' with no CR after the "=", TraceData is left as it was.
             If p1 > p Then
@@ -687,8 +687,8 @@ Module modPlots
         Dim tstart, tstop, zstart, zstop As Double
         ' Distance-to-fault graphs compare the distance range and all others the frequency range.
         ' Graph types must also match, and the doubles are compared exactly.
-        If adapter.ActiveGraphType = Raptor.GraphType.DistanceToFaultLogMag Or
-            adapter.ActiveGraphType = Raptor.GraphType.DistanceToFaultVSWR Then
+        If adapter.ActiveGraphType = Raptor.GraphType.DTFReturnLoss Or
+            adapter.ActiveGraphType = Raptor.GraphType.DistSWR Then
             tstart = adapter.StartDistance
             tstop = adapter.StopDistance
             zstart = adp.StartDistance
