@@ -1,0 +1,50 @@
+Public Class ChecksumTests
+
+    Private Const Key As String = "CHECKSUM_KEY_PLACEHOLDER"
+
+    Private Shared Function Verify(file As String) As Boolean
+        Dim tmp As String = Path.GetTempFileName()
+        Checksum.ChecksumCalculator.StripCheckSum(file, tmp)
+        Verify = Checksum.ChecksumCalculator.VerifyCheckSum(file, tmp)
+        IO.File.Delete(tmp)
+    End Function
+
+    ' A reset file verifies (also after a second reset); an edited one does not.
+    <Theory>
+    <InlineData("<?xml version=""1.0""?>" & vbCrLf & "<Rendalor>" & vbCrLf & "  <Checksum value=""1""/>" & vbCrLf & "  <A>5</A>" & vbCrLf & "</Rendalor>" & vbCrLf, "<A>5</A>", "<A>6</A>")>
+    <InlineData("<?xml version=""1.0""?>" & vbLf & "<Rendalor>" & vbLf & "  <A>5</A>" & vbLf & "</Rendalor>" & vbLf, "<A>5</A>", "<A>6</A>")>
+    <InlineData("FREQ_START=1" & vbCrLf & "CHECKSUM=0000000001" & vbCrLf & "FREQ_STOP=2" & vbCrLf, "FREQ_STOP=2", "FREQ_STOP=3")>
+    Public Sub ResetThenVerifyAndTamper(content As String, original As String, tampered As String)
+        Dim file As String = Path.GetTempFileName()
+        IO.File.WriteAllText(file, content)
+        Assert.True(Checksum.Tools.ResetChecksum(file, Key))
+        Assert.True(Verify(file))
+        Checksum.Tools.ResetChecksum(file, Key)
+        Assert.True(Verify(file))
+        IO.File.WriteAllText(file, IO.File.ReadAllText(file).Replace(original, tampered))
+        Assert.False(Verify(file))
+        IO.File.Delete(file)
+    End Sub
+
+    ' The value follows the program's one algorithm: HMAC-SHA256 of the text without its
+    ' checksum line, first 4 bytes big-endian, 10 digits; legacy text gets it as its last line.
+    <Fact>
+    Public Sub LegacyValueIsTheProgramsAlgorithm()
+        Dim file As String = Path.GetTempFileName()
+        IO.File.WriteAllText(file, "A=1" & vbCrLf)
+        Checksum.Tools.ResetChecksum(file, Key)
+        Dim h As Byte() = New Security.Cryptography.HMACSHA256(Encoding.UTF8.GetBytes(Key)).ComputeHash(Encoding.UTF8.GetBytes("A=1" & vbLf))
+        Dim expected As String = ((CUInt(h(0)) << 24) Or (CUInt(h(1)) << 16) Or (CUInt(h(2)) << 8) Or CUInt(h(3))).ToString("D10")
+        Assert.Equal("A=1" & vbCrLf & "CHECKSUM=" & expected & vbCrLf, IO.File.ReadAllText(file))
+        IO.File.Delete(file)
+    End Sub
+
+    <Fact>
+    Public Sub FileWithoutChecksumFails()
+        Dim file As String = Path.GetTempFileName()
+        IO.File.WriteAllText(file, "A=1" & vbCrLf)
+        Assert.False(Verify(file))
+        IO.File.Delete(file)
+    End Sub
+
+End Class
