@@ -404,6 +404,16 @@ Public Class BaseDataModel
     End Property
 
     ''' <summary>
+    ''' One-string form the view uses: model("MarkerPosition(3)") is model(3, "MarkerPosition").
+    ''' </summary>
+    Default Public ReadOnly Property MarkerSetting(ByVal settingId As String)
+        Get
+            Dim open As Integer = settingId.IndexOf("("c)
+            Return Me(CInt(settingId.Substring(open + 1, settingId.IndexOf(")"c) - open - 1)), settingId.Substring(0, open))
+        End Get
+    End Property
+
+    ''' <summary>
     ''' Entries not set by BuildMarkerIndex are the structure default: Enabled False and both
     ''' numbers 0.
     ''' </summary>

@@ -24,9 +24,8 @@ Partial Public Class IXREMEXView
         'Initialize a pen to draw the data
         If TraceAColor.IsEmpty = False Then LinePen.Color = TraceAColor
 
-        ' And evaluates both sides, so MyDoc must be set even outside print preview. In preview
-        ' mode 2 with a monochrome page, the lines are forced to black.
-        If iPreviewMode = 2 And MyDoc.DefaultPageSettings.Color = False Then
+        ' In preview mode 2 with a monochrome page, the lines are forced to black.
+        If iPreviewMode = 2 AndAlso MyDoc.DefaultPageSettings.Color = False Then
             LinePen.Color = Color.Black
         End If
 
@@ -279,7 +278,7 @@ Partial Public Class IXREMEXView
             LinePen.Color = cDataLine
         End If
 
-        If iPreviewMode = 2 And MyDoc.DefaultPageSettings.Color = False Then
+        If iPreviewMode = 2 AndAlso MyDoc.DefaultPageSettings.Color = False Then
             LinePen.Color = Color.Black
         End If
 
@@ -470,7 +469,7 @@ Partial Public Class IXREMEXView
         Dim b As New SolidBrush(cTextColor)
         Dim q As Double
 
-        If iPreviewMode = 2 And MyDoc.DefaultPageSettings.Color = False Then
+        If iPreviewMode = 2 AndAlso MyDoc.DefaultPageSettings.Color = False Then
             b.Color = Color.Black
         End If
 
@@ -676,7 +675,7 @@ Partial Public Class IXREMEXView
 
         If Not ChangeTextClr.IsEmpty Then b.Color = ChangeTextClr
 
-        If iPreviewMode = 2 And MyDoc.DefaultPageSettings.Color = False Then
+        If iPreviewMode = 2 AndAlso MyDoc.DefaultPageSettings.Color = False Then
             b.Color = Color.Black
         End If
 

@@ -192,7 +192,7 @@ Partial Public Class IXREMEXView
                 ixremexModel.ApplyChecksum()
                 ixremexModel.Save(Filename)
                 If ixremexModel.InstrumentClass = InstrumentModelClass.MS20X0A Then
-                    SaveFileWithCheckSum(Filename)
+                    SetCheckSum(Filename)
                 End If
                 bIHaveChanged = False
                 RaiseEvent SavedDataFile(Me, myargs)

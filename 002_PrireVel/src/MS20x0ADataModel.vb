@@ -318,7 +318,7 @@ Public Class MS20x0ADataModel : Inherits BaseDataModel
     ''' <param name="markerId">The marker Id.</param>
     ''' <param name="enable">True to enable and False to disable.</param>
     Public Overrides Sub EnableMarker(ByVal markerId As Integer, ByVal enable As Boolean)
-        Me.Item(markerId, "MarkerState").value = "0"
+        Me(markerId, "MarkerState").value = "0"
     End Sub
 
     ''' <summary>
@@ -864,7 +864,7 @@ Public Class MS20x0ADataModel : Inherits BaseDataModel
         Dim flag As Integer = MyBase.CreateMarkerStateFlag(index)
         ' The Enabled bit is cleared only when MarkerState is exactly "0". Otherwise the flag from
         ' the base class is kept as it is.
-        If Item(index, "MarkerState").value = "0" Then
+        If Me(index, "MarkerState").value = "0" Then
             flag = flag And Not MarkerFlags.Enabled
         End If
         Return flag

@@ -41,7 +41,7 @@ Public Class MS276xADataModel
     End Function
 
     Protected Overrides Function GetApplicationSettingsNode() As Object
-        Return GetRootNodeAsType(Of Rendalor).Application.Settings
+        Return GetRootNodeAsType(Of Model6xA.Rendalor).Application.Settings
     End Function
 
     Public Overrides Function GetSpectrumSetting(settingId As String) As Object
@@ -57,12 +57,12 @@ Public Class MS276xADataModel
     ''' return Nothing for every id.
     ''' </summary>
     Public Overrides Sub ReadExtraData()
-        ReadModeSettings(_obwSettings, GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.OBW)
-        ReadMeasurementData(_obwMeasData, GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.OBW)
-        ReadModeSettings(_acprSettings, GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.ACPR)
-        ReadMeasurementData(_acprMeasData, GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.ACPR)
-        ReadModeSettings(_channelPowerSettings, GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.ChannelPower)
-        ReadMeasurementData(_channelPowerMeasData, GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.ChannelPower)
+        ReadModeSettings(_obwSettings, GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.OBW)
+        ReadMeasurementData(_obwMeasData, GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.OBW)
+        ReadModeSettings(_acprSettings, GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.ACPR)
+        ReadMeasurementData(_acprMeasData, GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.ACPR)
+        ReadModeSettings(_channelPowerSettings, GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.ChannelPower)
+        ReadMeasurementData(_channelPowerMeasData, GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.ChannelPower)
     End Sub
 
     ''' <summary>
@@ -71,7 +71,7 @@ Public Class MS276xADataModel
     ''' </summary>
     Private Sub ReadOBWSettings()
         _obwSettings = New Dictionary(Of String, Object)
-        Dim mSettings As Object = GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.OBW.Settings
+        Dim mSettings As Object = GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.OBW.Settings
 
         For index As Integer = 0 To mSettings.Length - 1
             Dim setting As Object = mSettings(index)
@@ -87,7 +87,7 @@ Public Class MS276xADataModel
     ''' </summary>
     Private Sub ReadOBWMeasurementData()
         _obwMeasData = New Dictionary(Of String, Object)
-        Dim measData As Object = GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.OBW.MeasurementData
+        Dim measData As Object = GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.OBW.MeasurementData
         Dim props As Object = measData.GetType().GetProperties()
 
         For Each p As Object In props
@@ -144,17 +144,17 @@ Public Class MS276xADataModel
 
     Public Overrides Property Limits() As Object
         Get
-            Return GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.Limits
+            Return GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.Limits
         End Get
         Set(ByVal value As Object)
-            GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.Limits = CType(value, RendalorApplicationModesModeLimit())
+            GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.Limits = CType(value, RendalorApplicationModesModeLimit())
         End Set
     End Property
 
     Public Overrides Function GetTrace() As Object()
         ' Returns the data of the first trace in file order, whatever its name. This throws when
         ' the file has no traces.
-        Return GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.Traces(0).TraceData
+        Return GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.Traces(0).TraceData
     End Function
 
     Public Overrides ReadOnly Property MeasurementSubMode As MeasurementMode
@@ -204,7 +204,7 @@ Public Class MS276xADataModel
     End Function
 
     Public Overrides Function GetMarkers() As Object()
-        Return CType(GetDataRootNode(), Rendalor).Application.Modes.Mode.Markers
+        Return CType(GetDataRootNode(), Model6xA.Rendalor).Application.Modes.Mode.Markers
     End Function
 
     Public Overrides Function GetAppendix() As Object
@@ -232,7 +232,7 @@ Public Class MS276xADataModel
     End Property
 
     Public Overrides Function GetTraceSetting() As Object()
-        Return GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.Traces
+        Return GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.Traces
     End Function
 
     Public Overrides Function CreateOperator() As Object
@@ -264,10 +264,10 @@ Public Class MS276xADataModel
 
     Public Overrides Property GPSSetting As Object
         Set(value As Object)
-            GetRootNodeAsType(Of Rendalor).Header.GPS = CType(value, RendalorHeaderGPS)
+            GetRootNodeAsType(Of Model6xA.Rendalor).Header.GPS = CType(value, Model6xA.RendalorHeaderGPS)
         End Set
         Get
-            Return GetRootNodeAsType(Of Rendalor).Header.GPS
+            Return GetRootNodeAsType(Of Model6xA.Rendalor).Header.GPS
         End Get
     End Property
 
@@ -290,16 +290,16 @@ Public Class MS276xADataModel
 
     Public Overrides Property Header As Object
         Set(value As Object)
-            GetRootNodeAsType(Of Rendalor).Header = value
+            GetRootNodeAsType(Of Model6xA.Rendalor).Header = value
         End Set
         Get
-            Return GetRootNodeAsType(Of Rendalor).Header
+            Return GetRootNodeAsType(Of Model6xA.Rendalor).Header
         End Get
     End Property
 
     Public Overrides ReadOnly Property ApplicationSetting As Object
         Get
-            Return GetRootNodeAsType(Of Rendalor).Application
+            Return GetRootNodeAsType(Of Model6xA.Rendalor).Application
         End Get
     End Property
 
@@ -307,7 +307,7 @@ Public Class MS276xADataModel
         Get
             ' Every header field must hold an integer, or Integer.Parse throws. Out-of-range
             ' values such as month 13 make the Date constructor throw.
-            Dim ixremex As Rendalor = GetRootNodeAsType(Of Rendalor)
+            Dim ixremex As Model6xA.Rendalor = GetRootNodeAsType(Of Model6xA.Rendalor)
             Dim year As Integer = Integer.Parse(ixremex.Header.TimeStamp.year)
             Dim month As String = Integer.Parse(ixremex.Header.TimeStamp.month)
             Dim day As String = Integer.Parse(ixremex.Header.TimeStamp.day)
@@ -322,18 +322,18 @@ Public Class MS276xADataModel
     Public Overrides Sub Save(Filename As String)
         ' Serializes the whole root node. StreamWriter replaces any existing file, and Using
         ' closes it even if serialization throws.
-        Dim serial As XmlSerializer = New XmlSerializer(GetType(Rendalor))
+        Dim serial As XmlSerializer = New XmlSerializer(GetType(Model6xA.Rendalor))
         Using sw As StreamWriter = New StreamWriter(Filename)
-            serial.Serialize(sw, GetRootNodeAsType(Of Rendalor))
+            serial.Serialize(sw, GetRootNodeAsType(Of Model6xA.Rendalor))
         End Using
     End Sub
 
     Public Overrides Property Appendix As Object
         Get
-            Return GetRootNodeAsType(Of Rendalor).Appendix
+            Return GetRootNodeAsType(Of Model6xA.Rendalor).Appendix
         End Get
         Set(value As Object)
-            GetRootNodeAsType(Of Rendalor).Appendix = value
+            GetRootNodeAsType(Of Model6xA.Rendalor).Appendix = value
         End Set
     End Property
 
@@ -346,14 +346,14 @@ Public Class MS276xADataModel
         ' The upper limit is entry 0. The lower limit is entry 1, so it exists only when there are
         ' at least two entries.
         If type = LimitType.Upper Then
-            If GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.Limits.Length = 0 Then
+            If GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.Limits.Length = 0 Then
                 Return Nothing 'Has no limit
             Else
-                Return GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.Limits(0)
+                Return GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.Limits(0)
             End If
         Else
-            If GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.Limits.Length > 1 Then
-                Return GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.Limits(1)
+            If GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.Limits.Length > 1 Then
+                Return GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.Limits(1)
             Else
                 Return Nothing 'Has no limit
             End If
@@ -363,15 +363,15 @@ Public Class MS276xADataModel
     Public Overrides Sub SetLimitObject(ByVal value As Object, Optional type As Integer = LimitType.Upper)
         ' A new array gets three empty entries, since Dim t(2) means indexes 0 to 2. An existing
         ' array is kept as it is, so setting the lower limit needs at least two entries.
-        If GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.Limits.Length = 0 Then
+        If GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.Limits.Length = 0 Then
             Dim t(2) As RendalorApplicationModesModeLimit
-            GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.Limits = t
+            GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.Limits = t
         End If
 
         If type = LimitType.Upper Then
-            GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.Limits(0) = value
+            GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.Limits(0) = value
         Else
-            GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.Limits(1) = value
+            GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.Limits(1) = value
         End If
     End Sub
 
@@ -381,12 +381,12 @@ Public Class MS276xADataModel
     ''' </summary>
     Public Overrides Function GetTraceData(ByVal index As Integer) As Object()
         Dim result As Object() = Nothing
-        If GetRootNodeAsType(Of Rendalor) IsNot Nothing Then
-            Dim uBound As Integer = GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.Traces.Length
-            Dim traces As Object = GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.Traces
+        If GetRootNodeAsType(Of Model6xA.Rendalor) IsNot Nothing Then
+            Dim uBound As Integer = GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.Traces.Length
+            Dim traces As Object = GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.Traces
             Dim traceName As String = "Trace" & index
             For i As Integer = 0 To uBound - 1
-                If traces(i).name = traceName Then result = GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.Traces(i).TraceData
+                If traces(i).name = traceName Then result = GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.Traces(i).TraceData
             Next
         Else
             result = Nothing 'no trace data
@@ -431,13 +431,13 @@ Public Class MS276xADataModel
     Public Overrides Function HasMeasurementData(measMode As MeasurementMode) As Boolean
         Select Case measMode
             Case MeasurementMode.OBW
-                Return GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.OBW.MeasurementData IsNot Nothing
+                Return GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.OBW.MeasurementData IsNot Nothing
 
             Case MeasurementMode.ACPR
-                Return GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.ACPR.MeasurementData IsNot Nothing
+                Return GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.ACPR.MeasurementData IsNot Nothing
 
             Case MeasurementMode.ChannelPower
-                Return GetRootNodeAsType(Of Rendalor).Application.Modes.Mode.ChannelPower.MeasurementData IsNot Nothing
+                Return GetRootNodeAsType(Of Model6xA.Rendalor).Application.Modes.Mode.ChannelPower.MeasurementData IsNot Nothing
 
             Case Else
                 Return False
@@ -446,7 +446,7 @@ Public Class MS276xADataModel
 
     Public Overrides ReadOnly Property RootNode As Object
         Get
-            Return GetRootNodeAsType(Of Rendalor)
+            Return GetRootNodeAsType(Of Model6xA.Rendalor)
         End Get
     End Property
 

@@ -114,7 +114,7 @@ Partial Public Class SMCAAView
 
     End Structure
 
-    Private Sub txtMarkerEntry_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+    Private Sub txtMarkerEntry_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtMarkerEntry.KeyPress
         ' Enter commits only while a marker is active. With no active marker it falls to the
         ' filter below and is rejected like any other non-numeric key.
         If e.KeyChar = vbCr And MyData.ActiveMarker > -1 Then
@@ -187,15 +187,15 @@ Partial Public Class SMCAAView
         End If
     End Sub
 
-    Private Sub txtFocusShift_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+    Private Sub txtFocusShift_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtFocusShift.KeyPress
         SetTextEntry(e)
     End Sub
 
-    Private Sub lblSmoothing_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub lblSmoothing_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lblSmoothing.MouseMove
         NodeTip.Active = True
     End Sub
 
-    Private Sub lblAperture_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub lblAperture_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lblAperture.MouseMove
         NodeTip.Active = True
     End Sub
 

@@ -461,29 +461,29 @@ Partial Public Class SMCAAView
         bShowMarkerTable = Not bShowMarkerTable
         SetUpControl()
     End Sub
-    Private Sub menuCompressMarkerTable_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub menuCompressMarkerTable_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuCompressMarkerTable.Click
         bCompressMarkerTable = Not bCompressMarkerTable
         SetUpControl()
     End Sub
-    Private Sub menuMarkerSnap2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub menuMarkerSnap2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuMarkerSnap2.Click
         bSnaptoPoint = Not bSnaptoPoint
         SetUpControl()
     End Sub
-    Private Sub menuMarkersNumbers_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub menuMarkersNumbers_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuMarkersNumbers.Click
         bShowMarkerNumbers = Not bShowMarkerNumbers
         ' Unlike the marker table toggle, this redraws only when auto redraw is on.
         If bAutoRedraw Then
             SetUpControl()
         End If
     End Sub
-    Private Sub menuMarkerLine_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub menuMarkerLine_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuMarkerLine.Click
         iMarkerType = MarkerTypes.Line
         SaveMarkerType()
         If bAutoRedraw Then
             SetUpControl()
         End If
     End Sub
-    Private Sub menuMarkerInverted_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub menuMarkerInverted_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuMarkerInverted.Click
         iMarkerType = MarkerTypes.Triangle
         SaveMarkerType()
         If bAutoRedraw Then
@@ -498,7 +498,7 @@ Partial Public Class SMCAAView
         regVal.SetValue("Marker Type", IIf((iMarkerType = MarkerTypes.Line), 0, 1))
         regVal.Close()
     End Sub
-    Private Sub menuDataDisplayDialog_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub menuDataDisplayDialog_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuDataDisplayDialog.Click
         ShowEditDialog()
     End Sub
 #End Region

@@ -15,6 +15,9 @@ Public Module modPlots
     Public Enum MarkerTypes
         Line = 0
         Triangle = 1
+        InvertedTriangle = 2
+        Cirlce = 3
+        Box = 4
     End Enum
     Public Enum DrawModes
         Unknown = 0
@@ -189,6 +192,9 @@ Public Module modPlots
         Dim StopFreq As Double
         Dim ZeroSpan As Boolean
         Dim AppVersion As Single
+        'spectrum overlays (IXREMEXView): frequency in MHz and level per point.
+        Dim X() As Double
+        Dim Y() As Double
     End Structure
     'Make a custom type so that GetClientRect works properly
     Public Structure RECT
@@ -405,6 +411,11 @@ Public Module modPlots
         If Aperture < 0.02 Then Aperture = 0.02
         If Aperture > 0.2 Then Aperture = 0.2
     End Sub
+
+    'The key the files' checksums are computed with, as SetCheckSum gives it.
+    Public Function GetChcksumPrivateKey() As String
+        Return "CHECKSUM_KEY_PLACEHOLDER"
+    End Function
 
     'Compute and write ini file checksum at end.
     Public Function SetCheckSum(ByVal Filename As String) As Boolean

@@ -1,0 +1,74 @@
+Imports PrireVel
+Imports ZalreRo
+
+''' <summary>
+''' The main window: opens a measurement file into the view that fits it and answers the view's
+''' events.
+''' </summary>
+Public Class MainForm
+    Inherits Form
+
+    Private WithEvents menuOpen As New MenuItem("&Open...")
+    Private WithEvents cableView As SMCAAView
+    Private WithEvents spectrumView As IXREMEXView
+    Private ReadOnly openDialog As New OpenFileDialog()
+
+    ' The JPEG options handed to a view when it asks for its options.
+    Private ReadOnly jpegSummary As Boolean = True
+    Private ReadOnly jpegDevice As Boolean = True
+
+    Public Sub New()
+        Text = "Measurement Viewer"
+        ClientSize = New Drawing.Size(900, 650)
+        Menu = New MainMenu(New MenuItem() {New MenuItem("&File", New MenuItem() {menuOpen})})
+        openDialog.Filter = "Measurement files|*.smcaa;*.fmcaausb;*.vna;*.txt;*.ixremex;*.fmspa;*.lim|All files|*.*"
+    End Sub
+
+    Friend ReadOnly Property CurrentView As Control
+        Get
+            Return If(Controls.Count > 0, Controls(0), Nothing)
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Shows the file in the view that fits it; the view reports a file it can't open. A limit
+    ''' line file goes to the spectrum view already shown.
+    ''' </summary>
+    Public Function OpenFile(ByVal fileName As String) As Boolean
+        Select Case IO.Path.GetExtension(fileName).ToLower()
+            Case ".smcaa", ".fmcaausb", ".vna", ".txt"
+                cableView = New SMCAAView()
+                spectrumView = Nothing
+                Show(cableView, fileName)
+                Return cableView.LoadFromFile(fileName)
+            Case Else
+                If IO.Path.GetExtension(fileName).ToLower() <> ".lim" OrElse spectrumView Is Nothing Then
+                    spectrumView = New IXREMEXView()
+                    cableView = Nothing
+                    Show(spectrumView, fileName)
+                End If
+                spectrumView.LoadFromFile(fileName)
+                Return spectrumView.CurrentFileName = fileName
+        End Select
+    End Function
+
+    Private Overloads Sub Show(ByVal view As Control, ByVal fileName As String)
+        view.Dock = DockStyle.Fill
+        Controls.Clear()
+        Controls.Add(view)
+        Text = "Measurement Viewer - " & IO.Path.GetFileName(fileName)
+    End Sub
+
+    Private Sub menuOpen_Click(ByVal sender As Object, ByVal e As EventArgs) Handles menuOpen.Click
+        If openDialog.ShowDialog(Me) = DialogResult.OK Then OpenFile(openDialog.FileName)
+    End Sub
+
+    Private Sub View_GetOptions(ByVal sender As Object, ByVal e As EventArgs) Handles cableView.GetOptions, spectrumView.GetOptions
+        sender.JPEGSummary = jpegSummary
+        sender.JPEGDevice = jpegDevice
+    End Sub
+
+    Private Sub View_Changed(ByVal sender As Object, ByVal e As EventArgs) Handles cableView.SavedDataFile, spectrumView.SavedDataFile, spectrumView.TitleChanged, spectrumView.MouseModeChange
+        Text = "Measurement Viewer - " & IO.Path.GetFileName(sender.CurrentFileName) & If(TypeOf sender Is IXREMEXView, " [" & spectrumView.MouseMode.ToString() & "]", "")
+    End Sub
+End Class

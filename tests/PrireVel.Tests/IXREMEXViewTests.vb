@@ -1,0 +1,88 @@
+Imports System.Drawing
+
+Public Class IXREMEXViewTests
+
+    Private Shared ReadOnly Yellow As Func(Of Color, Boolean) = Function(c) c.R > 180 And c.G > 180 And c.B < 90
+
+    Private Shared Function Load(file As String) As IXREMEXView
+        Dim v As New IXREMEXView() With {.bShowMessages = False, .Size = New Size(800, 600)}
+        v.LoadFromFile(file)
+        Return v
+    End Function
+
+    ' Pixels of the view's picture that match: yellow trace, green limit line, marker table.
+    Private Shared Function Pixels(v As IXREMEXView, match As Func(Of Color, Boolean)) As Integer
+        Dim b As Bitmap = v.GetPicture()
+        Dim n As Integer = 0
+        For x = 0 To b.Width - 1
+            For y = 0 To b.Height - 1
+                If match(b.GetPixel(x, y)) Then n += 1
+            Next
+        Next
+        Return n
+    End Function
+
+    ' Each family's file is drawn with its trace, marker 1 in the marker table and the upper limit.
+    <Theory>
+    <InlineData("Port", "MS27102A", Nothing)>
+    <InlineData("Modes", "MS2760A", Nothing)>
+    <InlineData("Modes", "MS2090A", "0")>
+    Public Sub LoadsEachFamilyAndDrawsIt(layout As String, model As String, sum As String)
+        Dim file = Samples.Write(Samples.TempFile(If(sum Is Nothing, "ixremex", "fmspa")), layout, model, sum)
+        Dim v = Load(file)
+        Assert.True(v.HaveData)
+        Assert.Equal(1000.0, v.Markers(0).Freq, 6)
+        Assert.Equal(-55.5, v.Markers(0).Power, 6)
+        Assert.Equal(2, v.LimitNodeCount(0))
+        Assert.Equal(-30.0F, v.LimitLines(0, 1, 1))
+        Assert.True(Pixels(v, Yellow) > 100)
+        Assert.True(Pixels(v, Function(c) c.R = &H9A And c.G = &HFF And c.B = &HF5) > 10000)
+        Assert.True(Pixels(v, Function(c) c.G > 90 And c.R < 40 And c.B < 40) > 100)
+        IO.File.Delete(file)
+    End Sub
+
+    ' Key=value text (a .lim file, or legacy text) puts its limit lines over the spectrum shown.
+    <Theory>
+    <InlineData("lim")>
+    <InlineData("ixremex")>
+    Public Sub KeyValueTextLoadsItsLimitLine(ext As String)
+        Dim file = Samples.WriteMS2710xA(Samples.TempFile("ixremex"))
+        Dim v = Load(file)
+        Dim text = Samples.TempFile(ext)
+        IO.File.WriteAllText(text, "LIM_LFLAGS_UP-1=4" & vbCrLf & "LIM_NUMPTS_UP-1=3" & vbCrLf & "LIM_FREQNC_UP0=950" & vbCrLf &
+            "LIM_FREQNC_UP1=1000" & vbCrLf & "LIM_FREQNC_UP2=1050" & vbCrLf & "LIM_MAGNTD_UP0=-20" & vbCrLf &
+            "LIM_MAGNTD_UP1=-25" & vbCrLf & "LIM_MAGNTD_UP2=-20" & vbCrLf)
+        v.LoadFromFile(text)
+        Assert.Equal(3, v.LimitNodeCount(0))
+        Assert.Equal(-25.0F, v.LimitLines(0, 1, 1))
+        Assert.Equal(1050.0F, v.LimitLines(0, 0, 2))
+        IO.File.Delete(file) : IO.File.Delete(text)
+    End Sub
+
+    <Fact>
+    Public Sub BadChecksumIsRefused()
+        Dim file = Samples.WriteMS20x0A(Samples.TempFile("fmspa"))
+        IO.File.WriteAllText(file, IO.File.ReadAllText(file).Replace("-50.5", "-51.5"))
+        Dim v = Load(file)
+        Assert.False(v.HaveData)
+        Assert.Equal(0, Pixels(v, Yellow))
+        IO.File.Delete(file)
+    End Sub
+
+    ' A moved marker is saved (with a fresh checksum for MS20x0A) and read back.
+    <Theory>
+    <InlineData("ixremex")>
+    <InlineData("fmspa")>
+    Public Sub SaveFileWritesAFileThatLoadsAgain(ext As String)
+        Dim file = Samples.Write(Samples.TempFile(ext), "Modes", If(ext = "fmspa", "MS2090A", "MS2760A"), If(ext = "fmspa", "0", Nothing))
+        Dim v = Load(file)
+        v.Markers(0).Freq = 1020.0
+        v.Markers(0).Power = -52.5
+        Assert.True(v.SaveFile(file))
+        Dim w = Load(file)
+        Assert.True(w.HaveData)
+        Assert.Equal(1020.0, w.Markers(0).Freq, 6)
+        IO.File.Delete(file)
+    End Sub
+
+End Class
