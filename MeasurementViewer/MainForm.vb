@@ -68,6 +68,11 @@ Public Class MainForm
         sender.JPEGDevice = jpegDevice
     End Sub
 
+    ' A file dropped on the spectrum view comes as the sender.
+    Private Sub spectrumView_OpenThisFile(ByVal sender As Object, ByVal e As EventArgs) Handles spectrumView.OpenThisFile
+        OpenFile(sender)
+    End Sub
+
     Private Sub View_Changed(ByVal sender As Object, ByVal e As EventArgs) Handles cableView.SavedDataFile, spectrumView.SavedDataFile, spectrumView.TitleChanged, spectrumView.MouseModeChange
         Text = "Measurement Viewer - " & IO.Path.GetFileName(sender.CurrentFileName) & If(TypeOf sender Is IXREMEXView, " [" & spectrumView.MouseMode.ToString() & "]", "")
     End Sub

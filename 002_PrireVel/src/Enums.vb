@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Measurement a spectrum file carries, as the data models read it from its settings. SEM is
-''' MeasMode.SEM_MASK, the value the view draws the SEM mask for.
+''' MeasMode.SEM_MASK, the value the view draws the SEM mask for. It keeps clear of 10, 11, 14 and
+''' 15, the key=value files' measurement numbers the view checks by number (10: tracking generator).
 ''' </summary>
 Public Enum MeasurementMode
     Spectrum = 0
@@ -12,7 +13,7 @@ Public Enum MeasurementMode
     AMFM = 6
     EMF = 7
     THD = 8
-    SEM = 10
+    SEM = 9
 End Enum
 
 Public Enum InstrumentModelClass
@@ -120,5 +121,5 @@ Public Enum NewFrequencyPrecision
 End Enum
 
 Public Enum MeasMode
-    SEM_MASK = 10
+    SEM_MASK = 9
 End Enum

@@ -493,6 +493,11 @@ Partial Public Class IXREMEXView
 
         If markerTable.Contains(e.X, e.Y) Then
             markerTable.HandleMouseUp(e)
+            ' A right-click on an editable marker row offers that marker's mode.
+            If e.Button = MouseButtons.Right AndAlso markerTable.ActiveMarker >= 0 AndAlso markerTable.ActiveMarker <= 11 AndAlso markerTable.GetRowState(markerTable.ActiveMarker) Then
+                editMarkerNum = markerTable.ActiveMarker + 1
+                markerModeMenu.Show(Me, e.Location)
+            End If
         End If
 
         dragInitiator = False
@@ -585,6 +590,46 @@ Partial Public Class IXREMEXView
         End If
 
         EditAnnotation()
+    End Sub
+
+    ''' <summary>
+    ''' A double-clicked table row opens the typed entry over the active marker's X value.
+    ''' </summary>
+    Private Sub MarkerTable_RowEdit(sender As Object, e As EventArgs) Handles markerTable.RowEdit
+        PanelEntry.Location = New Point(If(bDeltaActive, MDeltaLeft, MFreqLeft), MFreqTop)
+        txtMarkerEntry.Text = ""
+        PanelEntry.Visible = True
+        txtMarkerEntry.Focus()
+    End Sub
+
+    ''' <summary>
+    ''' Enter moves the active marker to the typed position, in the units lblUnits shows; for a
+    ''' delta marker the entry is its distance from its reference. Fixed markers stay where they
+    ''' are, as for keys and the wheel. Escape closes the entry.
+    ''' </summary>
+    Private Sub txtMarkerEntry_KeyPress(sender As Object, e As KeyPressEventArgs) Handles txtMarkerEntry.KeyPress
+        If e.KeyChar = vbCr AndAlso ActiveMarker > -1 AndAlso IsNumeric(txtMarkerEntry.Text) Then
+            e.Handled = True
+            If (Markers(ActiveMarker).State And &H8000) <> &H8000 Then
+                Dim Value As Double = CDbl(txtMarkerEntry.Text)
+                markerEntryKeypress = True
+                If bDeltaActive AndAlso Markers(ActiveMarker).ref > 0 Then
+                    Value = ConvertBackToDefaultFreqScale(Value, lblUnits.Text, ZeroSpan, NewFrequencyPrecision.Hz) + Markers(Markers(ActiveMarker).ref - 1).Freq
+                    markerEntryKeypress = False
+                End If
+                SetMarker2Freq(Value, ActiveMarker)
+                UpdateActiveMarkerValue()
+                markerTable.NotifyDataSourceChanged()
+            End If
+            PanelEntry.Visible = False
+            SetUpControl()
+        ElseIf e.KeyChar = Chr(27) Then
+            PanelEntry.Visible = False
+        End If
+    End Sub
+
+    Private Sub txtMarkerEntry_Leave(sender As Object, e As EventArgs) Handles txtMarkerEntry.Leave
+        PanelEntry.Visible = False
     End Sub
 
     Private Sub ValidateScaling()

@@ -720,5 +720,28 @@ Partial Public Class IXREMEXView
         EditAnnotation()
     End Sub
 
+    ' Hide and Delete act on the note picked by the right-click that opened the menu.
+    Private Sub MenuNoteHide_Click(sender As Object, e As EventArgs) Handles MenuNoteHide.Click
+        Annotations(SelectedNote).Visible = False
+        SetUpControl()
+    End Sub
+
+    Private Sub MenuNoteDelete_Click(sender As Object, e As EventArgs) Handles MenuNoteDelete.Click
+        ' The notes after it move down one place.
+        For i As Integer = SelectedNote To NoteCount - 2
+            Annotations(i) = Annotations(i + 1)
+        Next
+        NoteCount -= 1
+        SelectedNote = -1
+        SetUpControl()
+    End Sub
+
+    Private Sub MenuNoteShowAll_Click(sender As Object, e As EventArgs) Handles MenuNoteShowAll.Click
+        For i As Integer = 0 To NoteCount - 1
+            Annotations(i).Visible = True
+        Next
+        SetUpControl()
+    End Sub
+
 
 End Class

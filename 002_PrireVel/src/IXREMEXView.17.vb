@@ -10,7 +10,7 @@ Partial Public Class IXREMEXView
    ''' sender must be a MenuItem in a ContextMenu. The check mark is matched to ActiveTrace by
    ''' item text.
    ''' </summary>
-   Public Sub SelectTrace(sender As Object, e As System.EventArgs)
+   Public Sub SelectTrace(sender As Object, e As System.EventArgs) Handles TraceItem1.Click, TraceItem2.Click, TraceItem3.Click, TraceItem4.Click, TraceItem5.Click, TraceItem6.Click
       Dim menuitem As MenuItem = sender
       SetToActiveTrace(menuitem.Text)
       refButton.Text = ActiveTrace
@@ -36,7 +36,7 @@ Partial Public Class IXREMEXView
    ''' Does nothing while no marker is active (ActiveMarker below 0). The marker's trace is set
    ''' from the item text: "3" is tested last, so it wins over "2", and other text gives 0.
    ''' </summary>
-   Public Sub SelectMkrTrace(sender As Object, e As System.EventArgs)
+   Public Sub SelectMkrTrace(sender As Object, e As System.EventArgs) Handles MkrItem1.Click, MkrItem2.Click, MkrItem3.Click, MkrItem4.Click, MkrItem5.Click, MkrItem6.Click
       Dim menuitem As MenuItem = sender
       Dim tr As Short
       tr = 0
@@ -57,6 +57,16 @@ Partial Public Class IXREMEXView
          ResetMarkerAmpl()
          SetUpControl()
       End If
+   End Sub
+   ''' <summary>
+   ''' Only the traces the file holds can be chosen from the trace menus.
+   ''' </summary>
+   Private Sub TraceMenu_Popup(sender As Object, e As System.EventArgs) Handles TraceMenu.Popup, MkrTraceMenu.Popup
+      Dim i As Short
+      For i = 0 To 5
+         TraceMenu.MenuItems(i).Enabled = TracePower(i) IsNot Nothing
+         MkrTraceMenu.MenuItems(0).MenuItems(i).Enabled = TraceMenu.MenuItems(i).Enabled
+      Next
    End Sub
    ''' <summary>
    ''' Two steps, in this order. First, undo any earlier swap so Trace 1 returns to MyX and MyY
@@ -504,6 +514,14 @@ Partial Public Class IXREMEXView
 
    Private Sub MenuItem22_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem22.Click
       TowerNameChange()
+   End Sub
+
+   Private Sub menuFileTitle_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuFileTitle.Click
+      TitleChange()
+   End Sub
+
+   Private Sub menuFileSubtitle_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuFileSubtitle.Click
+      SubTitleChange()
    End Sub
    Private Sub ReadMarkerLimitColors()
       Dim regKey As Microsoft.Win32.RegistryKey

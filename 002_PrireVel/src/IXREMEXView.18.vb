@@ -239,6 +239,7 @@ Partial Public Class IXREMEXView
     End Function
 
     Public Sub ValleyBetweenMarkerAMarkerB(sender As Object)
+        SearchBetweenMarkers(sender, True)
     End Sub
 
 #Region "Reference Marker Automation"
@@ -501,6 +502,64 @@ Partial Public Class IXREMEXView
 #End Region
 
     Public Sub PeakBetweenMarkerAMarkerB(sender As Object)
+        SearchBetweenMarkers(sender, False)
+    End Sub
+
+    ''' <summary>
+    ''' As SMCAAView's searches between markers: the sender's Tag holds two 1-based marker numbers
+    ''' as "A;B" (a missing or non-numeric part ends the search). The marker after A gets the
+    ''' result (after B when they are adjacent, before A when A is the fifth), placed on the highest
+    ''' (or, for a valley, lowest) point of MyY strictly between the two markers' points. Both
+    ''' markers on point 0 search the whole trace; adjacent markers leave nothing between and give
+    ''' point 0.
+    ''' </summary>
+    Private Sub SearchBetweenMarkers(sender As Object, SearchForValley As Boolean)
+        Dim menuBottom As MenuItem = sender
+        Dim StartNum, StopNum, iSearchMarker As Integer
+        Try
+            StartNum = Convert.ToInt32(Split(menuBottom.Tag.ToString(), ";")(0)) - 1
+            StopNum = Convert.ToInt32(Split(menuBottom.Tag.ToString(), ";")(1)) - 1
+        Catch ex As Exception
+            Exit Sub
+        End Try
+        If StartNum = StopNum Or MyY Is Nothing Then Exit Sub
+        If Not StopNum = StartNum + 1 AndAlso Not StartNum + 1 = 5 Then
+            iSearchMarker = StartNum + 1
+        ElseIf StopNum = StartNum + 1 AndAlso StopNum + 1 < 5 Then
+            iSearchMarker = StopNum + 1
+        ElseIf Not StartNum = 0 Then
+            iSearchMarker = StartNum - 1
+        Else
+            iSearchMarker = StartNum
+        End If
+        Dim StartPoint As Integer = Math.Min(Markers(StartNum).Point, Markers(StopNum).Point) + 1
+        Dim EndPoint As Integer = Math.Max(Markers(StartNum).Point, Markers(StopNum).Point) - 1
+        If EndPoint = -1 Then
+            StartPoint = 0
+            EndPoint = MyY.Length - 1
+        End If
+        Dim Loc As Integer = 0
+        Dim Best As Double = If(SearchForValley, Double.MaxValue, Double.MinValue)
+        For i As Integer = StartPoint To EndPoint
+            If If(SearchForValley, MyY(i) < Best, MyY(i) > Best) Then
+                Best = MyY(i)
+                Loc = i
+            End If
+        Next
+        ' The found point is applied as MarkerToPeak applies it.
+        If (Markers(iSearchMarker).State And MarkerState.Fixed) = MarkerState.Fixed Then
+            SetMarker2Freq_FixedMarker(MyX(Loc), iSearchMarker)
+        Else
+            SetMarker2Freq(MyX(Loc), iSearchMarker)
+        End If
+        Me(iSearchMarker + 1) = True
+        markerTableModel(iSearchMarker).XValue = Markers(iSearchMarker).Freq
+        markerTableModel(iSearchMarker).YValue = Markers(iSearchMarker).Power
+        If markerTableModel(iSearchMarker).MarkerMode = IXREMEX.MarkerMode.Off Then
+            markerTableModel(iSearchMarker).MarkerMode = IXREMEX.MarkerMode.Position
+        End If
+        markerTable.NotifyDataSourceChanged()
+        AutoRedraw = True
     End Sub
 
     ''' <summary>

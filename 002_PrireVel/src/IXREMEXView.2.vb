@@ -286,21 +286,21 @@ Partial Public Class IXREMEXView
     ''' </summary>
     Friend ActiveTrace As String = "Trace 1"
 
-    Private TraceMenu As New ContextMenu
-    Private MkrTraceMenu As New ContextMenu
-    Private TraceItem1 As New MenuItem("Trace 1")
-    Private TraceItem2 As New MenuItem("Trace 2")
-    Private TraceItem3 As New MenuItem("Trace 3")
-    Private TraceItem4 As New MenuItem("Trace 4")
-    Private TraceItem5 As New MenuItem("Trace 5")
-    Private TraceItem6 As New MenuItem("Trace 6")
+    Private WithEvents TraceMenu As New ContextMenu
+    Private WithEvents MkrTraceMenu As New ContextMenu
+    Private WithEvents TraceItem1 As New MenuItem("Trace 1")
+    Private WithEvents TraceItem2 As New MenuItem("Trace 2")
+    Private WithEvents TraceItem3 As New MenuItem("Trace 3")
+    Private WithEvents TraceItem4 As New MenuItem("Trace 4")
+    Private WithEvents TraceItem5 As New MenuItem("Trace 5")
+    Private WithEvents TraceItem6 As New MenuItem("Trace 6")
 
-    Private MkrItem1 As New MenuItem("Trace 1")
-    Private MkrItem2 As New MenuItem("Trace 2")
-    Private MkrItem3 As New MenuItem("Trace 3")
-    Private MkrItem4 As New MenuItem("Trace 4")
-    Private MkrItem5 As New MenuItem("Trace 5")
-    Private MkrItem6 As New MenuItem("Trace 6")
+    Private WithEvents MkrItem1 As New MenuItem("Trace 1")
+    Private WithEvents MkrItem2 As New MenuItem("Trace 2")
+    Private WithEvents MkrItem3 As New MenuItem("Trace 3")
+    Private WithEvents MkrItem4 As New MenuItem("Trace 4")
+    Private WithEvents MkrItem5 As New MenuItem("Trace 5")
+    Private WithEvents MkrItem6 As New MenuItem("Trace 6")
 #End Region
 
     Public TraceCount As Integer = 1

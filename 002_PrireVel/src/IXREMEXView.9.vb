@@ -389,6 +389,23 @@ Partial Public Class IXREMEXView
         dragInitiator = False
     End Sub
 
+    ''' <summary>
+    ''' A file dropped on the view (from the file manager, or another view's Drag Overlay) is
+    ''' handed to the host to open: OpenThisFile is raised with the file name as sender. A drag
+    ''' started on this view is not taken back.
+    ''' </summary>
+    Private Sub IXREMEXView_DragEnter(sender As Object, e As DragEventArgs) Handles Me.DragEnter
+        If Not dragInitiator AndAlso (e.Data.GetDataPresent(DataFormats.FileDrop) Or e.Data.GetDataPresent(DataFormats.StringFormat)) Then
+            e.Effect = DragDropEffects.Copy
+        End If
+    End Sub
+
+    Private Sub IXREMEXView_DragDrop(sender As Object, e As DragEventArgs) Handles Me.DragDrop
+        Dim Files() As String = e.Data.GetData(DataFormats.FileDrop)
+        If Files Is Nothing Then Files = {e.Data.GetData(DataFormats.StringFormat)}
+        RaiseEvent OpenThisFile(Files(0), New EventArgs())
+    End Sub
+
     Private Sub IXREMEXView_MouseClick(sender As Object, e As MouseEventArgs) Handles Me.MouseClick
         Dim X As Single
         Dim Y As Single

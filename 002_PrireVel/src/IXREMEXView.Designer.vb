@@ -31,6 +31,8 @@ Partial Public Class IXREMEXView
 
     Friend WithEvents menuCompressMarkerTable As MenuItem
 
+    Friend WithEvents TraceToolBar As System.Windows.Forms.ToolBar
+
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
         Me.PopupGraphMenu = New System.Windows.Forms.ContextMenu()
@@ -124,13 +126,16 @@ Partial Public Class IXREMEXView
         Me.DeltaToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.FixedToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.OFFToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.TraceToolBar = New System.Windows.Forms.ToolBar()
+        Me.refButton = New System.Windows.Forms.ToolBarButton()
+        Me.lastButton = New System.Windows.Forms.ToolBarButton()
         Me.PanelEntry.SuspendLayout()
         Me.markerModeMenu.SuspendLayout()
         Me.SuspendLayout()
         '
         'PopupGraphMenu
         '
-        Me.PopupGraphMenu.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.menuDisplayOptions, Me.MenuItem4, Me.MenuMarkersHead, Me.MenuItem7, Me.menuViewLimitLines, Me.MenuItem2, Me.MenuAnnotations, Me.MenuItem17, Me.MenuMouseFunctions, Me.MenuItem3, Me.menuTextSize, Me.MenuItem8, Me.MenuItem6, Me.MenuItem11, Me.MenuItem14, Me.MenuItem5, Me.menuUndoZoom, Me.MenuItem21, Me.menuMarkerPreset, Me.MenuItem23, Me.menuLimitLinePreset})
+        Me.PopupGraphMenu.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.menuDisplayOptions, Me.MenuItem4, Me.MenuMarkersHead, Me.MenuItem7, Me.menuViewLimitLines, Me.MenuItem2, Me.MenuAnnotations, Me.MenuItem17, Me.MenuMouseFunctions, Me.MenuItem3, Me.menuTextSize, Me.MenuItem8, Me.MenuItem6, Me.MenuItem11, Me.MenuItem14, Me.MenuItem5, Me.menuUndoZoom, Me.MenuItem21, Me.menuMarkerPreset, Me.MenuItem23, Me.menuLimitLinePreset, Me.MenuItem13, Me.menuTraceEditor})
         '
         'menuDisplayOptions
         '
@@ -483,12 +488,12 @@ Partial Public Class IXREMEXView
         '
         'MenuItem13
         '
-        Me.MenuItem13.Index = -1
+        Me.MenuItem13.Index = 21
         Me.MenuItem13.Text = "-"
         '
         'menuTraceEditor
         '
-        Me.menuTraceEditor.Index = -1
+        Me.menuTraceEditor.Index = 22
         Me.menuTraceEditor.Text = "Trace Editor"
         '
         'PopupLineMenu
@@ -630,12 +635,42 @@ Partial Public Class IXREMEXView
         Me.OFFToolStripMenuItem.Size = New System.Drawing.Size(240, 32)
         Me.OFFToolStripMenuItem.Text = "Off"
         '
+        'TraceMenu
+        '
+        Me.TraceMenu.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.TraceItem1, Me.TraceItem2, Me.TraceItem3, Me.TraceItem4, Me.TraceItem5, Me.TraceItem6})
+        '
+        'MkrTraceMenu
+        '
+        Me.MkrTraceMenu.MenuItems.Add(New System.Windows.Forms.MenuItem("Active Marker Trace", New System.Windows.Forms.MenuItem() {Me.MkrItem1, Me.MkrItem2, Me.MkrItem3, Me.MkrItem4, Me.MkrItem5, Me.MkrItem6}))
+        '
+        'TraceToolBar
+        '
+        Me.TraceToolBar.Buttons.AddRange(New System.Windows.Forms.ToolBarButton() {Me.refButton, Me.lastButton})
+        Me.TraceToolBar.Dock = System.Windows.Forms.DockStyle.None
+        Me.TraceToolBar.Location = New System.Drawing.Point(0, 0)
+        Me.TraceToolBar.Name = "TraceToolBar"
+        Me.TraceToolBar.Size = New System.Drawing.Size(170, 28)
+        Me.TraceToolBar.TextAlign = System.Windows.Forms.ToolBarTextAlign.Right
+        '
+        'refButton
+        '
+        Me.refButton.DropDownMenu = Me.TraceMenu
+        Me.refButton.Style = System.Windows.Forms.ToolBarButtonStyle.DropDownButton
+        Me.refButton.Text = "Trace 1"
+        '
+        'lastButton
+        '
+        Me.lastButton.DropDownMenu = Me.MkrTraceMenu
+        Me.lastButton.Style = System.Windows.Forms.ToolBarButtonStyle.DropDownButton
+        Me.lastButton.Text = "Marker"
+        '
         'IXREMEXView
         '
         Me.AllowDrop = True
         Me.Controls.Add(Me.lblSmoothing)
         Me.Controls.Add(Me.PanelEntry)
         Me.Controls.Add(Me.txtFocusShift)
+        Me.Controls.Add(Me.TraceToolBar)
         Me.Name = "IXREMEXView"
         Me.Size = New System.Drawing.Size(472, 384)
         Me.NodeTip.SetToolTip(Me, "Drag to move or Right-click to edit")

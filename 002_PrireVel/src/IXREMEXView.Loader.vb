@@ -28,7 +28,7 @@ Partial Public Class IXREMEXView
 
     ''' <summary>
     ''' Loads the measurement file: the data model, its traces (Trace1 to Trace6), markers, limit
-    ''' lines, overlays, notes and titles. TraceData already holds the file's text. Key=value text
+    ''' lines, measurement window, overlays, notes and titles. TraceData already holds the file's text. Key=value text
     ''' is read as a limit file is, over the spectrum already loaded.
     ''' </summary>
     Private Sub OpenIXREMEX(ByVal Filename As String)
@@ -110,6 +110,7 @@ Partial Public Class IXREMEXView
         Next
         markerTable.DataSource = markerTableModel
         ReadLimitValuesTrace2()
+        ReadMeasurementWindow()
 
         ' Titles, operator, tower, overlays and notes come back from the appendix SaveFile writes.
         sTitle = "Spectrum Analyzer Data"
@@ -152,6 +153,135 @@ Partial Public Class IXREMEXView
         sViewMode = "Spectrum Analyzer"
         bShowMarkerTable = True
         AutoRedraw = True
+    End Sub
+
+    ''' <summary>
+    ''' The measurement window of the file's active measurement: the banner and rows
+    ''' DrawMeasurementWindow shows, the channel lines the grid draws and the SEM mask. The results
+    ''' come from the mode's MeasurementData; the widths from its settings (Hz): ChannelPower
+    ''' ChannelPowerBandwidth; OBW OccupiedBandwidthMethod ("PERC" or x dB); ACPR
+    ''' MainChannelBandwidth, AdjacentChannelBandwidth, AlternateChannelBandwidth, ChannelSpacing;
+    ''' SEM SemMaskType (a SemMask name), SemChannelBandwidth, SemOffsetType, SemCustomMask.
+    ''' </summary>
+    Private Sub ReadMeasurementWindow()
+        Dim Mode As MeasurementMode = ActiveMeasurement
+        MeasurementHeight = 0
+        MeasurementWidth = 0
+        Array.Clear(MeasurementText, 0, MeasurementText.Length)
+        ChannelPowerWidth = 0 : AdjChannelPowerWidth = 0 : AltChannelPowerWidth = 0 : ChannelSpacing = 0
+        ObwXdbStartFreq = 0 : ObwXdbStopFreq = 0
+        semMask = Nothing
+
+        Select Case Mode
+            Case MeasurementMode.ChannelPower
+                sMeasurementMode = "Channel Power"
+                ChannelPowerWidth = rVal(ModeValue(Mode, "ChannelPowerBandwidth")) / 1000000
+                AddMeasurementRow("Channel Power", MeasurementValue(Mode, "power", "dBm"))
+                AddMeasurementRow("Power Density", MeasurementValue(Mode, "density", "dBm/Hz"))
+            Case MeasurementMode.OBW
+                sMeasurementMode = "Occupied Bandwidth"
+                Dim Method As String = ModeValue(Mode, "OccupiedBandwidthMethod")
+                Dim Bandwidth As Double
+                If Method = "PERC" Then
+                    Bandwidth = rVal(ixremexModel.GetMeasurementData(Mode, "percentBandwidth") & "") / 1000000
+                Else
+                    Bandwidth = rVal(ixremexModel.GetMeasurementData(Mode, "xdbBandwidth") & "") / 1000000
+                    ObwXdbStartFreq = rVal(ixremexModel.GetMeasurementData(Mode, "xdbStartFrequency") & "") / 1000000
+                    ObwXdbStopFreq = rVal(ixremexModel.GetMeasurementData(Mode, "xdbEndFrequency") & "") / 1000000
+                End If
+                ' The grid reads the method again to place the lines, so they need it in the file.
+                If Method > "" Then ChannelPowerWidth = Bandwidth
+                AddMeasurementRow("Occupied Bandwidth", If(Bandwidth > 0, ScaleFreq(Bandwidth), "- -"))
+                AddMeasurementRow("Channel Power", MeasurementValue(Mode, "channelPower", "dBm"))
+            Case MeasurementMode.ACPR
+                sMeasurementMode = "Adjacent Channel Power"
+                ChannelPowerWidth = rVal(ModeValue(Mode, "MainChannelBandwidth")) / 1000000
+                AdjChannelPowerWidth = rVal(ModeValue(Mode, "AdjacentChannelBandwidth")) / 1000000
+                AltChannelPowerWidth = rVal(ModeValue(Mode, "AlternateChannelBandwidth")) / 1000000
+                ChannelSpacing = rVal(ModeValue(Mode, "ChannelSpacing")) / 1000000
+                ' Three rows take the column layout: the label, then the lower and upper channel.
+                AddMeasurementRow("Main Channel", "", MeasurementValue(Mode, "main", "dBm"))
+                AddMeasurementRow("Adjacent (Lower / Upper)", MeasurementValue(Mode, "lowerAdjacentRel", "dBc"), MeasurementValue(Mode, "upperAdjacentRel", "dBc"))
+                AddMeasurementRow("Alternate (Lower / Upper)", MeasurementValue(Mode, "lowerAlternateRel", "dBc"), MeasurementValue(Mode, "upperAlternateRel", "dBc"))
+            Case MeasurementMode.SEM
+                Dim RefPower As Double = rVal(ixremexModel.GetMeasurementData(Mode, "referenceChannelPwr") & "")
+                semMask = New SemMask(ModeValue(Mode, "SemMaskType"), FreqCenter * 1000000, rVal(ModeValue(Mode, "SemChannelBandwidth")),
+                                      RefPower, ModeValue(Mode, "SemOffsetType"), ModeValue(Mode, "SemCustomMask"))
+                sMeasurementMode = "Spectral Emission Mask " & semMask.GetDisplayName()
+                AddMeasurementRow("Reference Channel Power", MeasurementValue(Mode, "referenceChannelPwr", "dBm"))
+                ' Every segment's results must pass the mask for the measurement to pass.
+                Dim Segments As Object = ixremexModel.GetMeasurementData(Mode, "SemSegments")
+                Dim Verdict As String = "- -"
+                If Segments IsNot Nothing Then
+                    Verdict = "PASS"
+                    For Each Segment As Object In Segments
+                        If Segment.Result IsNot Nothing Then
+                            For Each Result As Object In Segment.Result
+                                If Result.limitPass = 0 Then Verdict = "FAIL"
+                            Next
+                        End If
+                    Next
+                End If
+                AddMeasurementRow("Mask Test", Verdict)
+            Case MeasurementMode.THD
+                sMeasurementMode = "Total Harmonic Distortion"
+                ' The fundamental and the harmonics after it are the seven THD markers.
+                Dim Fundamental As THDMeasurement.Fundamental = ixremexModel.GetMeasurementData(Mode, "Fundamental")
+                Dim Harmonics As THDMeasurement.Harmonic() = ixremexModel.GetMeasurementData(Mode, "Harmonics")
+                Dim Results As THDMeasurement.THD() = ixremexModel.GetMeasurementData(Mode, "THD")
+                If Fundamental IsNot Nothing Then
+                    Markers_THD(0).Freq = rVal(Fundamental.Frequency) / 1000000
+                    Markers_THD(0).Power = rVal(Fundamental.Level)
+                    AddMeasurementRow("Fundamental " & ScaleFreq(Markers_THD(0).Freq), Format(Markers_THD(0).Power, "0.00") & " dBm")
+                End If
+                For I As Integer = 0 To Math.Min(If(Harmonics?.Length, 0), 6) - 1
+                    Markers_THD(I + 1).Freq = rVal(Harmonics(I).Frequency) / 1000000
+                    Markers_THD(I + 1).Power = rVal(Harmonics(I).Level)
+                Next
+                For Each Result As THDMeasurement.THD In If(Results, New THDMeasurement.THD() {})
+                    ' A value read from XML without a type comes as its text node.
+                    Dim Value As Object = Result.Value
+                    If TypeOf Value Is Xml.XmlNode() Then Value = DirectCast(Value, Xml.XmlNode())(0).Value
+                    AddMeasurementRow(Result.Name, Value & " " & Result.Units)
+                Next
+            Case Else
+                sMeasurementMode = ""
+        End Select
+        bMeasurementWindow = MeasurementHeight > 0
+    End Sub
+
+    ''' <summary>
+    ''' The value of one of the mode's settings, or "" where the file has none.
+    ''' </summary>
+    Private Function ModeValue(ByVal Mode As MeasurementMode, ByVal SettingId As String) As String
+        Dim Setting As Object
+        Try
+            Setting = ixremexModel.GetModeSetting(Mode, SettingId)
+        Catch ex As KeyNotFoundException
+            ' MS2710xA files look their mode settings up without a fallback.
+            Return ""
+        End Try
+        If Setting Is Nothing Then Return ""
+        Return Setting.value & ""
+    End Function
+
+    ''' <summary>
+    ''' A result of the mode with two decimals and its unit, or "- -" where the file has none.
+    ''' </summary>
+    Private Function MeasurementValue(ByVal Mode As MeasurementMode, ByVal DataId As String, ByVal Units As String) As String
+        Dim Value As Object = ixremexModel.GetMeasurementData(Mode, DataId)
+        If Value Is Nothing OrElse Not IsNumeric(Value) Then Return "- -"
+        Return Format(rVal(Value & ""), "0.00") & " " & Units
+    End Function
+
+    ''' <summary>
+    ''' Adds a row of the measurement window: its label, then its values.
+    ''' </summary>
+    Private Sub AddMeasurementRow(ByVal ParamArray Columns() As String)
+        For C As Integer = 0 To Columns.Length - 1
+            MeasurementText(MeasurementHeight, C) = Columns(C)
+        Next
+        MeasurementHeight += 1
     End Sub
 
     ''' <summary>

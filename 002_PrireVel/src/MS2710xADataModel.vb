@@ -80,8 +80,11 @@ Partial Public Class MS2710xADataModel
                     Return Nothing
                 End If
 
+            Case MeasurementMode.ChannelPower
+                If _channelPowerMeasData.ContainsKey(measDataId) Then Return _channelPowerMeasData.Item(measDataId)
+
         End Select
-        ' Modes other than OBW and ACPR reach this line and get Nothing.
+        ' Other modes, and unknown channel power ids, reach this line and get Nothing.
         Return s
     End Function
 

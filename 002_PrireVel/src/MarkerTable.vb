@@ -579,6 +579,7 @@ Public Class MarkerTable
 
     Public Sub HandleDoubleClick(e As MouseEventArgs)
         GetSelectedRow(e)
+        RaiseEvent RowEdit(Me, New EventArgs)
     End Sub
 
     Public ReadOnly Property AvailableRefMarkers() As List(Of IXREMEX.MarkerInfo)

@@ -221,14 +221,15 @@ Public Class PlotSetup
         chkGhostTrace.Enabled = chkSmoothing.Checked
         chkWeightAverage.Enabled = chkSmoothing.Checked
     End Sub
-    Private Sub txtSmoothing_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+    Private Sub txtSmoothing_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtSmoothing.KeyPress
         TextKeyPress(e, txtSmoothing, False)
     End Sub
-    Private Sub txtSmoothing_LostFocus(sender As Object, ByVal e As System.EventArgs)
+    Private Sub txtSmoothing_LostFocus(sender As Object, ByVal e As System.EventArgs) Handles txtSmoothing.LostFocus
         Dim newval As Integer = CInt(Val(txtSmoothing.Text))
         newval = Math.Abs(newval) Mod 101
         txtSmoothing.Text = newval.ToString
-        VScrollSmoothing.Value = CInt(101 - Val(txtSmoothing.Text))
+        ' The bar is a -1 to 1 stepper (see VScrollSmoothing_Scroll), so it is re-centred.
+        VScrollSmoothing.Value = 0
     End Sub
     Private Sub bttnAddOverlay_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bttnAddOverlay.Click
         ShowFileDialog()

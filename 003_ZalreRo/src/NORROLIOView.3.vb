@@ -448,7 +448,7 @@ Partial Public Class SMCAAView
     End Sub
 
 
-    Private Sub MenuItem18_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem18_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem18.Click
         OperatorNameChange()
     End Sub
 

@@ -66,7 +66,7 @@ Public Sub LoadLimitLinePreset()
                             ' Each of the four range comparisons must hold. If any one fails, this
                             ' line is only recorded as rejected, and its flag and values are left
                             ' unchanged.
-                            If (Not (GraphBox.MinX <= MinX And GraphBox.MaxX >= MaxX And GraphBox.MinY >= MinY And GraphBox.MaxY <= MaxY)) Then
+                            If (Not (GraphBox.MinX <= MinX And GraphBox.MaxX >= MaxX And GraphBox.MinY <= MinY And GraphBox.MaxY >= MaxY)) Then
                                 LimitLineBound = True
                                 LimitLineBoundList(i) = LimitLine
                             Else
@@ -653,7 +653,7 @@ Public Sub LoadLimitLinePreset()
 
         End Sub
 
-    Private Sub MenuExports2p_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuExports2p_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuExports2p.Click
         Exports2p("")
     End Sub
 

@@ -501,6 +501,101 @@ Partial Public Class SMCAAView
     Private Sub menuDataDisplayDialog_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuDataDisplayDialog.Click
         ShowEditDialog()
     End Sub
+    Private Sub menuMousePosition_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuMousePosition.Click
+        iMouseMode = MouseModes.Position
+    End Sub
+    Private Sub menuMouseDistance_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuMouseDistance.Click
+        iMouseMode = MouseModes.Distance
+    End Sub
+    Private Sub menuMouseZoom_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuMouseZoom.Click
+        iMouseMode = MouseModes.Zoom
+    End Sub
+    Private Sub menuMouseDragOverlay_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuMouseDragOverlay.Click
+        iMouseMode = MouseModes.DragOverlay
+    End Sub
+    Private Sub menuMouseSmithCoords_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuMouseSmithCoords.Click
+        MyData.bSmithCoords = True
+    End Sub
+    Private Sub menuMouseRealImg_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuMouseRealImg.Click
+        MyData.bSmithCoords = False
+    End Sub
+    ''' <summary>
+    ''' The five text sizes are the ones the popup menu checks: 14, 10, 9, 8 and 7.
+    ''' </summary>
+    Private Sub menuText_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuTextLargest.Click, menuTextLarger.Click, menuTextMedium.Click, menuTextSmaller.Click, menuTextSmallest.Click
+        iFontSize = If(sender Is menuTextLargest, 14, If(sender Is menuTextLarger, 10, If(sender Is menuTextMedium, 9, If(sender Is menuTextSmaller, 8, 7))))
+        If bAutoRedraw Then SetUpControl()
+    End Sub
+    Private Sub menuUpperLimit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuUpperLimit.Click
+        GraphBoxes(MyData.ActiveChannel).bShowUpperLimit = Not GraphBoxes(MyData.ActiveChannel).bShowUpperLimit
+        SetUpControl()
+    End Sub
+    Private Sub menuLowerLimit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuLowerLimit.Click
+        GraphBoxes(MyData.ActiveChannel).bShowLowerLimit = Not GraphBoxes(MyData.ActiveChannel).bShowLowerLimit
+        SetUpControl()
+    End Sub
+    ''' <summary>
+    ''' A key typed while the view itself has the focus starts a typed marker position, as it
+    ''' does in txtFocusShift.
+    ''' </summary>
+    Private Sub SMCAAView_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
+        SetTextEntry(e)
+    End Sub
+    Private Sub SMCAAView_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.LostFocus
+        ' Losing focus cancels any drag started from this control.
+        dragInitiator = False
+    End Sub
+    ''' <summary>
+    ''' The bitmap is made at the control's size, so it is rebuilt at the new size and redrawn.
+    ''' Before Load there is no bitmap yet and Load makes it. The flag keeps the mouse release
+    ''' that ends a resize from zooming; MouseUp and MouseClick clear it.
+    ''' </summary>
+    Private Sub SMCAAView_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
+        If ctlBitmap Is Nothing Then Exit Sub
+        IsResizing = True
+        SetUpControl()
+        Invalidate()
+    End Sub
+    Private Sub SMCAAView_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragEnter
+        ' A drag started in this view is not dropped back on it.
+        If Not dragInitiator And (e.Data.GetDataPresent(DataFormats.Text) Or e.Data.GetDataPresent(DataFormats.FileDrop)) Then e.Effect = DragDropEffects.Copy
+    End Sub
+    ''' <summary>
+    ''' A measurement file dropped on the view, from another view in drag overlay mode or from
+    ''' the file manager, goes into the first free overlay slot when it has the same graph type
+    ''' and range as this measurement.
+    ''' </summary>
+    Private Sub SMCAAView_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
+        Dim sFile As String
+        Dim bMatch As Boolean = False
+        If e.Data.GetDataPresent(DataFormats.FileDrop) Then
+            sFile = CType(e.Data.GetData(DataFormats.FileDrop), String())(0)
+        Else
+            sFile = CStr(e.Data.GetData(DataFormats.Text))
+        End If
+        Try
+            If IsRaptor Then
+                bMatch = FileTypeMatchRaptor(raptorAdapter, sFile)
+            Else
+                bMatch = FileTypeMatch(MyData.iDrawComplexMode, TraceData, sFile)
+            End If
+        Catch ex As Exception
+
+        End Try
+        If Not bMatch Then
+            If bShowMessages Then MsgBox("Cannot overlay the selected file." & vbCrLf & "The measurement modes or measurement ranges do not match.", MsgBoxStyle.Information, "Overlay Failed")
+            Exit Sub
+        End If
+        For i As Integer = 0 To 4
+            If Not Overlays(i).Name > " " Then
+                Overlays(i).Name = sFile
+                Overlays(i).HaveData = False
+                Overlays(i).bShowOverlay = True
+                SetUpControl()
+                Exit For
+            End If
+        Next
+    End Sub
 #End Region
 
 End Class

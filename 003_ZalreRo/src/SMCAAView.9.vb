@@ -11,7 +11,8 @@ Partial Public Class SMCAAView
         Dim iVal As Integer
 
         ' AppVersion picks the stored format: below 4 is flat KEY=value text, 4 up to 5 uses "#
-        ' Upper Limit" / "# Lower Limit" sections, and 5 or above is read through raptorAdapter.
+        ' Upper Limit" / "# Lower Limit" sections, and 5 or above is read through raptorAdapter, or from
+        ' the text for a legacy VNA file.
         If AppVersion < 4 Then
             ' LIM_FREQUENCY LIM_MAGNITUDE LIM_LINESTYLR_UP LIM_LINESTYLE_LO
             iVal = Val(ExtractParameter(TraceData, "LIM_LFLAGS_UP-1", -1, 1, ""))
@@ -89,6 +90,8 @@ Partial Public Class SMCAAView
             End If
         ElseIf AppVersion < 5 Then
             ReadLimitValuesNimble()
+        ElseIf IsSPHVnaMode Then
+            ReadLimitValuesDietPepsi()
         Else
             ReadLimitValuesRaptor()
         End If

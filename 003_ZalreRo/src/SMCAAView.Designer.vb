@@ -44,8 +44,10 @@ Partial Class SMCAAView
         Me.MenuItem21 = New System.Windows.Forms.MenuItem()
         Me.menuSaveBitmap = New System.Windows.Forms.MenuItem()
         Me.menuExport = New System.Windows.Forms.MenuItem()
+        Me.MenuExports2p = New System.Windows.Forms.MenuItem()
         Me.menuPrint = New System.Windows.Forms.MenuItem()
         Me.MenuItem20 = New System.Windows.Forms.MenuItem()
+        Me.MenuItem18 = New System.Windows.Forms.MenuItem()
         Me.MenuItem22 = New System.Windows.Forms.MenuItem()
         Me.menuMarkerPreset = New System.Windows.Forms.MenuItem()
         Me.menuSavePreset = New System.Windows.Forms.MenuItem()
@@ -75,7 +77,7 @@ Partial Class SMCAAView
         '
         'PopupGraphMenu
         '
-        Me.PopupGraphMenu.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.menuDataDisplayDialog, Me.MenuItem4, Me.MenuMarkersHead, Me.menuViewLimitLines, Me.menuExpandPlot, Me.MenuMouseFunctions, Me.menuUndoZoom, Me.MenuItem3, Me.menuTextLargest, Me.menuTextLarger, Me.menuTextMedium, Me.menuTextSmaller, Me.menuTextSmallest, Me.MenuItem5, Me.menuCopyBitmap, Me.menuCopy2Clip, Me.menuSaveFile, Me.MenuItem21, Me.menuSaveBitmap, Me.menuExport, Me.menuPrint, Me.MenuItem20, Me.MenuItem22, Me.menuMarkerPreset, Me.MenuItem23, Me.menuLimitLinePreset})
+        Me.PopupGraphMenu.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.menuDataDisplayDialog, Me.MenuItem4, Me.MenuMarkersHead, Me.menuViewLimitLines, Me.menuExpandPlot, Me.MenuMouseFunctions, Me.menuUndoZoom, Me.MenuItem3, Me.menuTextLargest, Me.menuTextLarger, Me.menuTextMedium, Me.menuTextSmaller, Me.menuTextSmallest, Me.MenuItem5, Me.menuCopyBitmap, Me.menuCopy2Clip, Me.menuSaveFile, Me.MenuItem21, Me.menuSaveBitmap, Me.menuExport, Me.MenuExports2p, Me.menuPrint, Me.MenuItem20, Me.MenuItem18, Me.MenuItem22, Me.menuMarkerPreset, Me.MenuItem23, Me.menuLimitLinePreset})
         '
         'menuDataDisplayDialog
         '
@@ -258,25 +260,35 @@ Partial Class SMCAAView
         Me.menuExport.Index = 19
         Me.menuExport.Text = "Export to CSV"
         '
+        'MenuExports2p
+        '
+        Me.MenuExports2p.Index = 20
+        Me.MenuExports2p.Text = "Export to Touchstone (s2p)"
+        '
         'menuPrint
         '
-        Me.menuPrint.Index = 20
+        Me.menuPrint.Index = 21
         Me.menuPrint.Shortcut = System.Windows.Forms.Shortcut.CtrlR
         Me.menuPrint.Text = "Print"
         '
         'MenuItem20
         '
-        Me.MenuItem20.Index = 21
+        Me.MenuItem20.Index = 22
         Me.MenuItem20.Text = "Edit Tower Name"
+        '
+        'MenuItem18
+        '
+        Me.MenuItem18.Index = 23
+        Me.MenuItem18.Text = "Edit Operator Name"
         '
         'MenuItem22
         '
-        Me.MenuItem22.Index = 22
+        Me.MenuItem22.Index = 24
         Me.MenuItem22.Text = "-"
         '
         'menuMarkerPreset
         '
-        Me.menuMarkerPreset.Index = 23
+        Me.menuMarkerPreset.Index = 25
         Me.menuMarkerPreset.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.menuSavePreset, Me.menuLoadPreset})
         Me.menuMarkerPreset.Text = "Marker Preset"
         '
@@ -292,12 +304,12 @@ Partial Class SMCAAView
         '
         'MenuItem23
         '
-        Me.MenuItem23.Index = 24
+        Me.MenuItem23.Index = 26
         Me.MenuItem23.Text = "-"
         '
         'menuLimitLinePreset
         '
-        Me.menuLimitLinePreset.Index = 25
+        Me.menuLimitLinePreset.Index = 27
         Me.menuLimitLinePreset.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.menuSaveLimitLinePreset, Me.menuLoadLimitLinePreset})
         Me.menuLimitLinePreset.Text = "Limit Line Preset"
         '
@@ -436,5 +448,7 @@ Partial Class SMCAAView
         Me.PerformLayout()
 
     End Sub
+    Friend WithEvents MenuItem18 As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuExports2p As System.Windows.Forms.MenuItem
 
 End Class

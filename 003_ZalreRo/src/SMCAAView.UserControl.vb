@@ -199,6 +199,13 @@ Partial Public Class SMCAAView
             ' The point count is clamped to between -1 and the file length before the arrays are
             ' sized.
             DataPoints = CInt(Math.Max(-1, Math.Min(Val(ExtractParameter(CalData, "UI_DATA_POINTS", -1, 1, "")) - 1, CalData.Length)))
+            ' A Raptor measurement file holds its points as real/imaginary pairs, read as OpenRaptorMeas
+            ' reads them, on the overlay's own frequencies (MHz).
+            Dim overlayAdapter As Raptor.RaptorDataAdapter = Nothing
+            If IsXmlFormat(Overlay.Name) Then
+                overlayAdapter = Raptor.RaptorDataAdapter.CreateFromFile(Overlay.Name)
+                DataPoints = overlayAdapter.TraceDisplayPointCount - 1
+            End If
             ReDim Overlay.S11Real(DataPoints)
             ReDim Overlay.S11Img(DataPoints)
             ReDim Overlay.S21Real(DataPoints)
@@ -219,9 +226,17 @@ Partial Public Class SMCAAView
             ' exception.
             FreqIncrement = (StopFreq - StartFreq) / DataPoints
             FreqCounter = 0
+            If overlayAdapter IsNot Nothing Then
+                Dim iq As Single() = overlayAdapter.GetTracePoints(0)
+                For FreqCounter = 0 To DataPoints
+                    Overlay.S11Real(FreqCounter) = iq(2 * FreqCounter)
+                    Overlay.S11Img(FreqCounter) = iq(2 * FreqCounter + 1)
+                    Overlay.Freq(FreqCounter) = CSng(overlayAdapter.FrequencyPoints(FreqCounter) / 1000000)
+                Next
+            End If
 
             FileOpen(1, Overlay.Name, OpenMode.Input)
-            While Not EOF(1)
+            While Not EOF(1) And overlayAdapter Is Nothing
                 record = LineInput(1)
                 If UseApp Then
                     If Mid(record, 1, 1) = "<" Then Exit While

@@ -1,5 +1,6 @@
 Imports System.Text
 Imports System.Text.RegularExpressions
+Imports System.Reflection
 Imports ZalreRo
 
 Public Class SMCAAViewTests
@@ -13,6 +14,8 @@ Public Class SMCAAViewTests
         Directory.CreateDirectory(dir)
         frm.Controls.Add(view)
         frm.Show()
+        ' bShowMessages is private and has no public setter; off, the load and drop errors show no message box.
+        GetType(SMCAAView).GetField("bShowMessages", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(view, False)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -71,6 +74,42 @@ Public Class SMCAAViewTests
         Return file
     End Function
 
+    ''' <summary>Writes a version 5 legacy key=value file: return loss from 1 to 3 GHz, S11 rows in millionths.</summary>
+    Private Function WriteVna() As String
+        Dim sb As New StringBuilder("APP_VER=V5.20" & vbCrLf & "ACTIVE_MEASUREMENT=4" & vbCrLf & "UI_DATA_POINTS=11" & vbCrLf & "FREQ_START=1000" & vbCrLf &
+            "FREQ_STOP=3000" & vbCrLf & "RL_MAG_TOP=30" & vbCrLf & "RL_MAG_BOTTOM=0" & vbCrLf & "<RENDALOR>" & vbCrLf & "<APP_DATA>" & vbCrLf)
+        For i As Integer = 0 To 10
+            sb.Append(500000 - 45000 * i & ",0,0,0" & vbCrLf)
+        Next
+        Dim file As String = IO.Path.Combine(dir, "feeder.vna")
+        IO.File.WriteAllText(file, sb.Append("</APP_DATA>" & vbCrLf).ToString())
+        modPlots.SetCheckSum(file)
+        Return file
+    End Function
+
+    ''' <summary>Clicks one of the view's (Friend) popup menu items.</summary>
+    Private Sub ClickMenu(name As String)
+        CType(GetType(SMCAAView).GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(view), MenuItem).PerformClick()
+    End Sub
+
+    ''' <summary>Raises one of the view's Control events through its protected On... method.</summary>
+    Private Sub Raise(name As String, e As EventArgs)
+        GetType(Control).GetMethod("On" & name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(view, {e})
+    End Sub
+
+    ''' <summary>Answers the next file dialog as a user would: types the path and presses its OK button.</summary>
+    Private Sub AnswerFileDialog(path As String)
+        Dim t As New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               Dim dlg As Form = Application.OpenForms.OfType(Of Form)().LastOrDefault(Function(f) f.AcceptButton IsNot Nothing)
+                               If dlg Is Nothing Then Return
+                               t.Dispose()
+                               dlg.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = path
+                               dlg.AcceptButton.PerformClick()
+                           End Sub
+        t.Start()
+    End Sub
+
     <Fact>
     Public Sub LoadsChecksummedFileAndDrawsItsGraph()
         Assert.True(view.LoadFromFile(WriteSmcaa()))
@@ -108,5 +147,118 @@ Public Class SMCAAViewTests
 
         Assert.True(view.CheckSumFailed)
         Assert.False(view.HaveData)
+    End Sub
+
+    <Fact>
+    Public Sub LoadsLegacyVnaFile()
+        Assert.True(view.LoadFromFile(WriteVna()))
+
+        Assert.True(view.HaveData)
+        Dim box As SMCAAView.GraphBox = view.GraphBoxes(0)
+        Assert.Equal(modPlots.DrawModes.ReturnLoss, box.GraphType)
+        Assert.Equal(1000.0F, box.MinX)
+        Assert.Equal(3000.0F, box.MaxX)
+        Assert.Equal(6.02, box.YData(0), 2)
+    End Sub
+
+    ''' <summary>SavePreset and LoadPreset, the members the marker preset menus call, through their file dialogs.</summary>
+    <Fact>
+    Public Sub MarkerPresetRoundTrips()
+        view.LoadFromFile(WriteSmcaa())
+        Dim preset As String = IO.Path.Combine(dir, "markers.xml")
+        AnswerFileDialog(preset)
+        view.SavePreset()
+        Assert.True(IO.File.Exists(preset))
+
+        view.SetMarker(1) = 1500
+        AnswerFileDialog(preset)
+        view.LoadPreset()
+
+        Assert.Equal(2000.0, view.SetMarker(1), 2)
+    End Sub
+
+    <Fact>
+    Public Sub MouseMenusSetTheMouseMode()
+        view.LoadFromFile(WriteSmcaa())
+
+        ClickMenu("menuMouseDistance")
+        Assert.Equal(SMCAAView.MouseModes.Distance, view.MouseMode)
+        ClickMenu("menuMouseDragOverlay")
+        Assert.Equal(SMCAAView.MouseModes.DragOverlay, view.MouseMode)
+        ClickMenu("menuMouseRealImg")
+        Assert.False(view.SmithCoords)
+    End Sub
+
+    <Fact>
+    Public Sub DroppedMeasurementBecomesOverlay()
+        view.LoadFromFile(WriteSmcaa())
+        Dim other As String = IO.Path.Combine(dir, "other.smcaa")
+        IO.File.Copy(view.CurrentFileName, other)
+
+        Raise("DragDrop", New DragEventArgs(New DataObject(DataFormats.FileDrop, {WriteVna()}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
+        Raise("DragDrop", New DragEventArgs(New DataObject(DataFormats.FileDrop, {other}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
+
+        ' The legacy file is another kind of measurement and is refused; the copy takes the first slot.
+        Assert.Equal(other, view.Overlays(0).Name)
+        Assert.True(view.Overlays(0).bShowOverlay)
+        Assert.True(String.IsNullOrEmpty(view.Overlays(1).Name))
+        ' The overlay's own points are read for drawing.
+        Assert.True(view.Overlays(0).HaveData)
+        Assert.True(view.Overlays(0).YData.Length > 1 AndAlso view.Overlays(0).YData(0) > 0)
+    End Sub
+
+    <Fact>
+    Public Sub LimitLinePresetMenusWriteAndReadBack()
+        view.LoadFromFile(WriteSmcaa())
+        Dim lim As String = IO.Path.Combine(dir, "limits.lim")
+        AnswerFileDialog(lim)
+        ClickMenu("menuSaveLimitLinePreset")
+        Assert.True(IO.File.Exists(lim))
+
+        ClickMenu("menuUpperLimit")
+        view.LimitNodeY(0, 0) = 20
+        Assert.False(view.GraphBoxes(0).bShowUpperLimit)
+        AnswerFileDialog(lim)
+        ClickMenu("menuLoadLimitLinePreset")
+
+        Assert.True(view.GraphBoxes(0).bShowUpperLimit)
+        Assert.Equal(15.0F, view.LimitNodeY(0, 0))
+    End Sub
+
+    <Fact>
+    Public Sub ResizeRebuildsTheBitmap()
+        view.LoadFromFile(WriteSmcaa())
+
+        frm.Size = New Size(640, 480)
+
+        Assert.Equal(view.Size, view.GetPicture().Size)
+        Assert.True(view.IsResizing)
+    End Sub
+
+    <Fact>
+    Public Sub TypedDigitStartsMarkerEntry()
+        view.LoadFromFile(WriteSmcaa())
+        view.ShowMarkerTable = True
+        ' A click on the marker table's first row makes marker 1 the active marker.
+        Raise("MouseDown", New MouseEventArgs(MouseButtons.Left, 1, view.MFreqLeft + 2, view.MFreqTop + 2, 0))
+
+        Raise("KeyPress", New KeyPressEventArgs("2"c))
+
+        Dim entry As Control = view.Controls("txtMarkerEntry")
+        Assert.True(entry.Visible)
+        Assert.Equal("2", entry.Text)
+    End Sub
+
+    <Fact>
+    Public Sub SaveDataFileMenuRewritesTheFile()
+        view.LoadFromFile(WriteSmcaa())
+        view.Title = "Feeder B"
+
+        ClickMenu("MenuItem21")
+
+        Dim again As New SMCAAView
+        again.GetPreview(view.CurrentFileName)
+        Assert.False(again.CheckSumFailed)
+        Assert.Equal("Feeder B", again.sTitle)
     End Sub
 End Class

@@ -152,12 +152,12 @@ Namespace FMSpa
     End Class
 
     ''' <summary>
-    ''' Results of this measurement are kept as the file gives them, so they are written back unchanged.
+    ''' THD results: the Fundamental, Harmonics (Harmonic elements) and THD values (THD elements),
+    ''' as THDMeasurement.THDData holds them.
     ''' </summary>
     <Serializable(), System.ComponentModel.DesignerCategory("code"), XmlType(AnonymousType:=True)>
     Public Class RendalorApplicationModesModeTHDMeasurementData
-        <XmlAnyAttribute()> Public Property Attributes As Global.System.Xml.XmlAttribute()
-        <XmlAnyElement()> Public Property Elements As Global.System.Xml.XmlElement()
+        Inherits THDMeasurement.THDData
     End Class
 
     ''' <summary>
