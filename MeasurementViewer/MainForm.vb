@@ -20,7 +20,18 @@ Public Class MainForm
     Public Sub New()
         Text = "Measurement Viewer"
         ClientSize = New Drawing.Size(900, 650)
-        Menu = New MainMenu(New MenuItem() {New MenuItem("&File", New MenuItem() {menuOpen})})
+        Dim menuMarker As New MenuItem("&Marker")
+        ' The views' marker searches take the clicked item, whose Tag names the marker or the
+        ' two markers ("A;B") and whose Name the view's method.
+        For Each search As String In {"Peak", "Valley"}
+            Dim menuTo As New MenuItem("Marker to " & search)
+            For i = 1 To 6
+                menuTo.MenuItems.Add(New MenuItem("Marker " & i, AddressOf MarkerSearch_Click) With {.Tag = i, .Name = "MarkerTo" & search})
+            Next
+            menuMarker.MenuItems.Add(menuTo)
+            menuMarker.MenuItems.Add(New MenuItem(search & " Between Markers 1 and 2", AddressOf MarkerSearch_Click) With {.Tag = "1;2", .Name = search & "BetweenMarkerAMarkerB"})
+        Next
+        Menu = New MainMenu(New MenuItem() {New MenuItem("&File", New MenuItem() {menuOpen}), menuMarker})
         openDialog.Filter = "Measurement files|*.smcaa;*.fmcaausb;*.vna;*.txt;*.ixremex;*.fmspa;*.lim|All files|*.*"
     End Sub
 
@@ -61,6 +72,10 @@ Public Class MainForm
 
     Private Sub menuOpen_Click(ByVal sender As Object, ByVal e As EventArgs) Handles menuOpen.Click
         If openDialog.ShowDialog(Me) = DialogResult.OK Then OpenFile(openDialog.FileName)
+    End Sub
+
+    Private Sub MarkerSearch_Click(ByVal sender As Object, ByVal e As EventArgs)
+        If CurrentView IsNot Nothing Then CallByName(CurrentView, sender.Name, CallType.Method, sender)
     End Sub
 
     Private Sub View_GetOptions(ByVal sender As Object, ByVal e As EventArgs) Handles cableView.GetOptions, spectrumView.GetOptions

@@ -17,4 +17,22 @@ Public Class MainFormTests
         End Using
     End Sub
 
+    ' The Marker menu runs the shown view's peak and valley searches on marker 1.
+    <Theory>
+    <InlineData("cable.smcaa")>
+    <InlineData("spectrum.fmspa")>
+    Public Sub MarkerMenuMovesMarkerToPeakAndValley(file As String)
+        Using form As New MainForm()
+            form.Show()
+            form.OpenFile(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "samples", file))
+            Dim view As Object = form.CurrentView
+            Dim marker As Windows.Forms.MenuItem = form.Menu.MenuItems(1)
+            marker.MenuItems(0).MenuItems(0).PerformClick()
+            Dim peak As Single = view.SetMarker(1)
+            marker.MenuItems(2).MenuItems(0).PerformClick()
+            Dim valley As Single = view.SetMarker(1)
+            Assert.NotEqual(peak, valley)
+        End Using
+    End Sub
+
 End Class
