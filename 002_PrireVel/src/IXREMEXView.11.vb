@@ -18,6 +18,8 @@ Partial Public Class IXREMEXView
         Dim FreqStr As String = "POS"
         Dim num As Integer = 0
         Dim ampUnits As String
+        ' A limit file opened on its own has no spectrum, so no markers.
+        If ixremexModel Is Nothing Then Exit Sub
         ixremexModel.GetMarkers()
 
         bMarker1asReference = False

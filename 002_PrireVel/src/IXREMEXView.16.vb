@@ -490,6 +490,8 @@ Partial Public Class IXREMEXView
         Else
             ReadLimitValuesTrace2()
         End If
+        ' The edited points are read back from the saved file.
+        ReloadFromTrace()
         ResetMarkerAmpl()
         SetUpControl()
     End Sub

@@ -842,6 +842,8 @@ Partial Public Class IXREMEXView
 
     Public Function GetTraceDisplayStatus() As Integer
 
+        ' No trace is shown for a limit file opened on its own.
+        If ixremexModel Is Nothing Then Return 0
         Return ixremexModel.GetTraceDisplayStatus()
     End Function
 

@@ -337,7 +337,7 @@ Partial Public Class IXREMEXView
         ' First, create the graphic
         RaiseEvent GetOptions(Me, New System.EventArgs)
         ' The image is written next to the data file under the same base name.
-        JPEGName = modPlots.Path(CurrentFile) & "\" & BaseFilename(CurrentFile) & ".jpg"
+        JPEGName = IO.Path.Combine(IO.Path.GetDirectoryName(CurrentFile), BaseFilename(CurrentFile) & ".jpg")
         SavePicture(JPEGName, False, False, bInvertJPEG, iJPEGQuality, True)
 
         Report = "<center>"

@@ -29,13 +29,14 @@ Partial Public Class IXREMEXView
     ''' <summary>
     ''' Loads the measurement file: the data model, its traces (Trace1 to Trace6), markers, limit
     ''' lines, measurement window, overlays, notes and titles. TraceData already holds the file's text. Key=value text
-    ''' is read as a limit file is, over the spectrum already loaded.
+    ''' is read as a limit file is: its limit lines over a hidden placeholder trace.
     ''' </summary>
     Private Sub OpenIXREMEX(ByVal Filename As String)
         Dim I As Integer
         Dim hldr() As String
 
         If Not TraceData.TrimStart().StartsWith("<") Then
+            limitextension = True
             Version = rVal(ExtractParameter("Version", -1, 1, ""))
             OpenIXREMEXLimit(Filename)
             ReadLimitValues()
@@ -82,7 +83,7 @@ Partial Public Class IXREMEXView
                     y(I) = rVal(Points(I).value)
                 Next
                 Select Case n
-                    Case 1 : SetData(x, y)
+                    Case 1 : MydBm = y.Clone() : SetData(x, y)
                     Case 2 : SetDataTrace1(x, y) : FreqCenter2 = FreqCenter : FreqSpan2 = FreqSpan
                     Case 3 : SetDataTrace2(x, y) : FreqCenter3 = FreqCenter : FreqSpan3 = FreqSpan
                     Case 4 : SetDataTrace3(x, y) : FreqCenter4 = FreqCenter : FreqSpan4 = FreqSpan

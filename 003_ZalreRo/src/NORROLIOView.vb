@@ -646,7 +646,7 @@ Partial Public Class SMCAAView
 
     If MyData.iDrawComplexMode = DrawModes.DistRL Or MyData.iDrawComplexMode = DrawModes.DistSWR Then factor = 1000000      'Change factor to millionth
 
-    bShowMarkerTable = Val(ExtractParameter(TraceData, "MARKER_TABLE", -1, 1, "")) = 1
+    bShowMarkerTable = If(IsRaptor, raptorAdapter.ShowMarkerTable, Val(ExtractParameter(TraceData, "MARKER_TABLE", -1, 1, "")) = 1)
 
     ' Older files hold six fixed marker pairs whose keys end in 0 to 5.
     If AppVersion < MarkerAppVersionCutoff Then    ' For if the marker version is from before 2.0 When the ulong next member was added.

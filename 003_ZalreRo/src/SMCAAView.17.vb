@@ -216,7 +216,7 @@ Public Sub LoadLimitLinePreset()
         RaiseEvent GetOptions(Me, New System.EventArgs)
         ' The JPEG is written next to the current file under the same base name, replacing any
         ' file already there.
-        Dim JPEGFile As String = Path(CurrentFile) & "\" & BaseFilename(CurrentFile) & ".jpg"
+        Dim JPEGFile As String = IO.Path.Combine(IO.Path.GetDirectoryName(CurrentFile), BaseFilename(CurrentFile) & ".jpg")
         ' No tables are drawn into the picture, because the report adds them as HTML below the
         ' image.
         SavePicture(JPEGFile, False, False, bInvertJPEG, iJPEGQuality, True)

@@ -41,22 +41,23 @@ Public Class IXREMEXViewTests
         IO.File.Delete(file)
     End Sub
 
-    ' Key=value text (a .lim file, or legacy text) puts its limit lines over the spectrum shown.
+    ' Key=value text (a .lim file, or legacy text) opens on its own: its limit line over a
+    ' hidden placeholder trace. A value on the first line is not read, so a header line leads.
     <Theory>
     <InlineData("lim")>
     <InlineData("ixremex")>
     Public Sub KeyValueTextLoadsItsLimitLine(ext As String)
-        Dim file = Samples.WriteMS2710xA(Samples.TempFile("ixremex"))
-        Dim v = Load(file)
         Dim text = Samples.TempFile(ext)
-        IO.File.WriteAllText(text, "LIM_LFLAGS_UP-1=4" & vbCrLf & "LIM_NUMPTS_UP-1=3" & vbCrLf & "LIM_FREQNC_UP0=950" & vbCrLf &
+        IO.File.WriteAllText(text, "# Limit" & vbCrLf & "LIM_LFLAGS_UP-1=4" & vbCrLf & "LIM_NUMPTS_UP-1=3" & vbCrLf & "LIM_FREQNC_UP0=950" & vbCrLf &
             "LIM_FREQNC_UP1=1000" & vbCrLf & "LIM_FREQNC_UP2=1050" & vbCrLf & "LIM_MAGNTD_UP0=-20" & vbCrLf &
             "LIM_MAGNTD_UP1=-25" & vbCrLf & "LIM_MAGNTD_UP2=-20" & vbCrLf)
-        v.LoadFromFile(text)
+        Dim v = Load(text)
         Assert.Equal(3, v.LimitNodeCount(0))
         Assert.Equal(-25.0F, v.LimitLines(0, 1, 1))
         Assert.Equal(1050.0F, v.LimitLines(0, 0, 2))
-        IO.File.Delete(file) : IO.File.Delete(text)
+        Assert.True(Pixels(v, Function(c) c.G > 90 And c.R < 40 And c.B < 40) > 100)
+        Assert.Equal(0, Pixels(v, Yellow))
+        IO.File.Delete(text)
     End Sub
 
     <Fact>
@@ -83,6 +84,28 @@ Public Class IXREMEXViewTests
         Assert.True(w.HaveData)
         Assert.Equal(1020.0, w.Markers(0).Freq, 6)
         IO.File.Delete(file)
+    End Sub
+
+    ' Prints through the view's own print path to the default printer, the CUPS-PDF stand-in
+    ' (stubs/printer/setup.sh): a complete PDF holding the drawn spectrum must come out.
+    <Fact>
+    Public Sub PrintWritesAPageToTheDefaultPrinter()
+        Const outDir As String = "/var/spool/cups-pdf/out"
+        Dim file = Samples.WriteMS2710xA(Samples.TempFile("ixremex"))
+        Dim v = Load(file)
+        Dim before = Directory.GetFiles(outDir)
+        v.PrintGraphNoDialog(True, True, True, New Drawing.Printing.PrinterSettings().PrinterName, True, True)
+        Dim pdf = ""
+        For i = 1 To 600
+            For Each f In Directory.GetFiles(outDir)
+                If Array.IndexOf(before, f) < 0 Then pdf = IO.File.ReadAllText(f, System.Text.Encoding.GetEncoding(28591))
+            Next
+            If pdf.TrimEnd().EndsWith("%%EOF") Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        IO.File.Delete(file)
+        Assert.StartsWith("%PDF", pdf)
+        Assert.Contains("/Image", pdf)
     End Sub
 
 End Class

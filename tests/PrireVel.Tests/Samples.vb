@@ -34,6 +34,7 @@ Public Module Samples
             Setting("DisplayPointCount", "11") & Setting("DisplayReferenceLevel", "0") &
             Setting("DisplayReferenceLevelOffset", "0") & Setting("ScalePerDivision", "10") &
             Setting("MeasurementUnits", "DBM") & Setting("SweepTime", "1000") & Setting("DisplayMeasurement", "CHP") &
+            "<Setting id=""ResolutionBandwidth"" value=""30000"" unit=""Hz""/><Setting id=""VideoBandwidth"" value=""10000"" unit=""Hz""/>" &
             Setting("ChannelPowerState", "1") & Setting("OccupiedBandwidthState", "0") &
             Setting("AdjacentChannelPowerState", "0") & extraSettings & "</Settings>" &
             "<Traces><Trace name=""Trace1""><Settings>" & Setting("TraceDisplayState", "1") & "</Settings><TraceData>"

@@ -45,20 +45,22 @@ Public Class SMCAAViewTests
     End Function
 
     ''' <summary>Writes a cable/antenna file with its checksum from Raptor's ChecksumProvider.</summary>
-    Private Function WriteSmcaa() As String
+    Private Function WriteSmcaa(Optional edit As Func(Of String, String) = Nothing) As String
         Dim xml As String = "<?xml version=""1.0"" encoding=""utf-8""?>" & vbLf &
 "<Rendalor>" & vbLf &
-"  <Header><Model value=""S331L"" /><OptionsInstalled value=""2/10"" /><ExternalSerialNumber value=""123456"" /><PackageInfo value=""V1.0"" /><TimeStamp day=""5"" month=""3"" year=""2021"" hour=""14"" minute=""7"" second=""9"" /></Header>" & vbLf &
+"  <Header><Model value=""S331L"" /><OptionsInstalled value=""2/10"" /><ExternalSerialNumber value=""123456"" /><FileFormatVersion value=""1.0"" /><FileType value=""MEAS"" /><Description value="""" /><PackageInfo value=""V1.0"" /><TimeStamp day=""5"" month=""3"" year=""2021"" hour=""14"" minute=""7"" second=""9"" />" & vbLf &
+"    <GPS><GoodFix value=""0"" /><Latitude value=""0"" /><Longitude value=""0"" /><Altitude value=""0"" /><SatelliteCount value=""0"" /></GPS></Header>" & vbLf &
 "  <System><Settings><Setting id=""Language"" value=""EN"" /></Settings></System>" & vbLf &
 "  <Application id=""CAA"" name=""Cable and Antenna Analyzer""><Modes><Mode name=""CAA""><Settings>" & vbLf &
 "    <Setting id=""StartFrequency"" value=""1000000000"" /><Setting id=""StopFrequency"" value=""3000000000"" /><Setting id=""Span"" value=""2000000000"" />" & vbLf &
 "    <Setting id=""DisplayPointCount"" value=""11"" /><Setting id=""TotalTraceCount"" value=""1"" /><Setting id=""ActiveTrace"" value=""1"" />" & vbLf &
 "    <Setting id=""DistanceUnits"" value=""MET"" /><Setting id=""PropVelocity"" value=""0.8"" /><Setting id=""StartDistance"" value=""0"" /><Setting id=""StopDistance"" value=""10"" />" & vbLf &
-"    <Setting id=""CableLoss"" value=""0"" /><Setting id=""DistanceResolution"" value=""0.1"" /><Setting id=""RfImmunity"" value=""HIGH"" /><Setting id=""ActiveCalibrationType"" value=""NONE"" /><Setting id=""AveragingState"" value=""0"" /><Setting id=""AveragingFactor"" value=""1"" /><Setting id=""SweepCountForAveraging"" value=""1"" />" & vbLf &
-"  </Settings><Ports><Port name=""Port1""><Settings><Setting id=""PortSourcePowerRange"" value=""HIGH"" /></Settings></Port></Ports>" & vbLf &
+"    <Setting id=""CableLoss"" value=""0"" /><Setting id=""DistanceResolution"" value=""0.1"" /><Setting id=""RfImmunity"" value=""HIGH"" /><Setting id=""ActiveCalibrationType"" value=""NONE"" /><Setting id=""AveragingState"" value=""0"" /><Setting id=""AveragingFactor"" value=""1"" /><Setting id=""SweepCountForAveraging"" value=""1"" /><Setting id=""MarkerTableState"" value=""1"" />" & vbLf &
+"  </Settings><RFCalibration><DUTSetup port=""Port1"" calKitId=""NONE"" /></RFCalibration><Ports><Port name=""Port1""><Settings><Setting id=""PortSourcePowerRange"" value=""HIGH"" /></Settings></Port></Ports>" & vbLf &
 "  <Traces><Trace name=""Tr1"">" & vbLf &
-"    <Settings><Setting id=""GraphType"" value=""RLOS"" /><Setting id=""TraceDomain"" value=""FREQ"" /><Setting id=""GroupDelayAperature"" value=""5"" /><Setting id=""SmoothingAperature"" value=""0"" /></Settings>" & vbLf &
-"    <Scales><Scale graph=""RLOS"" Top=""30"" Bottom=""0"" SmithChartScale=""1"" /></Scales>" & vbLf &
+"    <Settings><Setting id=""GraphType"" value=""RLOS"" /><Setting id=""TraceDomain"" value=""FREQ"" /><Setting id=""GroupDelayAperature"" value=""5"" /><Setting id=""SmoothingAperature"" value=""0"" /><Setting id=""GraphTop"" value=""30"" /><Setting id=""GraphBottom"" value=""0"" /></Settings>" & vbLf &
+"    <Scales><Scale graph=""RLOS"" Top=""30"" Bottom=""0"" SmithChartScale=""1"" />" & vbLf &
+"      <Scale graph=""SWR"" Top=""2"" Bottom=""1"" /><Scale graph=""PHAS"" Top=""180"" Bottom=""-180"" /><Scale graph=""CLOS"" Top=""10"" Bottom=""0"" /><Scale graph=""DTFR"" Top=""60"" Bottom=""0"" /><Scale graph=""DTFS"" Top=""2"" Bottom=""1"" /></Scales>" & vbLf &
 "    <Markers Domain=""FREQ"">" & Markers() & "</Markers>" & vbLf &
 "    <Limits domain=""FREQ""><Limit graph=""RLOS""><LimitLineControl state=""ON"" activeLineMode=""SINGLE"" type=""UPPER""><Lines mode=""SINGLE"" count=""1""><Line id=""0"" startY=""15"" stopY=""15"" /></Lines></LimitLineControl></Limit></Limits>" & vbLf &
 "    <TraceData>" & TracePoints() & "</TraceData>" & vbLf &
@@ -66,6 +68,7 @@ Public Class SMCAAViewTests
 "  <Checksum value=""0000000000"" />" & vbLf &
 "  <Appendix><Title value=""Feeder A"" /></Appendix>" & vbLf &
 "</Rendalor>" & vbLf
+        If edit IsNot Nothing Then xml = edit(xml)
         Dim m As Match = Regex.Match(xml, "^\s*<Checksum\b[^>]*>\s*\r?\n?", RegexOptions.Multiline)
         Dim rest As String = xml.Remove(m.Index, m.Length)
         Dim sum As String = Raptor.ChecksumProvider.Instance().GetEncryptedChecksum(Encoding.UTF8.GetBytes(rest))
@@ -92,22 +95,36 @@ Public Class SMCAAViewTests
         CType(GetType(SMCAAView).GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(view), MenuItem).PerformClick()
     End Sub
 
-    ''' <summary>Raises one of the view's Control events through its protected On... method.</summary>
-    Private Sub Raise(name As String, e As EventArgs)
-        GetType(Control).GetMethod("On" & name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(view, {e})
+    ''' <summary>Raises one of the view's (or another control's) events through its protected On... method.</summary>
+    Private Sub Raise(name As String, e As EventArgs, Optional target As Control = Nothing)
+        GetType(Control).GetMethod("On" & name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(If(target, view), {e})
     End Sub
 
-    ''' <summary>Answers the next file dialog as a user would: types the path and presses its OK button.</summary>
-    Private Sub AnswerFileDialog(path As String)
+    ''' <summary>Presses and releases a mouse button on the view.</summary>
+    Private Sub Click(button As MouseButtons, x As Integer, y As Integer, Optional x2 As Integer = -1, Optional y2 As Integer = -1)
+        Raise("MouseDown", New MouseEventArgs(button, 1, x, y, 0))
+        Raise("MouseUp", New MouseEventArgs(button, 1, If(x2 < 0, x, x2), If(y2 < 0, y, y2), 0))
+    End Sub
+
+    ''' <summary>Answers the next modal dialog that isIt picks, as a user would.</summary>
+    Private Sub AnswerDialog(isIt As Func(Of Form, Boolean), answer As Action(Of Form))
         Dim t As New Timer With {.Interval = 100}
         AddHandler t.Tick, Sub()
-                               Dim dlg As Form = Application.OpenForms.OfType(Of Form)().LastOrDefault(Function(f) f.AcceptButton IsNot Nothing)
+                               Dim dlg As Form = Application.OpenForms.OfType(Of Form)().LastOrDefault(Function(f) f.Modal AndAlso isIt(f))
                                If dlg Is Nothing Then Return
                                t.Dispose()
-                               dlg.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = path
-                               dlg.AcceptButton.PerformClick()
+                               answer(dlg)
                            End Sub
         t.Start()
+    End Sub
+
+    ''' <summary>Answers the next file dialog: types the path and presses its OK button.</summary>
+    Private Sub AnswerFileDialog(path As String)
+        AnswerDialog(Function(f) f.AcceptButton IsNot Nothing,
+                     Sub(dlg)
+                         dlg.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = path
+                         dlg.AcceptButton.PerformClick()
+                     End Sub)
     End Sub
 
     <Fact>
@@ -235,18 +252,30 @@ Public Class SMCAAViewTests
         Assert.True(view.IsResizing)
     End Sub
 
+    ' Job 3: a click on the marker table's row picks marker 1; typed digits and Enter move it; a key steps it.
     <Fact>
-    Public Sub TypedDigitStartsMarkerEntry()
+    Public Sub MarkerTableTypedEntryAndKeysMoveTheMarker()
         view.LoadFromFile(WriteSmcaa())
         view.ShowMarkerTable = True
-        ' A click on the marker table's first row makes marker 1 the active marker.
         Raise("MouseDown", New MouseEventArgs(MouseButtons.Left, 1, view.MFreqLeft + 2, view.MFreqTop + 2, 0))
 
         Raise("KeyPress", New KeyPressEventArgs("2"c))
-
         Dim entry As Control = view.Controls("txtMarkerEntry")
         Assert.True(entry.Visible)
         Assert.Equal("2", entry.Text)
+        entry.Text = "2600"
+        Raise("KeyPress", New KeyPressEventArgs(ChrW(13)), entry)
+        Assert.Equal(2600.0, view.SetMarker(1), 2)
+
+        GetType(SMCAAView).GetMethod("ProcessCmdKey", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(view, {New Message(), Keys.Right})
+        Assert.True(view.SetMarker(1) > 2600)
+
+        ' In the table's delta column the typed value is an offset from the marker.
+        Raise("MouseDown", New MouseEventArgs(MouseButtons.Left, 1, view.Width * 7 \ 10, view.MFreqTop + 2, 0))
+        Raise("KeyPress", New KeyPressEventArgs("-"c))
+        entry.Text = "-400"
+        Raise("KeyPress", New KeyPressEventArgs(ChrW(13)), entry)
+        Assert.Equal(view.SetMarker(1) - 400, view.SetDeltaMarker(1), 2)
     End Sub
 
     <Fact>
@@ -261,4 +290,153 @@ Public Class SMCAAViewTests
         Assert.False(again.CheckSumFailed)
         Assert.Equal("Feeder B", again.sTitle)
     End Sub
+
+    ' Job 2: a tab-separated .txt trace (GHz, dB, degrees) is imported through LoadFromFile.
+    <Fact>
+    Public Sub ImportsTxtTrace()
+        Dim file As String = IO.Path.Combine(dir, "feeder.txt")
+        IO.File.WriteAllText(file, String.Join(vbCrLf, "Exported", "S331L", "Return Loss", "GHz" & vbTab & "dB" & vbTab & "deg",
+                                               "1" & vbTab & "6.02" & vbTab & "0", "2" & vbTab & "10" & vbTab & "90", "3" & vbTab & "20" & vbTab & "180", ""))
+
+        Assert.True(view.LoadFromFile(file))
+
+        Assert.True(view.HaveData)
+        Dim box As SMCAAView.GraphBox = view.GraphBoxes(0)
+        Assert.Equal(modPlots.DrawModes.ReturnLoss, box.GraphType)
+        Assert.Equal(1000.0F, box.MinX)
+        Assert.Equal(3000.0F, box.MaxX)
+        Assert.Equal({6.02, 10, 20}, box.YData.Take(3).Select(Function(v) Math.Round(v, 2)))
+        Assert.Equal("VNA Imported Measurement Data", view.sTitle)
+    End Sub
+
+    ' Job 4: a segmented upper line; a click picks its first node, the node menus add, edit (frmNodeEdit) and level it.
+    <Fact>
+    Public Sub NodeMenusEditASegmentedLimitLine()
+        view.LoadFromFile(WriteSmcaa(Function(x) Regex.Replace(x, "<LimitLineControl .*</LimitLineControl>",
+            "<LimitLineControl state=""ON"" activeLineMode=""SEGMENTED"" type=""UPPER""><Lines mode=""SEGMENTED"" count=""2"">" &
+            "<Line id=""0"" startX=""1000000000"" startY=""10"" stopX=""2000000000"" stopY=""20"" /><Line id=""1"" startX=""2000000000"" startY=""20"" stopX=""3000000000"" stopY=""20"" /></Lines></LimitLineControl>")))
+        Dim box As SMCAAView.GraphBox = view.GraphBoxes(0)
+        Assert.True(box.bShowUpperLimit)
+        Assert.Equal(3, view.NodeCount(0))
+        Click(MouseButtons.Left, box.Location.Left + 1, box.Location.Top + CInt((10 - box.MaxY) * box.Location.Height / (box.MinY - box.MaxY)))
+
+        ClickMenu("menuAddNode")
+        Assert.Equal(4, view.NodeCount(0))
+        Assert.Equal(1500.0F, view.LimitNodeX(0, 1))
+        AnswerDialog(Function(f) TypeOf f Is frmNodeEdit,
+                     Sub(dlg)
+                         dlg.Controls("txtPower").Text = "12"
+                         CType(dlg.Controls("bttnOk"), Button).PerformClick()
+                     End Sub)
+        ClickMenu("menuEditNode")
+        Assert.Equal(12.0F, view.LimitNodeY(0, 0))
+        ClickMenu("menuHorzRight")
+        Assert.Equal(view.LimitNodeY(0, 1), view.LimitNodeY(0, 0))
+        ClickMenu("menuLowerLimit")
+        Assert.True(view.GraphBoxes(0).bShowLowerLimit)
+    End Sub
+
+    ' Job 5: in zoom mode a drag narrows the box; Undo Zoom brings back the file's scale.
+    <Fact>
+    Public Sub DragZoomsAndUndoZoomRestores()
+        view.LoadFromFile(WriteSmcaa())
+        ClickMenu("menuMouseZoom")
+        Dim loc As modPlots.MyBox = view.GraphBoxes(0).Location
+
+        Click(MouseButtons.Left, loc.Left + loc.Width \ 4, loc.Top + loc.Height \ 4, loc.Left + loc.Width * 3 \ 4, loc.Top + loc.Height * 3 \ 4)
+        Assert.InRange(view.GraphBoxes(0).MinX, 1400, 1600)
+        Assert.InRange(view.GraphBoxes(0).MaxX, 2400, 2600)
+        Assert.InRange(view.GraphBoxes(0).MaxY, 22, 23)
+
+        ClickMenu("menuUndoZoom")
+        Assert.Equal(1000.0F, view.GraphBoxes(0).MinX)
+        Assert.Equal(3000.0F, view.GraphBoxes(0).MaxX)
+        Assert.Equal(30.0F, view.GraphBoxes(0).MaxY)
+    End Sub
+
+    ' Job 7: CSV, Touchstone and .dat exports, and the file's text on the clipboard.
+    <Fact>
+    Public Sub ExportsCsvS2pDatAndCopiesToClipboard()
+        view.LoadFromFile(WriteSmcaa())
+        Dim f As Func(Of String, String) = Function(ext) IO.Path.Combine(dir, "feeder" & ext)
+
+        view.ExportCSV(f(".csv"))
+        view.ExportCSV(f(".s2p"))
+        AnswerFileDialog(f(".dat"))
+        ClickMenu("menuSaveFile")
+        ClickMenu("menuCopy2Clip")
+
+        Assert.Contains("1000", IO.File.ReadAllText(f(".csv")))
+        Assert.Contains("# MHz S", IO.File.ReadAllText(f(".s2p")))
+        Assert.StartsWith("FREQ_START=1000000000", IO.File.ReadAllText(f(".dat")))
+        Assert.Equal(IO.File.ReadAllText(view.CurrentFileName), Clipboard.GetText())
+    End Sub
+
+    ' Job 8: the JPEG picture, the preview thumbnail written to a file, and the HTML report with its picture.
+    <Fact>
+    Public Sub SavesPicturePreviewAndReport()
+        Dim file As String = WriteSmcaa()
+        view.LoadFromFile(file)
+        Dim jpg As String = IO.Path.Combine(dir, "pic.jpg"), png As String = IO.Path.Combine(dir, "thumb.png")
+
+        view.SavePicture(jpg, True, True, False, 90)
+        view.Preview2File(file, png)
+        Dim report As String = view.CreateReport()
+
+        Using pic As Image = Image.FromFile(jpg)
+            Assert.Equal(Imaging.ImageFormat.Jpeg, pic.RawFormat)
+            Assert.True(pic.Height > view.Height, "summary table below the graph")
+        End Using
+        Using thumb As Image = Image.FromFile(png)
+            Assert.Equal(New Size(220, 180), thumb.Size)
+        End Using
+        Dim src As String = Regex.Match(report, "src=""([^""]+)""").Groups(1).Value
+        Assert.True(IO.File.Exists(src), src)
+        Assert.Contains("Measurement Parameters", report)
+    End Sub
+
+    ' Job 10: PlotSetup sets the return-loss scale and smoothing; a click on the title edits it.
+    <Fact>
+    Public Sub PlotSetupAndTitleEditing()
+        view.LoadFromFile(WriteSmcaa())
+        AnswerDialog(Function(f) TypeOf f Is PlotSetup,
+                     Sub(dlg)
+                         dlg.Controls.Find("txtRLTop", True)(0).Text = "40"
+                         CType(dlg.Controls.Find("chkSmoothing", True)(0), CheckBox).Checked = True
+                         dlg.AcceptButton.PerformClick()
+                     End Sub)
+        view.ShowEditDialog()
+
+        Assert.Equal(40.0F, view.GraphBoxes(0).MaxY)
+        Assert.True(view.Controls("lblSmoothing").Visible)
+
+        Dim title As Rectangle = CType(GetType(SMCAAView).GetField("titleBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(view), Rectangle)
+        AnswerDialog(Function(f) f.Text = "Enter Title",
+                     Sub(dlg)
+                         dlg.Controls.OfType(Of TextBox)().First().Text = "Feeder C"
+                         dlg.AcceptButton.PerformClick()
+                     End Sub)
+        Raise("MouseClick", New MouseEventArgs(MouseButtons.Left, 1, title.X + 2, title.Y + 2, 0))
+        Assert.Equal("Feeder C", view.sTitle)
+    End Sub
+    ' Prints through the view's own print path to the default printer, the CUPS-PDF stand-in
+    ' (stubs/printer/setup.sh): a complete PDF holding the drawn graph must come out.
+    <Fact>
+    Public Sub PrintWritesAPageToTheDefaultPrinter()
+        Const outDir As String = "/var/spool/cups-pdf/out"
+        view.LoadFromFile(WriteSmcaa())
+        Dim before As String() = Directory.GetFiles(outDir)
+        view.PrintGraphNoDialog(True, True, True, New Printing.PrinterSettings().PrinterName, True, True)
+        Dim pdf As String = ""
+        For i As Integer = 1 To 600
+            For Each f As String In Directory.GetFiles(outDir)
+                If Array.IndexOf(before, f) < 0 Then pdf = File.ReadAllText(f, Encoding.GetEncoding(28591))
+            Next
+            If pdf.TrimEnd().EndsWith("%%EOF") Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Assert.StartsWith("%PDF", pdf)
+        Assert.Contains("/Image", pdf)
+    End Sub
+
 End Class

@@ -1,0 +1,195 @@
+Imports System.Drawing
+Imports System.Reflection
+Imports System.Windows.Forms
+
+''' <summary>
+''' Jobs 13 to 18 on a loaded view. Modal dialogs (node editor, display options, file dialogs,
+''' input boxes) are answered by a timer that runs inside their message loop.
+''' </summary>
+Public Class IXREMEXViewJobTests
+
+    Private Const Flags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
+
+    Private Shared Function Member(o As Object, name As String) As Object
+        Dim p = o.GetType().GetProperty(name, Flags)
+        Return If(p IsNot Nothing, p.GetValue(o), o.GetType().GetField(name, Flags).GetValue(o))
+    End Function
+
+    Private Shared Sub Click(v As IXREMEXView, menu As String)
+        CType(Member(v, menu), MenuItem).PerformClick()
+    End Sub
+
+    Private Shared Sub Raise(c As Control, name As String, e As EventArgs)
+        GetType(Control).GetMethod("On" & name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {e})
+    End Sub
+
+    Private Shared Function Load(file As String) As IXREMEXView
+        Dim v As New IXREMEXView() With {.bShowMessages = False, .Size = New Size(800, 600)}
+        v.LoadFromFile(file)
+        Return v
+    End Function
+
+    ''' <summary>Answers the next open form that isIt accepts.</summary>
+    Private Shared Sub Answer(isIt As Func(Of Form, Boolean), answer As Action(Of Form))
+        Dim t As New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               Dim dlg As Form = Application.OpenForms.OfType(Of Form)().LastOrDefault(isIt)
+                               If dlg Is Nothing Then Return
+                               t.Dispose()
+                               answer(dlg)
+                           End Sub
+        t.Start()
+    End Sub
+
+    ''' <summary>Types the path into the next file dialog and presses its OK button.</summary>
+    Private Shared Sub AnswerFile(path As String)
+        Answer(Function(f) f.AcceptButton IsNot Nothing,
+               Sub(dlg)
+                   dlg.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = path
+                   CType(dlg.AcceptButton, Button).PerformClick()
+               End Sub)
+    End Sub
+
+    ' Job 13: the node picked is edited in frmNodeEdit; the limit builder saves it with the file.
+    <Fact>
+    Public Sub EditedLimitNodeIsSavedWithTheFile()
+        Dim file = Samples.WriteMS2710xA(Samples.TempFile("ixremex"))
+        Dim v = Load(file)
+        v.ActiveLine = 0
+        v.ActiveNode = 1
+        Answer(Function(f) TypeOf f Is frmNodeEdit,
+               Sub(dlg)
+                   dlg.Controls("txtPower").Text = "-35"
+                   CType(dlg.Controls("bttnOk"), Button).PerformClick()
+               End Sub)
+        Click(v, "menuEditNode")
+        Assert.Equal(-35.0F, v.LimitLines(0, 1, 1))
+        Assert.True(v.SaveFile(file))
+        Dim w = Load(file)
+        Assert.Equal(-35.0F, w.LimitLines(0, 1, 1))
+        Assert.Equal(1050.0F, w.LimitLines(0, 0, 1))
+        IO.File.Delete(file)
+    End Sub
+
+    ' Job 14: a drag in zoom mode narrows the scale and Undo Zoom restores it; the display
+    ' options dialog turns the amplitude unit to dBuV (+107 dB at 50 ohm).
+    <Fact>
+    Public Sub ZoomUndoAndAmplitudeUnits()
+        Dim v = Load(Samples.WriteMS2710xA(Samples.TempFile("ixremex")))
+        Click(v, "menuMouseZoom")
+        Assert.Equal(IXREMEXView.MouseModes.Zoom, v.MouseMode)
+        Raise(v, "MouseDown", New MouseEventArgs(MouseButtons.Left, 1, 150, 150, 0))
+        ' A release raises MouseClick before MouseUp, as Windows Forms does.
+        For Each ev In {"MouseClick", "MouseUp"}
+            Raise(v, ev, New MouseEventArgs(MouseButtons.Left, 1, 300, 300, 0))
+        Next
+        Dim minX As Double = Member(v, "MinX")
+        Assert.True(minX > 900, minX.ToString())
+        Click(v, "menuUndoZoom")
+        Assert.Equal(900.0, CDbl(Member(v, "MinX")), 6)
+        Answer(Function(f) TypeOf f Is PlotSetup,
+               Sub(dlg)
+                   CType(dlg.Controls.Find("cmboScaleMode", True)(0), ComboBox).SelectedIndex = 3
+                   CType(dlg.Controls.Find("bttnOk", True)(0), Button).PerformClick()
+               End Sub)
+        Click(v, "menuDisplayOptions")
+        Assert.Equal(-60.5 + 107, v.TracePower(0)(0), 1)
+        Assert.Equal("dBuV", Member(v, "sUnits"))
+    End Sub
+
+    ' Job 15: an overlay file is drawn over the trace; title and note come back after a save.
+    <Fact>
+    Public Sub OverlayTitleAndNoteAreShownAndSaved()
+        Dim file = Samples.WriteMS276xA(Samples.TempFile("ixremex"))
+        Dim other = Samples.WriteMS276xA(Samples.TempFile("ixremex"))
+        IO.File.WriteAllText(other, IO.File.ReadAllText(other).Replace("value=""-5", "value=""-2"))
+        Dim v = Load(file)
+        Dim overlays As ZalreRo.modPlots.OverlayStructure() = Member(v, "Overlays")
+        overlays(0).Name = other
+        v.ToggleOverlays()
+        Dim b As Bitmap = v.GetPicture(), n = 0
+        For x = 0 To b.Width - 1
+            For y = 0 To b.Height - 1
+                If b.GetPixel(x, y).ToArgb() = Color.LightGreen.ToArgb() Then n += 1
+            Next
+        Next
+        Assert.True(n > 100, n.ToString())
+        Answer(Function(f) f.Text = "Enter Title",
+               Sub(dlg)
+                   dlg.Controls.OfType(Of TextBox)().First().Text = "Site 7"
+                   CType(dlg.AcceptButton, Button).PerformClick()
+               End Sub)
+        Click(v, "menuFileTitle")
+        Click(v, "MenuNoteAdd")
+        v.SaveFile(file)
+        Dim w = Load(file)
+        Assert.Equal("Site 7", Member(w, "sTitle"))
+        Assert.Equal(other, CType(Member(w, "Overlays"), ZalreRo.modPlots.OverlayStructure())(0).Name)
+        Assert.Equal(1, w.NoteCount)
+        IO.File.Delete(file) : IO.File.Delete(other)
+    End Sub
+
+    ' Job 16: CSV export, JPEG with summary, preview, HTML report and the clipboard copy.
+    <Fact>
+    Public Sub ExportsPictureReportAndClipboard()
+        Dim file = Samples.WriteMS20x0A(Samples.TempFile("fmspa"))
+        Dim v = Load(file)
+        Dim csv = Path.ChangeExtension(file, "csv"), jpg = Path.ChangeExtension(file, "jpg")
+        v.ExportCSV(csv, 0)
+        Assert.Contains("MarkerPosition,1000000000", IO.File.ReadAllText(csv))
+        v.SavePicture(jpg, True, True, False, 90)
+        Using img = Image.FromFile(jpg)
+            Assert.True(img.Height > 600, img.Height.ToString())
+        End Using
+        Assert.Equal(New Size(220, 180), v.GetPreview(file).Size)
+        Dim report = v.CreateReport()
+        Assert.Contains(".jpg", report)
+        Assert.Contains("Center Freq", report)
+        IO.File.Delete(report.Split(""""c)(1))
+        Click(v, "menuCopy2Clip")
+        Assert.Contains("<Rendalor>", Clipboard.GetText())
+        IO.File.Delete(file) : IO.File.Delete(csv) : IO.File.Delete(jpg)
+    End Sub
+
+    ' Job 17: a marker preset brings a moved marker back; a point edited in the trace editor is
+    ' shown once the editor closes.
+    <Fact>
+    Public Sub MarkerPresetAndTraceEditor()
+        Dim file = Samples.WriteMS2710xA(Samples.TempFile("ixremex"))
+        Dim preset = Path.ChangeExtension(file, "xml")
+        Dim v = Load(file)
+        AnswerFile(preset)
+        Click(v, "menuSavePreset")
+        v.Markers(0).Freq = 960
+        AnswerFile(preset)
+        Click(v, "menuLoadPreset")
+        Assert.Equal(1000.0, v.Markers(0).Freq, 3)
+        Click(v, "menuTraceEditor")
+        Assert.True(v.Locked)
+        Dim editor As Form = Member(v, "traceForm")
+        editor.Controls.OfType(Of DataGridView)().First().Rows(0).Cells(2).Value = "-70"
+        editor.Controls.OfType(Of Panel)().First().Controls.OfType(Of Button)().First(Function(c) c.Text = "Close").PerformClick()
+        Assert.False(v.Locked)
+        Assert.Equal(-70.0, v.TracePower(0)(0))
+        IO.File.Delete(file) : IO.File.Delete(preset)
+    End Sub
+
+    ' Job 18: the values the host asks for: trace points, trace bits, type and the GPS fix of
+    ' key=value text.
+    <Fact>
+    Public Sub ValueQueries()
+        Dim file = Samples.WriteMS20x0A(Samples.TempFile("fmspa"))
+        Dim v = Load(file)
+        Assert.Equal(1100.0, v.TraceFreq(0)(10), 6)
+        Assert.Equal(-50.5, v.TracePower(0)(10), 6)
+        Assert.Equal(1, v.GetTraceStatus() And 1)
+        Assert.Equal("FMSPA", v.TraceExtension())
+        Assert.False(v.GPSAvailable())
+        IO.File.WriteAllText(file, "# GPS" & vbCrLf & "GPS_FIX_AVAIL=1" & vbCrLf & "GPS_FIX_TIME=12:00" & vbCrLf &
+            "GPS_FIX_LONGITUDE=13.4" & vbCrLf & "GPS_FIX_LATITUDE=52.5" & vbCrLf)
+        v.LoadFromFile(file)
+        Assert.Equal("12:00|13.4|52.5", v.GPSInfo())
+        IO.File.Delete(file)
+    End Sub
+
+End Class
