@@ -12,24 +12,6 @@ Imports System.Windows.Forms
 ''' </summary>
 Public Class IXREMEXViewHandlerTests
 
-    Private Const Flags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
-
-    Private Shared Function Member(o As Object, name As String) As Object
-        Dim p = o.GetType().GetProperty(name, Flags)
-        Return If(p IsNot Nothing, p.GetValue(o), o.GetType().GetField(name, Flags).GetValue(o))
-    End Function
-
-    Private Shared Sub Raise(c As Control, name As String, e As EventArgs)
-        GetType(Control).GetMethod("On" & name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {e})
-    End Sub
-
-    Private Shared Function Load(file As String) As IXREMEXView
-        Dim v As New IXREMEXView() With {.bShowMessages = False, .Size = New Size(800, 600)}
-        v.LoadFromFile(file)
-        IO.File.Delete(file)
-        Return v
-    End Function
-
     ' Markers 1 and 3 on points 2 and 8 of the rising trace (-60.5 dBm at 900 MHz, +1 dB each
     ' 20 MHz): marker 2 goes to the highest or lowest point strictly between them.
     <Theory>

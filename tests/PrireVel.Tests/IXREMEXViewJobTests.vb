@@ -8,26 +8,9 @@ Imports System.Windows.Forms
 ''' </summary>
 Public Class IXREMEXViewJobTests
 
-    Private Const Flags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
-
-    Private Shared Function Member(o As Object, name As String) As Object
-        Dim p = o.GetType().GetProperty(name, Flags)
-        Return If(p IsNot Nothing, p.GetValue(o), o.GetType().GetField(name, Flags).GetValue(o))
-    End Function
-
     Private Shared Sub Click(v As IXREMEXView, menu As String)
         CType(Member(v, menu), MenuItem).PerformClick()
     End Sub
-
-    Private Shared Sub Raise(c As Control, name As String, e As EventArgs)
-        GetType(Control).GetMethod("On" & name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {e})
-    End Sub
-
-    Private Shared Function Load(file As String) As IXREMEXView
-        Dim v As New IXREMEXView() With {.bShowMessages = False, .Size = New Size(800, 600)}
-        v.LoadFromFile(file)
-        Return v
-    End Function
 
     ''' <summary>Answers the next open form that isIt accepts.</summary>
     Private Shared Sub Answer(isIt As Func(Of Form, Boolean), answer As Action(Of Form))

@@ -4,12 +4,6 @@ Public Class IXREMEXViewTests
 
     Private Shared ReadOnly Yellow As Func(Of Color, Boolean) = Function(c) c.R > 180 And c.G > 180 And c.B < 90
 
-    Private Shared Function Load(file As String) As IXREMEXView
-        Dim v As New IXREMEXView() With {.bShowMessages = False, .Size = New Size(800, 600)}
-        v.LoadFromFile(file)
-        Return v
-    End Function
-
     ' Pixels of the view's picture that match: yellow trace, green limit line, marker table.
     Private Shared Function Pixels(v As IXREMEXView, match As Func(Of Color, Boolean)) As Integer
         Dim b As Bitmap = v.GetPicture()

@@ -8,6 +8,26 @@ Imports System.Globalization
 ''' </summary>
 Public Module Samples
 
+    Public Const Flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public
+
+    ''' <summary>A view on the file, with its message boxes off.</summary>
+    Public Function Load(file As String) As IXREMEXView
+        Dim v As New IXREMEXView() With {.bShowMessages = False, .Size = New Drawing.Size(800, 600)}
+        v.LoadFromFile(file)
+        Return v
+    End Function
+
+    ''' <summary>A Friend or Private property or field of the view, by name.</summary>
+    Public Function Member(o As Object, name As String) As Object
+        Dim p = o.GetType().GetProperty(name, Flags)
+        Return If(p IsNot Nothing, p.GetValue(o), o.GetType().GetField(name, Flags).GetValue(o))
+    End Function
+
+    ''' <summary>Raises a control's event through its protected On... method.</summary>
+    Public Sub Raise(c As Windows.Forms.Control, name As String, e As EventArgs)
+        GetType(Windows.Forms.Control).GetMethod("On" & name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(c, {e})
+    End Sub
+
     Public Function TempFile(ext As String) As String
         Return Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & "." & ext)
     End Function
