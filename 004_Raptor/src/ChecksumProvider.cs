@@ -1,5 +1,4 @@
-using System;
-using System.Security.Cryptography;
+using Checksum;
 using System.Text;
 using System.Text.RegularExpressions;
 
@@ -13,9 +12,7 @@ namespace Raptor
     {
         private const string Key = "CHECKSUM_KEY_PLACEHOLDER";
         // The same pattern RaptorDataAdapter.UpdateChecksum strips before hashing.
-        private const string ChecksumPattern = @"^\s*<Checksum\b[^>]*>\s*\r?\n?";
-        private static readonly Regex ChecksumRegex = new Regex(ChecksumPattern, RegexOptions.IgnoreCase | RegexOptions.Multiline);
-        private static readonly Regex ValueRegex = new Regex("\\bvalue\\s*=\\s*\"([^\"]*)\"", RegexOptions.IgnoreCase);
+        private static readonly Regex ChecksumRegex = new Regex(@"^\s*<Checksum\b[^>]*>\s*\r?\n?", RegexOptions.IgnoreCase | RegexOptions.Multiline);
         private static readonly ChecksumProvider instance = new ChecksumProvider();
 
         private ChecksumProvider()
@@ -45,25 +42,13 @@ namespace Raptor
             {
                 return true;
             }
-            string text = content.Replace("\r\n", "\n");
-            Match match = ChecksumRegex.Match(text);
-            Match stored = ValueRegex.Match(match.Value);
-            if (!stored.Success)
-            {
-                return false;
-            }
-            string computed = GetEncryptedChecksum(Encoding.UTF8.GetBytes(text.Remove(match.Index, match.Length)));
-            return stored.Groups[1].Value.Trim() == computed;
+            string stored = ChecksumCalculator.StoredChecksum(content);
+            return stored != "" && stored == ChecksumCalculator.ComputeChecksum(ChecksumCalculator.StripText(content), Key);
         }
 
         public string GetEncryptedChecksum(byte[] content)
         {
-            using (var hmac = new HMACSHA256(Encoding.UTF8.GetBytes(Key)))
-            {
-                byte[] hash = hmac.ComputeHash(content);
-                uint value = ((uint)hash[0] << 24) | ((uint)hash[1] << 16) | ((uint)hash[2] << 8) | hash[3];
-                return value.ToString("D10");
-            }
+            return ChecksumCalculator.ComputeChecksum(Encoding.UTF8.GetString(content), Key);
         }
     }
 }

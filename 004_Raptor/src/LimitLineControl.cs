@@ -26,7 +26,6 @@ namespace Raptor
         private RendalorApplicationModesModeTraceLimitsLimit node;
         private double startX;
         private double stopX;
-        private string graphType;
 
         private LimitLineControl()
         {
@@ -34,7 +33,7 @@ namespace Raptor
 
         public static LimitLineControl CreateFrom(RendalorApplicationModesModeTraceLimitsLimit limit, string graphType, double startFrequency, double stopFrequency)
         {
-            return new LimitLineControl { node = limit, graphType = graphType, startX = startFrequency, stopX = stopFrequency };
+            return new LimitLineControl { node = limit, startX = startFrequency, stopX = stopFrequency };
         }
 
         /// <summary>The upper limit's line mode (the lower one's when the file has no upper limit).</summary>
@@ -163,9 +162,9 @@ namespace Raptor
         {
             var lines = Lines(type, mode, true);
             var result = new List<RendalorApplicationModesModeTraceLimitsLimitLimitLineControlLinesLine>();
+            bool withX = mode == LineMode.Segments;
             for (int i = 0; i + 3 < points.Count; i += 2)
             {
-                bool withX = mode == LineMode.Segments;
                 result.Add(new RendalorApplicationModesModeTraceLimitsLimitLimitLineControlLinesLine
                 {
                     id = (byte)result.Count,

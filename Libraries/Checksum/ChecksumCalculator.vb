@@ -9,7 +9,7 @@ Public Module ChecksumCalculator
     ' The key the program gives (modPlots.SetCheckSum).
     Private Const PrivateKey As String = "CHECKSUM_KEY_PLACEHOLDER"
 
-    Private ReadOnly XmlLine As New Regex("^\s*<Checksum\b[^>]*>\s*\r?\n?", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
+    Friend ReadOnly XmlLine As New Regex("^\s*<Checksum\b[^>]*>\s*\r?\n?", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
     Private ReadOnly LegacyLine As New Regex("^CHECKSUM=[^\n]*\n?", RegexOptions.Multiline)
     Private ReadOnly XmlValue As New Regex("<Checksum\b[^>]*\bvalue\s*=\s*""([^""]*)""", RegexOptions.IgnoreCase)
     Private ReadOnly LegacyValue As New Regex("^CHECKSUM=([^\r\n]*)", RegexOptions.Multiline)
@@ -33,20 +33,20 @@ Public Module ChecksumCalculator
     End Function
 
     ' The text that is hashed: LF line ends, first checksum line removed.
-    Friend Function StripText(ByVal text As String) As String
+    Public Function StripText(ByVal text As String) As String
         Dim normalized As String = text.Replace(vbCrLf, vbLf)
         Dim m As Match = If(IsXml(normalized), XmlLine, LegacyLine).Match(normalized)
         If m.Success Then normalized = normalized.Remove(m.Index, m.Length)
         Return normalized
     End Function
 
-    Friend Function StoredChecksum(ByVal text As String) As String
+    Public Function StoredChecksum(ByVal text As String) As String
         Dim m As Match = If(IsXml(text), XmlValue, LegacyValue).Match(text)
         If m.Success Then Return m.Groups(1).Value.Trim()
         Return ""
     End Function
 
-    Friend Function ComputeChecksum(ByVal strippedText As String, ByVal key As String) As String
+    Public Function ComputeChecksum(ByVal strippedText As String, ByVal key As String) As String
         Using hmac As New HMACSHA256(Encoding.UTF8.GetBytes(key))
             Dim h As Byte() = hmac.ComputeHash(Encoding.UTF8.GetBytes(strippedText))
             Dim v As UInteger = (CUInt(h(0)) << 24) Or (CUInt(h(1)) << 16) Or (CUInt(h(2)) << 8) Or CUInt(h(3))

@@ -11,7 +11,7 @@ Public Class Tools
         Dim result As String
         If ChecksumCalculator.IsXml(text) Then
             Const Blank As String = " <Checksum value=""0000000000""/>" & vbLf
-            Dim lineRegex As New Regex("^\s*<Checksum\b[^>]*>\s*\r?\n?", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
+            Dim lineRegex As Regex = ChecksumCalculator.XmlLine
             Dim m As Match = lineRegex.Match(text)
             If m.Success Then
                 text = text.Remove(m.Index, m.Length).Insert(m.Index, Blank)
