@@ -46,14 +46,15 @@ Public Class MainForm
     ''' line file goes to the spectrum view already shown.
     ''' </summary>
     Public Function OpenFile(ByVal fileName As String) As Boolean
-        Select Case IO.Path.GetExtension(fileName).ToLower()
+        Dim extension As String = IO.Path.GetExtension(fileName).ToLower()
+        Select Case extension
             Case ".smcaa", ".fmcaausb", ".vna", ".txt"
                 cableView = New SMCAAView()
                 spectrumView = Nothing
                 Show(cableView, fileName)
                 Return cableView.LoadFromFile(fileName)
             Case Else
-                If IO.Path.GetExtension(fileName).ToLower() <> ".lim" OrElse spectrumView Is Nothing Then
+                If extension <> ".lim" OrElse spectrumView Is Nothing Then
                     spectrumView = New IXREMEXView()
                     cableView = Nothing
                     Show(spectrumView, fileName)
