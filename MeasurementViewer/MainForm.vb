@@ -89,7 +89,7 @@ Public Class MainForm
         OpenFile(sender)
     End Sub
 
-    Private Sub View_Changed(ByVal sender As Object, ByVal e As EventArgs) Handles cableView.SavedDataFile, spectrumView.SavedDataFile, spectrumView.TitleChanged, spectrumView.MouseModeChange
+    Private Sub View_Changed(ByVal sender As Object, ByVal e As EventArgs) Handles cableView.SavedDataFile, cableView.TitleChanged, spectrumView.SavedDataFile, spectrumView.TitleChanged, spectrumView.MouseModeChange
         Text = "Measurement Viewer - " & IO.Path.GetFileName(sender.CurrentFileName) & If(TypeOf sender Is IXREMEXView, " [" & spectrumView.MouseMode.ToString() & "]", "")
     End Sub
 End Class
