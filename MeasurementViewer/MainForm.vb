@@ -42,29 +42,29 @@ Public Class MainForm
     End Property
 
     ''' <summary>
-    ''' Shows the file in the view that fits it; the view reports a file it can't open. A limit
-    ''' line file goes to the spectrum view already shown.
+    ''' Shows the file in the view that fits it. The view loads it before it is shown, and is not
+    ''' kept when the file was refused: it then holds no data.
     ''' </summary>
     Public Function OpenFile(ByVal fileName As String) As Boolean
-        Dim extension As String = IO.Path.GetExtension(fileName).ToLower()
-        Select Case extension
+        Select Case IO.Path.GetExtension(fileName).ToLower()
             Case ".smcaa", ".fmcaausb", ".vna", ".txt"
-                cableView = New SMCAAView()
+                Dim view As New SMCAAView()
+                If Not view.LoadFromFile(fileName) OrElse Not view.HaveData Then Return False
+                cableView = view
                 spectrumView = Nothing
-                Show(cableView, fileName)
-                Return cableView.LoadFromFile(fileName)
+                ShowView(view, fileName)
             Case Else
-                If extension <> ".lim" OrElse spectrumView Is Nothing Then
-                    spectrumView = New IXREMEXView()
-                    cableView = Nothing
-                    Show(spectrumView, fileName)
-                End If
-                spectrumView.LoadFromFile(fileName)
-                Return spectrumView.CurrentFileName = fileName
+                Dim view As New IXREMEXView()
+                view.LoadFromFile(fileName)
+                If Not view.HaveData Then Return False
+                spectrumView = view
+                cableView = Nothing
+                ShowView(view, fileName)
         End Select
+        Return True
     End Function
 
-    Private Overloads Sub Show(ByVal view As Control, ByVal fileName As String)
+    Private Sub ShowView(ByVal view As Control, ByVal fileName As String)
         view.Dock = DockStyle.Fill
         Controls.Clear()
         Controls.Add(view)

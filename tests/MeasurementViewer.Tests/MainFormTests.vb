@@ -1,6 +1,12 @@
+Imports System.Linq
+Imports System.Windows.Forms
 Imports MeasurementViewer
 
 Public Class MainFormTests
+
+    Private Shared Function Sample(file As String) As String
+        Return IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "samples", file)
+    End Function
 
     ' The start opens each sample into the view that fits it, as the command line does.
     <Theory>
@@ -9,29 +15,53 @@ Public Class MainFormTests
     Public Sub OpensTheFileIntoItsView(file As String, view As Type)
         Using form As New MainForm()
             form.Show()
-            Dim path As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "samples", file)
-            Assert.True(form.OpenFile(path))
+            Assert.True(form.OpenFile(Sample(file)))
             Assert.IsType(view, form.CurrentView)
-            Assert.Equal(path, CObj(form.CurrentView).CurrentFileName)
+            Assert.Equal(Sample(file), CObj(form.CurrentView).CurrentFileName)
             Assert.EndsWith(file, form.Text)
         End Using
     End Sub
 
-    ' The Marker menu runs the shown view's peak and valley searches on marker 1.
+    ' A sample whose checksum no longer fits is refused with a message, and the start keeps no
+    ' view of it.
     <Theory>
     <InlineData("cable.smcaa")>
     <InlineData("spectrum.fmspa")>
-    Public Sub MarkerMenuMovesMarkerToPeakAndValley(file As String)
+    Public Sub KeepsNoViewOfARefusedFile(file As String)
+        Dim bad As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & IO.Path.GetExtension(file))
+        IO.File.WriteAllText(bad, IO.File.ReadAllText(Sample(file)).Replace("<TimeStamp ", "<TimeStamp edited=""1"" "))
+        Dim messages As Integer = 0
+        Using form As New MainForm(), closer As New Timer With {.Interval = 200}
+            AddHandler closer.Tick, Sub()
+                                        For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot form).ToList()
+                                            messages += 1
+                                            box.Close()
+                                        Next
+                                    End Sub
+            form.Show()
+            closer.Start()
+            Assert.False(form.OpenFile(bad))
+            Assert.Null(form.CurrentView)
+            Assert.Equal(1, messages)
+        End Using
+        IO.File.Delete(bad)
+    End Sub
+
+    ' The Marker menu runs the shown view's peak and valley searches on marker 1, which lands on
+    ' the sample's highest and lowest point (MHz).
+    <Theory>
+    <InlineData("cable.smcaa", 2200.0, 1865.0)>
+    <InlineData("spectrum.fmspa", 998.0, 1046.0)>
+    Public Sub MarkerMenuMovesMarkerToPeakAndValley(file As String, peak As Double, valley As Double)
         Using form As New MainForm()
             form.Show()
-            form.OpenFile(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "samples", file))
+            form.OpenFile(Sample(file))
             Dim view As Object = form.CurrentView
-            Dim marker As Windows.Forms.MenuItem = form.Menu.MenuItems(1)
+            Dim marker As MenuItem = form.Menu.MenuItems(1)
             marker.MenuItems(0).MenuItems(0).PerformClick()
-            Dim peak As Single = view.SetMarker(1)
+            Assert.Equal(peak, CDbl(view.SetMarker(1)), 3)
             marker.MenuItems(2).MenuItems(0).PerformClick()
-            Dim valley As Single = view.SetMarker(1)
-            Assert.NotEqual(peak, valley)
+            Assert.Equal(valley, CDbl(view.SetMarker(1)), 3)
         End Using
     End Sub
 
