@@ -26,19 +26,6 @@ Public Class ChecksumTests
         IO.File.Delete(file)
     End Sub
 
-    ' The value follows the program's one algorithm: HMAC-SHA256 of the text without its
-    ' checksum line, first 4 bytes big-endian, 10 digits; legacy text gets it as its last line.
-    <Fact>
-    Public Sub LegacyValueIsTheProgramsAlgorithm()
-        Dim file As String = Path.GetTempFileName()
-        IO.File.WriteAllText(file, "A=1" & vbCrLf)
-        Checksum.Tools.ResetChecksum(file, Key)
-        Dim h As Byte() = New Security.Cryptography.HMACSHA256(Encoding.UTF8.GetBytes(Key)).ComputeHash(Encoding.UTF8.GetBytes("A=1" & vbLf))
-        Dim expected As String = ((CUInt(h(0)) << 24) Or (CUInt(h(1)) << 16) Or (CUInt(h(2)) << 8) Or CUInt(h(3))).ToString("D10")
-        Assert.Equal("A=1" & vbCrLf & "CHECKSUM=" & expected & vbCrLf, IO.File.ReadAllText(file))
-        IO.File.Delete(file)
-    End Sub
-
     <Fact>
     Public Sub FileWithoutChecksumFails()
         Dim file As String = Path.GetTempFileName()

@@ -134,12 +134,13 @@ Public Class IXREMEXViewJobTests
         IO.File.Delete(file) : IO.File.Delete(csv) : IO.File.Delete(jpg)
     End Sub
 
-    ' Job 17: a marker preset brings a moved marker back; a point edited in the trace editor is
-    ' shown once the editor closes.
+    ' Job 17: a marker preset brings a moved marker back, a limit-line preset a changed limit
+    ' line; a point edited in the trace editor is shown once the editor closes.
     <Fact>
-    Public Sub MarkerPresetAndTraceEditor()
+    Public Sub PresetsAndTraceEditor()
         Dim file = Samples.WriteMS2710xA(Samples.TempFile("ixremex"))
         Dim preset = Path.ChangeExtension(file, "xml")
+        Dim limits = Path.ChangeExtension(file, "lim")
         Dim v = Load(file)
         AnswerFile(preset)
         Click(v, "menuSavePreset")
@@ -147,6 +148,12 @@ Public Class IXREMEXViewJobTests
         AnswerFile(preset)
         Click(v, "menuLoadPreset")
         Assert.Equal(1000.0, v.Markers(0).Freq, 3)
+        AnswerFile(limits)
+        Click(v, "menuSaveLimitLines")
+        v.LimitLines(0, 1, 1) = -40
+        AnswerFile(limits)
+        Click(v, "menuLoadLimitLines")
+        Assert.Equal(-30.0F, v.LimitLines(0, 1, 1))
         Click(v, "menuTraceEditor")
         Assert.True(v.Locked)
         Dim editor As Form = Member(v, "traceForm")
@@ -154,7 +161,7 @@ Public Class IXREMEXViewJobTests
         editor.Controls.OfType(Of Panel)().First().Controls.OfType(Of Button)().First(Function(c) c.Text = "Close").PerformClick()
         Assert.False(v.Locked)
         Assert.Equal(-70.0, v.TracePower(0)(0))
-        IO.File.Delete(file) : IO.File.Delete(preset)
+        IO.File.Delete(file) : IO.File.Delete(preset) : IO.File.Delete(limits)
     End Sub
 
     ' Job 18: the values the host asks for: trace points, trace bits, type and the GPS fix of

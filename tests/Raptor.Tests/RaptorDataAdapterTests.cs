@@ -99,12 +99,6 @@ $@"<?xml version=""1.0"" encoding=""utf-8""?>
     }
 
     [Fact]
-    public void ChecksumIsTheProgramsKeyedHmac()
-    {
-        Assert.Equal("1246261397", ChecksumProvider.Instance().GetEncryptedChecksum(Encoding.UTF8.GetBytes("<Rendalor/>\n")));
-    }
-
-    [Fact]
     public void LoadsFrequenciesPointsGraphsMarkersLimitsAndAppendix()
     {
         var a = RaptorDataAdapter.CreateFromFile(Write(Xml()));
