@@ -22,6 +22,21 @@ Public Class MainFormTests
         End Using
     End Sub
 
+    ' A file dropped on the spectrum view is handed to the start, which opens it.
+    <Fact>
+    Public Sub OpensAFileDroppedOnTheSpectrumView()
+        Dim dropped As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".fmspa")
+        IO.File.Copy(Sample("spectrum.fmspa"), dropped)
+        Using form As New MainForm()
+            form.Show()
+            form.OpenFile(Sample("spectrum.fmspa"))
+            GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(form.CurrentView,
+                {New DragEventArgs(New DataObject(DataFormats.FileDrop, {dropped}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)})
+            Assert.Equal(dropped, CObj(form.CurrentView).CurrentFileName)
+        End Using
+        IO.File.Delete(dropped)
+    End Sub
+
     ' A sample whose checksum no longer fits is refused with a message, and the start keeps no
     ' view of it.
     <Theory>

@@ -18,7 +18,8 @@ Public Class IXREMEXViewHandlerTests
     <InlineData(False, 1040.0)>
     <InlineData(True, 960.0)>
     Public Sub SearchBetweenMarkersMovesTheMarkerBetweenThem(valley As Boolean, freq As Double)
-        Dim v = Load(Samples.WriteMS2710xA(Samples.TempFile("ixremex")))
+        Dim file = Samples.WriteMS2710xA(Samples.TempFile("ixremex"))
+        Dim v = Load(file)
         v.Markers(0).Point = 2
         v.Markers(2).Point = 8
         Dim item As New MenuItem() With {.Tag = "1;3"}
@@ -26,11 +27,13 @@ Public Class IXREMEXViewHandlerTests
         Assert.Equal(freq, v.Markers(1).Freq, 6)
         Assert.Equal((freq - 900) / 20 - 60.5, v.Markers(1).Power, 6)
         Assert.True(v(2))
+        IO.File.Delete(file)
     End Sub
 
     <Fact>
     Public Sub NoteMenusHideShowAndDeleteTheSelectedNote()
-        Dim v = Load(Samples.WriteMS2710xA(Samples.TempFile("ixremex")))
+        Dim file = Samples.WriteMS2710xA(Samples.TempFile("ixremex"))
+        Dim v = Load(file)
         For i = 1 To 3
             CType(Member(v, "MenuNoteAdd"), MenuItem).PerformClick()
         Next
@@ -46,6 +49,7 @@ Public Class IXREMEXViewHandlerTests
         CType(Member(v, "MenuNoteDelete"), MenuItem).PerformClick()
         Assert.Equal(2, v.NoteCount)
         Assert.Equal("second", notes(0).Text)
+        IO.File.Delete(file)
     End Sub
 
     ' A second trace (-80 dBm up) is chosen from the tool bar's trace menu; the marker's trace from
@@ -67,23 +71,14 @@ Public Class IXREMEXViewHandlerTests
         Assert.Equal(-80.0, v.TracePower(1)(0))
         bar.Buttons(1).DropDownMenu.MenuItems(0).MenuItems(1).PerformClick()
         Assert.Equal(1S, v.Markers(0).Trace)
-    End Sub
-
-    ' A file from the file manager, or a file name dragged from another view.
-    <Fact>
-    Public Sub DroppedFileIsRaisedAsOpenThisFile()
-        Dim v As New IXREMEXView()
-        Dim opened As New List(Of Object)
-        AddHandler v.OpenThisFile, Sub(s, e) opened.Add(s)
-        Raise(v, "DragDrop", New DragEventArgs(New DataObject(DataFormats.FileDrop, {"a.fmspa"}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
-        Raise(v, "DragDrop", New DragEventArgs(New DataObject(DataFormats.StringFormat, "b.ixremex"), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
-        Assert.Equal(New Object() {"a.fmspa", "b.ixremex"}, opened)
+        IO.File.Delete(file)
     End Sub
 
     ' Double-clicking a marker row raises RowEdit, which opens the entry box; Enter moves marker 1.
     <Fact>
     Public Sub DoubleClickedMarkerRowTakesATypedPosition()
-        Dim v = Load(Samples.WriteMS2710xA(Samples.TempFile("ixremex")))
+        Dim file = Samples.WriteMS2710xA(Samples.TempFile("ixremex"))
+        Dim v = Load(file)
         Using f As New Form()
             f.Controls.Add(v)
             f.Show()
@@ -98,12 +93,14 @@ Public Class IXREMEXViewHandlerTests
             Assert.Equal(-53.5, v.Markers(0).Power, 6)
             Assert.False(panel.Visible)
         End Using
+        IO.File.Delete(file)
     End Sub
 
     ' A right-click on a marker row opens the mode menu; its choice goes to that row.
     <Fact>
     Public Sub RightClickedMarkerRowOffersItsMode()
-        Dim v = Load(Samples.WriteMS2710xA(Samples.TempFile("ixremex")))
+        Dim file = Samples.WriteMS2710xA(Samples.TempFile("ixremex"))
+        Dim v = Load(file)
         Using f As New Form()
             f.Controls.Add(v)
             f.Show()
@@ -115,6 +112,7 @@ Public Class IXREMEXViewHandlerTests
             GetType(ToolStrip).GetMethod("OnItemClicked", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(menu, {New ToolStripItemClickedEventArgs(menu.Items(1))})
             Assert.Equal(IXREMEX.MarkerMode.Delta, CType(table.GetMarkerMode(1), IXREMEX.MarkerMode))
         End Using
+        IO.File.Delete(file)
     End Sub
 
     ' The smoothing box keeps 0 to 100 when it loses focus and re-centres the -1 to 1 stepper.

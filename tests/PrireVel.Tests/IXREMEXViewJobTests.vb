@@ -58,7 +58,8 @@ Public Class IXREMEXViewJobTests
     ' options dialog turns the amplitude unit to dBuV (+107 dB at 50 ohm).
     <Fact>
     Public Sub ZoomUndoAndAmplitudeUnits()
-        Dim v = Load(Samples.WriteMS2710xA(Samples.TempFile("ixremex")))
+        Dim file = Samples.WriteMS2710xA(Samples.TempFile("ixremex"))
+        Dim v = Load(file)
         Click(v, "menuMouseZoom")
         Assert.Equal(IXREMEXView.MouseModes.Zoom, v.MouseMode)
         Raise(v, "MouseDown", New MouseEventArgs(MouseButtons.Left, 1, 150, 150, 0))
@@ -78,6 +79,7 @@ Public Class IXREMEXViewJobTests
         Click(v, "menuDisplayOptions")
         Assert.Equal(-60.5 + 107, v.TracePower(0)(0), 1)
         Assert.Equal("dBuV", Member(v, "sUnits"))
+        IO.File.Delete(file)
     End Sub
 
     ' Job 15: an overlay file is drawn over the trace; title and note come back after a save.
