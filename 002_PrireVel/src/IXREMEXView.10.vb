@@ -51,7 +51,7 @@ Partial Public Class IXREMEXView
                         End If
                     End If
                     ' In monochrome print preview, markers are drawn black so they still show.
-                    If iPreviewMode = 2 AndAlso (MyDoc.DefaultPageSettings.Color = False) Then
+                    If iPreviewMode = 2 And (MyDoc.DefaultPageSettings.Color = False) Then
                         mBackBrush.Color = Color.Black
                         Pen.Color = Color.Black
                     End If

@@ -428,7 +428,7 @@ Partial Public Class IXREMEXView
         End If
 
         ' Preview mode 2 with a monochrome page draws both lines in black.
-        If (iPreviewMode = 2 AndAlso Not MyDoc.DefaultPageSettings.Color) Then
+        If (iPreviewMode = 2 And Not MyDoc.DefaultPageSettings.Color) Then
             penGreen = Pens.Black
             penBlue = Pens.Black
 

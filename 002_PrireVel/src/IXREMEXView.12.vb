@@ -594,7 +594,7 @@ Partial Public Class IXREMEXView
             viewBrush.Color = ChangeTextClr
         End If
         ' Monochrome printing forces black. This check comes after the override, so it wins.
-        If iPreviewMode = 2 AndAlso (MyDoc.DefaultPageSettings.Color = False) Then
+        If iPreviewMode = 2 And (MyDoc.DefaultPageSettings.Color = False) Then
             titleBrush.Color = Color.Black
             subtitleBrush.Color = Color.Black
             viewBrush.Color = Color.Black

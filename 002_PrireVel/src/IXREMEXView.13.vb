@@ -24,8 +24,9 @@ Partial Public Class IXREMEXView
         'Initialize a pen to draw the data
         If TraceAColor.IsEmpty = False Then LinePen.Color = TraceAColor
 
-        ' In preview mode 2 with a monochrome page, the lines are forced to black.
-        If iPreviewMode = 2 AndAlso MyDoc.DefaultPageSettings.Color = False Then
+        ' And evaluates both sides, so MyDoc must be set even outside print preview. In preview
+        ' mode 2 with a monochrome page, the lines are forced to black.
+        If iPreviewMode = 2 And MyDoc.DefaultPageSettings.Color = False Then
             LinePen.Color = Color.Black
         End If
 
@@ -278,7 +279,7 @@ Partial Public Class IXREMEXView
             LinePen.Color = cDataLine
         End If
 
-        If iPreviewMode = 2 AndAlso MyDoc.DefaultPageSettings.Color = False Then
+        If iPreviewMode = 2 And MyDoc.DefaultPageSettings.Color = False Then
             LinePen.Color = Color.Black
         End If
 
@@ -469,7 +470,7 @@ Partial Public Class IXREMEXView
         Dim b As New SolidBrush(cTextColor)
         Dim q As Double
 
-        If iPreviewMode = 2 AndAlso MyDoc.DefaultPageSettings.Color = False Then
+        If iPreviewMode = 2 And MyDoc.DefaultPageSettings.Color = False Then
             b.Color = Color.Black
         End If
 
@@ -675,7 +676,7 @@ Partial Public Class IXREMEXView
 
         If Not ChangeTextClr.IsEmpty Then b.Color = ChangeTextClr
 
-        If iPreviewMode = 2 AndAlso MyDoc.DefaultPageSettings.Color = False Then
+        If iPreviewMode = 2 And MyDoc.DefaultPageSettings.Color = False Then
             b.Color = Color.Black
         End If
 

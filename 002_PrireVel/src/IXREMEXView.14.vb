@@ -35,7 +35,7 @@ Partial Public Class IXREMEXView
         Dim scl As Single = GetFontScale()
         Dim tFont As New Font("Arial", scl)
         Dim MyBrush As New SolidBrush(cTextColor)
-        If iPreviewMode = 2 AndAlso MyDoc.DefaultPageSettings.Color = False Then
+        If iPreviewMode = 2 And MyDoc.DefaultPageSettings.Color = False Then
             MyBrush.Color = Color.Black 'not sure about this when doing actual printing
         End If
         MyPen.DashStyle = DashStyle.Dot

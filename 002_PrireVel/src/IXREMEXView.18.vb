@@ -862,7 +862,7 @@ Partial Public Class IXREMEXView
             LimPen = Pens.LightBlue
 
             ' Preview mode 2 on a page without colour draws the mask in black.
-            If iPreviewMode = 2 AndAlso Not MyDoc.DefaultPageSettings.Color Then LimPen = Pens.Black
+            If iPreviewMode = 2 And Not MyDoc.DefaultPageSettings.Color Then LimPen = Pens.Black
 
             For I = 0 To MaskData.GetSegmentLength() - 1
                 'Draw each segment

@@ -291,7 +291,7 @@ Partial Public Class SMCAAView
 
         ' In preview mode 2 the titles are white for colour pages and black otherwise. A non-empty
         ' ChangeTextClr overrides both.
-        If iPreviewMode = 2 AndAlso MyDoc.DefaultPageSettings.Color Then
+        If iPreviewMode = 2 And MyDoc.DefaultPageSettings.Color Then
             titleBrush.Color = Color.White
             subTitleBrush.Color = Color.White
         ElseIf iPreviewMode = 2 Then
