@@ -108,7 +108,7 @@ Partial Public Class IXREMEXView
                     Dim fY As Single = InverseY(iY - GraphBox.Top, GraphBox)
                     ' LimitLines store the value returned by Convert2Units, not the raw
                     ' on-screen Y.
-                    fY = Convert2Units(fY, iUnits, -1, 50)
+                    fY = modPlots.Convert2Units(fY, iUnits, -1, 50)
 
                     ' Index 0 holds the node frequency and index 1 holds its level.
                     LimitLines(ActiveLine, 0, ActiveNode) = CSng(fX)

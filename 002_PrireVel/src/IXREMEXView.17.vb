@@ -326,7 +326,7 @@ Partial Public Class IXREMEXView
 
       Dim N As Short
       For N = 0 To Y.Length - 1
-         Y(N) = Convert2Units(Y(N), iUnits, 0, 50)
+         Y(N) = modPlots.Convert2Units(Y(N), iUnits, 0, 50)
       Next
    End Sub
    ''' <summary>

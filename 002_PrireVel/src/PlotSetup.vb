@@ -370,11 +370,11 @@ Public Class PlotSetup
     ''' </summary>
     Private Sub cmboScaleMode_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmboScaleMode.SelectedIndexChanged
         If cmboScaleMode.SelectedIndex = 5 Or units = 5 Then
-            txtAmpMax.Text = Convert2DataUnits(Double.Parse(txtAmpMax.Text), units, cmboScaleMode.SelectedIndex).ToString
-            txtAmpMin.Text = Convert2DataUnits(Double.Parse(txtAmpMin.Text), units, cmboScaleMode.SelectedIndex).ToString
+            txtAmpMax.Text = modPlots.Convert2DataUnits(Double.Parse(txtAmpMax.Text), units, cmboScaleMode.SelectedIndex).ToString
+            txtAmpMin.Text = modPlots.Convert2DataUnits(Double.Parse(txtAmpMin.Text), units, cmboScaleMode.SelectedIndex).ToString
         Else
-            txtAmpMax.Text = Convert2Units(Double.Parse(txtAmpMax.Text), units, cmboScaleMode.SelectedIndex, Impedance).ToString
-            txtAmpMin.Text = Convert2Units(Double.Parse(txtAmpMin.Text), units, cmboScaleMode.SelectedIndex, Impedance).ToString
+            txtAmpMax.Text = modPlots.Convert2Units(Double.Parse(txtAmpMax.Text), units, cmboScaleMode.SelectedIndex, Impedance).ToString
+            txtAmpMin.Text = modPlots.Convert2Units(Double.Parse(txtAmpMin.Text), units, cmboScaleMode.SelectedIndex, Impedance).ToString
         End If
         units = cmboScaleMode.SelectedIndex
     End Sub

@@ -823,4 +823,53 @@ Public Module modPlots
         End Try
     End Function
 
+    ''' <summary>
+    ''' Converts a dBm value into units, e.g. 0 dBm gives about 106.99 dBuV or 0.2236 V at 50 ohms.
+    ''' Unit codes are those of the spectrum view's ApplyAmplitudeUnitsChange: 0 dBm, 1 dBV, 2 dBmV,
+    ''' 3 dBuV, 4 V, 5 W, 6 dBW, 7 A, 8 dBA; any other code is taken as dBm.
+    ''' </summary>
+    Public Function ConvertUnits(ByVal dBm As Double, ByVal units As Integer, Optional ByVal impedance As Double = 50) As Double
+        Select Case units
+            Case 1 : Return dBm - 30 + 10.0 * Math.Log10(impedance)
+            Case 2 : Return dBm + 30 + 10.0 * Math.Log10(impedance)
+            Case 3 : Return dBm + 90 + 10.0 * Math.Log10(impedance)
+            Case 4 : Return Math.Sqrt(Math.Pow(10.0, dBm / 10) / 1000.0 * impedance)
+            Case 5 : Return Math.Pow(10.0, dBm / 10) / 1000.0
+            Case 6 : Return dBm - 30
+            Case 7 : Return Math.Sqrt(Math.Pow(10.0, dBm / 10) / 1000.0 / impedance)
+            Case 8 : Return dBm - 30 - 10.0 * Math.Log10(impedance)
+            Case Else : Return dBm
+        End Select
+    End Function
+
+    ' The inverse of ConvertUnits.
+    Private Function ConvertToDbm(ByVal value As Double, ByVal units As Integer, ByVal impedance As Double) As Double
+        Select Case units
+            Case 1 : Return value + 30 - 10.0 * Math.Log10(impedance)
+            Case 2 : Return value - 30 - 10.0 * Math.Log10(impedance)
+            Case 3 : Return value - 90 - 10.0 * Math.Log10(impedance)
+            Case 4 : Return 10.0 * Math.Log10(value * value / impedance * 1000.0)
+            Case 5 : Return 10.0 * Math.Log10(value * 1000.0)
+            Case 6 : Return value + 30
+            Case 7 : Return 10.0 * Math.Log10(value * value * impedance * 1000.0)
+            Case 8 : Return value + 30 + 10.0 * Math.Log10(impedance)
+            Case Else : Return value
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' Converts value from fromUnits to toUnits, e.g. (1, 4, 0, 50) turns 1 V into 13.01 dBm.
+    ''' </summary>
+    Public Function Convert2Units(ByVal value As Double, ByVal fromUnits As Integer, ByVal toUnits As Integer, Optional ByVal impedance As Double = 50) As Double
+        If fromUnits = toUnits Then Return value
+        Return ConvertUnits(ConvertToDbm(value, fromUnits, impedance), toUnits, impedance)
+    End Function
+
+    ''' <summary>
+    ''' Convert2Units at 50 ohms, for data already held in the old display units.
+    ''' </summary>
+    Public Function Convert2DataUnits(ByVal value As Double, ByVal fromUnits As Integer, ByVal toUnits As Integer) As Double
+        Return Convert2Units(value, fromUnits, toUnits, 50)
+    End Function
+
 End Module
