@@ -122,7 +122,7 @@ Partial Public Class SMCAAView
             Dim factor As Double = 1
             If MyData.iDrawComplexMode = DrawModes.DistRL Or MyData.iDrawComplexMode = DrawModes.DistSWR Then
                 If DistUnits = DistanceUnits.Time Then
-                    Dim lrVF As Single = rVal(ExtractParameter(TraceData, "PROP_VEL", 3, 0.001, ""))
+                    Dim lrVF As Single = rVal(ExtractParameter(TraceData, "PROP_VEL", ConversionTypes.VNACALPARAM, 0.001, ""))
                     ' A zero or negative velocity factor would turn every entered position into 0,
                     ' so 1 is used instead.
                     If lrVF <= 0 Then

@@ -55,6 +55,9 @@ Public Module modPlots
         Feet = 1
         Time = 2
     End Enum
+    Public Enum ConversionTypes
+        VNACALPARAM = 3
+    End Enum
     Public Structure MyBox
         Dim Left, Top, Width, Height As Integer
     End Structure
