@@ -417,7 +417,7 @@ Public Module modPlots
 
     'The key the files' checksums are computed with, as SetCheckSum gives it.
     Public Function GetChcksumPrivateKey() As String
-        Return "CHECKSUM_KEY_PLACEHOLDER"
+        Return ChecksumCalculator.PrivateKey
     End Function
 
     'Compute and write ini file checksum at end.

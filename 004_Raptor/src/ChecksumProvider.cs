@@ -1,6 +1,5 @@
 using Checksum;
 using System.Text;
-using System.Text.RegularExpressions;
 
 namespace Raptor
 {
@@ -10,9 +9,6 @@ namespace Raptor
     /// </summary>
     public class ChecksumProvider
     {
-        private const string Key = "CHECKSUM_KEY_PLACEHOLDER";
-        // The same pattern RaptorDataAdapter.UpdateChecksum strips before hashing.
-        private static readonly Regex ChecksumRegex = new Regex(@"^\s*<Checksum\b[^>]*>\s*\r?\n?", RegexOptions.IgnoreCase | RegexOptions.Multiline);
         private static readonly ChecksumProvider instance = new ChecksumProvider();
 
         private ChecksumProvider()
@@ -29,7 +25,7 @@ namespace Raptor
         /// </summary>
         public static bool IsCheckSumValidationNeeded(string content)
         {
-            return content != null && ChecksumRegex.IsMatch(content.Replace("\r\n", "\n"));
+            return content != null && ChecksumCalculator.XmlLine.IsMatch(content.Replace("\r\n", "\n"));
         }
 
         /// <summary>
@@ -43,12 +39,12 @@ namespace Raptor
                 return true;
             }
             string stored = ChecksumCalculator.StoredChecksum(content);
-            return stored != "" && stored == ChecksumCalculator.ComputeChecksum(ChecksumCalculator.StripText(content), Key);
+            return stored != "" && stored == ChecksumCalculator.ComputeChecksum(ChecksumCalculator.StripText(content), ChecksumCalculator.PrivateKey);
         }
 
         public string GetEncryptedChecksum(byte[] content)
         {
-            return ChecksumCalculator.ComputeChecksum(Encoding.UTF8.GetString(content), Key);
+            return ChecksumCalculator.ComputeChecksum(Encoding.UTF8.GetString(content), ChecksumCalculator.PrivateKey);
         }
     }
 }

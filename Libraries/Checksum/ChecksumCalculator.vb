@@ -7,9 +7,9 @@
 Public Module ChecksumCalculator
 
     ' The key the program gives (modPlots.SetCheckSum).
-    Private Const PrivateKey As String = "CHECKSUM_KEY_PLACEHOLDER"
+    Public Const PrivateKey As String = "CHECKSUM_KEY_PLACEHOLDER"
 
-    Friend ReadOnly XmlLine As New Regex("^\s*<Checksum\b[^>]*>\s*\r?\n?", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
+    Public ReadOnly XmlLine As New Regex("^\s*<Checksum\b[^>]*>\s*\r?\n?", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
     Private ReadOnly LegacyLine As New Regex("^CHECKSUM=[^\n]*\n?", RegexOptions.Multiline)
     Private ReadOnly XmlValue As New Regex("<Checksum\b[^>]*\bvalue\s*=\s*""([^""]*)""", RegexOptions.IgnoreCase)
     Private ReadOnly LegacyValue As New Regex("^CHECKSUM=([^\r\n]*)", RegexOptions.Multiline)

@@ -11,7 +11,6 @@ Public Class TraceForm
 
     Public Event HideEvent As EventHandler
 
-    Private Const ChecksumKey As String = "CHECKSUM_KEY_PLACEHOLDER"
     Private Shared ReadOnly inv As CultureInfo = CultureInfo.InvariantCulture
 
     Private Class PointRow
@@ -168,7 +167,7 @@ Public Class TraceForm
         Next
         Dim text As String = If(doc IsNot Nothing, doc.OuterXml, String.Join(ChrW(10), lines))
         IO.File.WriteAllText(file, text, New UTF8Encoding(False))
-        If text.Contains("<Checksum") OrElse text.Contains("CHECKSUM=") Then Checksum.Tools.ResetChecksum(file, ChecksumKey)
+        If text.Contains("<Checksum") OrElse text.Contains("CHECKSUM=") Then Checksum.Tools.ResetChecksum(file, Checksum.ChecksumCalculator.PrivateKey)
         If file = fileName Then modified = False
     End Sub
 
