@@ -1,8 +1,8 @@
 /*
  * Stand-in for the Windows system DLLs kernel32.dll and user32.dll under Mono, for the
- * entry points the program's Declare statements name (003_ZalreRo/src/modPlots.vb):
+ * entry points the program calls through its Declare statements (003_ZalreRo/src/modPlots.vb):
  *   kernel32: GetTempPathA, GetTempFileNameA   (real work: temp folder, unique temp file)
- *   user32:   GetKeyState, GetKeyboardState     (no key state is to be had: nothing pressed)
+ *   user32:   GetKeyState                      (no key state is to be had: nothing pressed)
  * Built by win32.targets with gcc into libwin32stub.so; the assembly's .config maps
  * kernel32/user32 to it with <dllmap>.
  */
@@ -21,7 +21,7 @@ unsigned int GetTempPathA(unsigned int nBufferLength, char *lpBuffer)
     char path[4096];
     size_t len;
     if (dir == NULL || *dir == '\0')
-        dir = "/tmp";
+        dir = P_tmpdir;
     len = strlen(dir);
     if (len + 2 > sizeof(path))
         return 0;
@@ -36,9 +36,9 @@ unsigned int GetTempPathA(unsigned int nBufferLength, char *lpBuffer)
     return (unsigned int)len;
 }
 
-/* Forms <path><up to 3 prefix chars><hex>.TMP in lpTempFileName. With uUnique 0 it picks a
-   number whose file does not exist yet and creates that file empty; otherwise it only forms
-   the name. Returns the number used, or 0 on failure. */
+/* Forms <path><up to 3 prefix chars><hex>.TMP in lpTempFileName, with a number whose file does
+   not exist yet, and creates that file empty (what uUnique 0 asks for, the one value the
+   program passes). Returns the number used, or 0 on failure. */
 unsigned int GetTempFileNameA(const char *lpPathName, const char *lpPrefixString,
                               unsigned int uUnique, char *lpTempFileName)
 {
@@ -53,11 +53,6 @@ unsigned int GetTempFileNameA(const char *lpPathName, const char *lpPrefixString
         strncat(prefix, lpPrefixString, 3);
     plen = strlen(lpPathName);
     sep = (plen > 0 && (lpPathName[plen - 1] == '/' || lpPathName[plen - 1] == '\\')) ? "" : "/";
-
-    if (uUnique != 0) {
-        sprintf(lpTempFileName, "%s%s%s%X.TMP", lpPathName, sep, prefix, uUnique & 0xFFFF);
-        return uUnique;
-    }
     n = ((unsigned int)getpid() ^ (unsigned int)rand()) & 0xFFFF;
     for (tries = 0; tries < 0x10000; tries++, n = (n + 1) & 0xFFFF) {
         int fd;
@@ -80,11 +75,4 @@ short GetKeyState(int nVirtKey)
 {
     (void)nVirtKey;
     return 0;
-}
-
-/* The Declare passes a single byte by value, so there is no buffer to fill: all keys are up. */
-int GetKeyboardState(unsigned char pbKeyState)
-{
-    (void)pbKeyState;
-    return 1;
 }
