@@ -151,15 +151,14 @@ Public Class Preset
         GetMarker("DeltaMarker", markerName, value, point, power, state, Nothing)
     End Sub
 
-    Protected Function GetMarker(ByVal tag As String, ByVal markerName As String, ByRef value As Double, ByRef point As Single, ByRef power As Single, ByRef state As Integer, ByRef ref As Integer) As Boolean
+    Protected Sub GetMarker(ByVal tag As String, ByVal markerName As String, ByRef value As Double, ByRef point As Single, ByRef power As Single, ByRef state As Integer, ByRef ref As Integer)
         Dim e As XmlElement = Required("/Preset/MarkerPreset/" & tag & "[@Name='" & markerName & "']")
         value = Number(e, "Value")
         point = CSng(Number(e, "Point"))
         power = CSng(Number(e, "Power"))
         state = Integer.Parse(e.GetAttribute("State"), inv)
         If e.HasAttribute("Ref") Then ref = Integer.Parse(e.GetAttribute("Ref"), inv)
-        Return True
-    End Function
+    End Sub
 
     ''' <summary>False when the file holds no such line.</summary>
     Public Sub GetLimitLineVisibility(ByVal lineName As String, ByRef visible As Boolean)
