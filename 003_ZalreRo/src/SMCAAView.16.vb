@@ -272,16 +272,16 @@ Partial Public Class SMCAAView
         Dim reference_frequency As Double = MyData.Markers(0).Freq
         Dim reference_power As Double = MyData.Markers(0).Power
 
-        ' The X scale depends on the domain of channel 0: frequency values are written as they
-        ' are, and any other domain is multiplied by 1e6, so 0.25 becomes 250000.
+        ' The X scale depends on the domain of channel 0: frequency values are multiplied by 1e6,
+        ' so 2400 MHz becomes 2400000000, and any other domain is written as it is.
         Dim point_factor As Double = 1.0E+6
         Dim j As Integer
         Dim point_index As Integer = 0
 
         If raptorAdapter.GetTraceDomain(channel_number) = TraceDomain.Frequency Then
-            point_factor = 1.0
-        Else
             point_factor = 1.0E+6
+        Else
+            point_factor = 1.0
         End If
 
 

@@ -77,6 +77,13 @@ Public Class SMCAAViewTests
         Return file
     End Function
 
+    ''' <summary>A segmented upper line in place of the single one: 10 dB at 1 GHz, 20 dB from 2 to 3 GHz.</summary>
+    Private Shared Function Segmented(xml As String) As String
+        Return Regex.Replace(xml, "<LimitLineControl .*</LimitLineControl>",
+            "<LimitLineControl state=""ON"" activeLineMode=""SEGMENTED"" type=""UPPER""><Lines mode=""SEGMENTED"" count=""2"">" &
+            "<Line id=""0"" startX=""1000000000"" startY=""10"" stopX=""2000000000"" stopY=""20"" /><Line id=""1"" startX=""2000000000"" startY=""20"" stopX=""3000000000"" stopY=""20"" /></Lines></LimitLineControl>")
+    End Function
+
     ''' <summary>Writes a version 5 legacy key=value file: return loss from 1 to 3 GHz, S11 rows in millionths.</summary>
     Private Function WriteVna() As String
         Dim sb As New StringBuilder("APP_VER=V5.20" & vbCrLf & "ACTIVE_MEASUREMENT=4" & vbCrLf & "UI_DATA_POINTS=11" & vbCrLf & "FREQ_START=1000" & vbCrLf &
@@ -280,7 +287,7 @@ Public Class SMCAAViewTests
 
     <Fact>
     Public Sub SaveDataFileMenuRewritesTheFile()
-        view.LoadFromFile(WriteSmcaa())
+        view.LoadFromFile(WriteSmcaa(AddressOf Segmented))
         view.Title = "Feeder B"
 
         ClickMenu("MenuItem21")
@@ -289,6 +296,11 @@ Public Class SMCAAViewTests
         again.GetPreview(view.CurrentFileName)
         Assert.False(again.CheckSumFailed)
         Assert.Equal("Feeder B", again.sTitle)
+        ' Reopened, the marker and the segmented line are where they were.
+        Assert.True(view.LoadFromFile(view.CurrentFileName))
+        Assert.Equal(2000.0, view.SetMarker(1), 2)
+        Assert.Equal(3, view.NodeCount(0))
+        Assert.Equal(2000.0F, view.LimitNodeX(0, 1))
     End Sub
 
     ' Job 2: a tab-separated .txt trace (GHz, dB, degrees) is imported through LoadFromFile.
@@ -312,9 +324,7 @@ Public Class SMCAAViewTests
     ' Job 4: a segmented upper line; a click picks its first node, the node menus add, edit (frmNodeEdit) and level it.
     <Fact>
     Public Sub NodeMenusEditASegmentedLimitLine()
-        view.LoadFromFile(WriteSmcaa(Function(x) Regex.Replace(x, "<LimitLineControl .*</LimitLineControl>",
-            "<LimitLineControl state=""ON"" activeLineMode=""SEGMENTED"" type=""UPPER""><Lines mode=""SEGMENTED"" count=""2"">" &
-            "<Line id=""0"" startX=""1000000000"" startY=""10"" stopX=""2000000000"" stopY=""20"" /><Line id=""1"" startX=""2000000000"" startY=""20"" stopX=""3000000000"" stopY=""20"" /></Lines></LimitLineControl>")))
+        view.LoadFromFile(WriteSmcaa(AddressOf Segmented))
         Dim box As SMCAAView.GraphBox = view.GraphBoxes(0)
         Assert.True(box.bShowUpperLimit)
         Assert.Equal(3, view.NodeCount(0))
