@@ -208,7 +208,7 @@ Public Sub LoadLimitLinePreset()
                 Return SaveFileRaptorCAA(Filename)
             End If
         Else
-            Return False
+            Return SaveFileDietPepsi(Filename)
         End If
 
     End Function

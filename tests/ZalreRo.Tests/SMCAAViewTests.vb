@@ -175,7 +175,13 @@ Public Class SMCAAViewTests
 
     <Fact>
     Public Sub LoadsLegacyVnaFile()
-        Assert.True(view.LoadFromFile(WriteVna()))
+        Dim file As String = WriteVna()
+        view.LoadFromFile(file)
+        view.Title = "Feeder B"
+        ClickMenu("MenuItem21")
+
+        Assert.True(view.LoadFromFile(file))
+        Assert.Equal("Feeder B", view.sTitle)
 
         Assert.True(view.HaveData)
         Dim box As SMCAAView.GraphBox = view.GraphBoxes(0)
