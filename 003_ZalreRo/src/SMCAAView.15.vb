@@ -16,7 +16,7 @@ Partial Public Class SMCAAView
 #If CONFIG <> "ASCOM" Then
 
         ' Get Frequency / Distance ends from file
-        Dim ch As Integer = If(gBox.channelNumber > 1, 1, gBox.channelNumber)
+        Dim ch As Integer = If(gBox.channelNumber > 0 And raptorAdapter.TotalTraceCount > 1, 1, 0)
 
         If AppVersion >= 5 Then
             If gBox.GraphType = DrawModes.DistRL Or gBox.GraphType = DrawModes.DistSWR Then
@@ -141,8 +141,8 @@ Partial Public Class SMCAAView
     Private Sub RaptorVNAGetDefaultScaleFromFile(ByRef gBox As GraphBox, ByVal SetFromDefault As Boolean)
         ' Get Frequency / Distance ends from file
 #If CONFIG <> "ASCOM" Then
-        ' Channel numbers above 1 collapse to 1. Values of 1 or below pass through unchanged.
-        Dim ch As Integer = If(gBox.channelNumber > 1, 1, gBox.channelNumber)
+        ' Channel numbers above 0 collapse to 1, or to 0 when the file holds a single trace.
+        Dim ch As Integer = If(gBox.channelNumber > 0 And raptorAdapter.TotalTraceCount > 1, 1, 0)
 
         ' Freq, and Distance for the distance modes, must hold at least one point. UBound and
         ' index 0 assume a non-empty array.

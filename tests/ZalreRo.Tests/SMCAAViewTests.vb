@@ -411,7 +411,8 @@ Public Class SMCAAViewTests
         Assert.Contains("Measurement Parameters", report)
     End Sub
 
-    ' Job 10: PlotSetup sets the return-loss scale and smoothing; a click on the title edits it.
+    ' Job 10: PlotSetup sets the return-loss scale and smoothing and adds a VSWR graph for the
+    ' file's one trace; a click on the title edits it.
     <Fact>
     Public Sub PlotSetupAndTitleEditing()
         view.LoadFromFile(WriteSmcaa())
@@ -419,11 +420,14 @@ Public Class SMCAAViewTests
                      Sub(dlg)
                          dlg.Controls.Find("txtRLTop", True)(0).Text = "40"
                          CType(dlg.Controls.Find("chkSmoothing", True)(0), CheckBox).Checked = True
+                         CType(dlg.Controls.Find("chkVSWR", True)(0), CheckBox).Checked = True
                          dlg.AcceptButton.PerformClick()
                      End Sub)
         view.ShowEditDialog()
 
-        Assert.Equal(40.0F, view.GraphBoxes(0).MaxY)
+        Assert.Equal(modPlots.DrawModes.VSWR, view.GraphBoxes(0).GraphType)
+        Assert.Equal(2.0F, view.GraphBoxes(0).MaxY)
+        Assert.Equal(40.0F, view.GraphBoxes(1).MaxY)
         Assert.True(view.Controls("lblSmoothing").Visible)
 
         Dim title As Rectangle = CType(GetType(SMCAAView).GetField("titleBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(view), Rectangle)
