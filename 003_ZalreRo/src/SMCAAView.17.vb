@@ -66,7 +66,7 @@ Public Sub LoadLimitLinePreset()
                             ' Each of the four range comparisons must hold. If any one fails, this
                             ' line is only recorded as rejected, and its flag and values are left
                             ' unchanged.
-                            If (Not (GraphBox.MinX <= MinX And GraphBox.MaxX >= MaxX And GraphBox.MinY <= MinY And GraphBox.MaxY >= MaxY)) Then
+                            If (Not (GraphBox.MinX <= MinX And GraphBox.MaxX >= MaxX And Math.Min(GraphBox.MinY, GraphBox.MaxY) <= MinY And Math.Max(GraphBox.MinY, GraphBox.MaxY) >= MaxY)) Then
                                 LimitLineBound = True
                                 LimitLineBoundList(i) = LimitLine
                             Else

@@ -239,20 +239,26 @@ Public Class SMCAAViewTests
 
     <Fact>
     Public Sub LimitLinePresetMenusWriteAndReadBack()
-        view.LoadFromFile(WriteSmcaa())
-        Dim lim As String = IO.Path.Combine(dir, "limits.lim")
-        AnswerFileDialog(lim)
-        ClickMenu("menuSaveLimitLinePreset")
-        Assert.True(IO.File.Exists(lim))
+        ' Return loss drawn either way up: 30 dB at the top, or 0 dB at the top as the instrument saves it.
+        ' A refused preset's message is closed, so the test fails instead of waiting.
+        AnswerDialog(Function(f) f.Text = "Graph Limit Extends", Sub(dlg) dlg.Close())
+        For Each scale As String In {"Top=""30"" Bottom=""0""", "Top=""0"" Bottom=""30"""}
+            view.LoadFromFile(WriteSmcaa(Function(x) x.Replace("<Scale graph=""RLOS"" Top=""30"" Bottom=""0""", "<Scale graph=""RLOS"" " & scale)))
+            Dim lim As String = IO.Path.Combine(dir, "limits.lim")
+            AnswerFileDialog(lim)
+            ClickMenu("menuSaveLimitLinePreset")
+            Assert.True(IO.File.Exists(lim))
 
-        ClickMenu("menuUpperLimit")
-        view.LimitNodeY(0, 0) = 20
-        Assert.False(view.GraphBoxes(0).bShowUpperLimit)
-        AnswerFileDialog(lim)
-        ClickMenu("menuLoadLimitLinePreset")
+            ClickMenu("menuUpperLimit")
+            view.LimitNodeY(0, 0) = 20
+            Assert.False(view.GraphBoxes(0).bShowUpperLimit)
+            AnswerFileDialog(lim)
+            ClickMenu("menuLoadLimitLinePreset")
 
-        Assert.True(view.GraphBoxes(0).bShowUpperLimit)
-        Assert.Equal(15.0F, view.LimitNodeY(0, 0))
+            Assert.True(view.GraphBoxes(0).bShowUpperLimit)
+            Assert.Equal(15.0F, view.LimitNodeY(0, 0))
+            IO.File.Delete(lim)
+        Next
     End Sub
 
     <Fact>
