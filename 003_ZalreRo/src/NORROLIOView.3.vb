@@ -158,6 +158,7 @@ Partial Public Class SMCAAView
                 txtFocusShift.Left = -2 * txtFocusShift.Width
                 txtFocusShift.Visible = True
                 txtFocusShift.Focus()
+                txtMarkerEntry.Visible = False : lblUnits.Visible = False
                 SetUpControl()
             End If
         Else
@@ -180,6 +181,7 @@ Partial Public Class SMCAAView
                     ' Escape leaves the box without moving the marker.
                     txtFocusShift.Visible = True
                     txtFocusShift.Focus()
+                    txtMarkerEntry.Visible = False : lblUnits.Visible = False
                 Else
                     e.Handled = True
                 End If

@@ -48,6 +48,7 @@ Partial Public Class SMCAAView
                 'Input into this box is finished.  Enable mouse clicking & take focus away
                 txtFocusShift.Visible = True
                 txtFocusShift.Focus()
+                txtMarkerEntry.Visible = False : lblUnits.Visible = False
                 Exit Sub
             End If
 

@@ -285,6 +285,7 @@ Public Class SMCAAViewTests
         entry.Text = "2600"
         Raise("KeyPress", New KeyPressEventArgs(ChrW(13)), entry)
         Assert.Equal(2600.0, view.SetMarker(1), 2)
+        Assert.False(entry.Visible)
 
         GetType(SMCAAView).GetMethod("ProcessCmdKey", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(view, {New Message(), Keys.Right})
         Assert.True(view.SetMarker(1) > 2600)
