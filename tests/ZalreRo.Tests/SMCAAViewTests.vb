@@ -77,6 +77,13 @@ Public Class SMCAAViewTests
         Return file
     End Function
 
+    ''' <summary>A segmented upper line in place of the single one: 10 dB at 1 GHz, 20 dB from 2 to 3 GHz.</summary>
+    Private Shared Function Segmented(xml As String) As String
+        Return Regex.Replace(xml, "<LimitLineControl .*</LimitLineControl>",
+            "<LimitLineControl state=""ON"" activeLineMode=""SEGMENTED"" type=""UPPER""><Lines mode=""SEGMENTED"" count=""2"">" &
+            "<Line id=""0"" startX=""1000000000"" startY=""10"" stopX=""2000000000"" stopY=""20"" /><Line id=""1"" startX=""2000000000"" startY=""20"" stopX=""3000000000"" stopY=""20"" /></Lines></LimitLineControl>")
+    End Function
+
     ''' <summary>Writes a version 5 legacy key=value file: return loss from 1 to 3 GHz, S11 rows in millionths.</summary>
     Private Function WriteVna() As String
         Dim sb As New StringBuilder("APP_VER=V5.20" & vbCrLf & "ACTIVE_MEASUREMENT=4" & vbCrLf & "UI_DATA_POINTS=11" & vbCrLf & "FREQ_START=1000" & vbCrLf &
@@ -168,7 +175,13 @@ Public Class SMCAAViewTests
 
     <Fact>
     Public Sub LoadsLegacyVnaFile()
-        Assert.True(view.LoadFromFile(WriteVna()))
+        Dim file As String = WriteVna()
+        view.LoadFromFile(file)
+        view.Title = "Feeder B"
+        ClickMenu("MenuItem21")
+
+        Assert.True(view.LoadFromFile(file))
+        Assert.Equal("Feeder B", view.sTitle)
 
         Assert.True(view.HaveData)
         Dim box As SMCAAView.GraphBox = view.GraphBoxes(0)
@@ -226,20 +239,26 @@ Public Class SMCAAViewTests
 
     <Fact>
     Public Sub LimitLinePresetMenusWriteAndReadBack()
-        view.LoadFromFile(WriteSmcaa())
-        Dim lim As String = IO.Path.Combine(dir, "limits.lim")
-        AnswerFileDialog(lim)
-        ClickMenu("menuSaveLimitLinePreset")
-        Assert.True(IO.File.Exists(lim))
+        ' Return loss drawn either way up: 30 dB at the top, or 0 dB at the top as the instrument saves it.
+        ' A refused preset's message is closed, so the test fails instead of waiting.
+        AnswerDialog(Function(f) f.Text = "Graph Limit Extends", Sub(dlg) dlg.Close())
+        For Each scale As String In {"Top=""30"" Bottom=""0""", "Top=""0"" Bottom=""30"""}
+            view.LoadFromFile(WriteSmcaa(Function(x) x.Replace("<Scale graph=""RLOS"" Top=""30"" Bottom=""0""", "<Scale graph=""RLOS"" " & scale)))
+            Dim lim As String = IO.Path.Combine(dir, "limits.lim")
+            AnswerFileDialog(lim)
+            ClickMenu("menuSaveLimitLinePreset")
+            Assert.True(IO.File.Exists(lim))
 
-        ClickMenu("menuUpperLimit")
-        view.LimitNodeY(0, 0) = 20
-        Assert.False(view.GraphBoxes(0).bShowUpperLimit)
-        AnswerFileDialog(lim)
-        ClickMenu("menuLoadLimitLinePreset")
+            ClickMenu("menuUpperLimit")
+            view.LimitNodeY(0, 0) = 20
+            Assert.False(view.GraphBoxes(0).bShowUpperLimit)
+            AnswerFileDialog(lim)
+            ClickMenu("menuLoadLimitLinePreset")
 
-        Assert.True(view.GraphBoxes(0).bShowUpperLimit)
-        Assert.Equal(15.0F, view.LimitNodeY(0, 0))
+            Assert.True(view.GraphBoxes(0).bShowUpperLimit)
+            Assert.Equal(15.0F, view.LimitNodeY(0, 0))
+            IO.File.Delete(lim)
+        Next
     End Sub
 
     <Fact>
@@ -266,6 +285,7 @@ Public Class SMCAAViewTests
         entry.Text = "2600"
         Raise("KeyPress", New KeyPressEventArgs(ChrW(13)), entry)
         Assert.Equal(2600.0, view.SetMarker(1), 2)
+        Assert.False(entry.Visible)
 
         GetType(SMCAAView).GetMethod("ProcessCmdKey", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(view, {New Message(), Keys.Right})
         Assert.True(view.SetMarker(1) > 2600)
@@ -280,7 +300,7 @@ Public Class SMCAAViewTests
 
     <Fact>
     Public Sub SaveDataFileMenuRewritesTheFile()
-        view.LoadFromFile(WriteSmcaa())
+        view.LoadFromFile(WriteSmcaa(AddressOf Segmented))
         view.Title = "Feeder B"
 
         ClickMenu("MenuItem21")
@@ -289,6 +309,11 @@ Public Class SMCAAViewTests
         again.GetPreview(view.CurrentFileName)
         Assert.False(again.CheckSumFailed)
         Assert.Equal("Feeder B", again.sTitle)
+        ' Reopened, the marker and the segmented line are where they were.
+        Assert.True(view.LoadFromFile(view.CurrentFileName))
+        Assert.Equal(2000.0, view.SetMarker(1), 2)
+        Assert.Equal(3, view.NodeCount(0))
+        Assert.Equal(2000.0F, view.LimitNodeX(0, 1))
     End Sub
 
     ' Job 2: a tab-separated .txt trace (GHz, dB, degrees) is imported through LoadFromFile.
@@ -312,9 +337,7 @@ Public Class SMCAAViewTests
     ' Job 4: a segmented upper line; a click picks its first node, the node menus add, edit (frmNodeEdit) and level it.
     <Fact>
     Public Sub NodeMenusEditASegmentedLimitLine()
-        view.LoadFromFile(WriteSmcaa(Function(x) Regex.Replace(x, "<LimitLineControl .*</LimitLineControl>",
-            "<LimitLineControl state=""ON"" activeLineMode=""SEGMENTED"" type=""UPPER""><Lines mode=""SEGMENTED"" count=""2"">" &
-            "<Line id=""0"" startX=""1000000000"" startY=""10"" stopX=""2000000000"" stopY=""20"" /><Line id=""1"" startX=""2000000000"" startY=""20"" stopX=""3000000000"" stopY=""20"" /></Lines></LimitLineControl>")))
+        view.LoadFromFile(WriteSmcaa(AddressOf Segmented))
         Dim box As SMCAAView.GraphBox = view.GraphBoxes(0)
         Assert.True(box.bShowUpperLimit)
         Assert.Equal(3, view.NodeCount(0))
@@ -395,7 +418,8 @@ Public Class SMCAAViewTests
         Assert.Contains("Measurement Parameters", report)
     End Sub
 
-    ' Job 10: PlotSetup sets the return-loss scale and smoothing; a click on the title edits it.
+    ' Job 10: PlotSetup sets the return-loss scale and smoothing and adds a VSWR graph for the
+    ' file's one trace; a click on the title edits it.
     <Fact>
     Public Sub PlotSetupAndTitleEditing()
         view.LoadFromFile(WriteSmcaa())
@@ -403,11 +427,14 @@ Public Class SMCAAViewTests
                      Sub(dlg)
                          dlg.Controls.Find("txtRLTop", True)(0).Text = "40"
                          CType(dlg.Controls.Find("chkSmoothing", True)(0), CheckBox).Checked = True
+                         CType(dlg.Controls.Find("chkVSWR", True)(0), CheckBox).Checked = True
                          dlg.AcceptButton.PerformClick()
                      End Sub)
         view.ShowEditDialog()
 
-        Assert.Equal(40.0F, view.GraphBoxes(0).MaxY)
+        Assert.Equal(modPlots.DrawModes.VSWR, view.GraphBoxes(0).GraphType)
+        Assert.Equal(2.0F, view.GraphBoxes(0).MaxY)
+        Assert.Equal(40.0F, view.GraphBoxes(1).MaxY)
         Assert.True(view.Controls("lblSmoothing").Visible)
 
         Dim title As Rectangle = CType(GetType(SMCAAView).GetField("titleBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(view), Rectangle)
