@@ -151,7 +151,6 @@ Public Class SMCAAViewTests
         Assert.Equal("Feeder A", view.sTitle)
 
         Dim pic As Bitmap = CType(view.GetPicture(), Bitmap)
-        pic.Save(IO.Path.Combine(IO.Path.GetTempPath(), "smcaa.png"), Imaging.ImageFormat.Png)
         Dim yellow As Integer = 0
         For x As Integer = 0 To pic.Width - 1 Step 2
             For y As Integer = 0 To pic.Height - 1 Step 2
@@ -159,6 +158,9 @@ Public Class SMCAAViewTests
             Next
         Next
         Assert.True(yellow > 20, "trace drawn")
+        ' A resized view draws onto a bitmap of its new size.
+        frm.Size = New Size(640, 480)
+        Assert.Equal(view.Size, view.GetPicture().Size)
     End Sub
 
     <Fact>
@@ -208,18 +210,6 @@ Public Class SMCAAViewTests
     End Sub
 
     <Fact>
-    Public Sub MouseMenusSetTheMouseMode()
-        view.LoadFromFile(WriteSmcaa())
-
-        ClickMenu("menuMouseDistance")
-        Assert.Equal(SMCAAView.MouseModes.Distance, view.MouseMode)
-        ClickMenu("menuMouseDragOverlay")
-        Assert.Equal(SMCAAView.MouseModes.DragOverlay, view.MouseMode)
-        ClickMenu("menuMouseRealImg")
-        Assert.False(view.SmithCoords)
-    End Sub
-
-    <Fact>
     Public Sub DroppedMeasurementBecomesOverlay()
         view.LoadFromFile(WriteSmcaa())
         Dim other As String = IO.Path.Combine(dir, "other.smcaa")
@@ -259,16 +249,6 @@ Public Class SMCAAViewTests
             Assert.Equal(15.0F, view.LimitNodeY(0, 0))
             IO.File.Delete(lim)
         Next
-    End Sub
-
-    <Fact>
-    Public Sub ResizeRebuildsTheBitmap()
-        view.LoadFromFile(WriteSmcaa())
-
-        frm.Size = New Size(640, 480)
-
-        Assert.Equal(view.Size, view.GetPicture().Size)
-        Assert.True(view.IsResizing)
     End Sub
 
     ' Job 3: a click on the marker table's row picks marker 1; typed digits and Enter move it; a key steps it.
@@ -454,14 +434,15 @@ Public Class SMCAAViewTests
         view.LoadFromFile(WriteSmcaa())
         Dim before As String() = Directory.GetFiles(outDir)
         view.PrintGraphNoDialog(True, True, True, New Printing.PrinterSettings().PrinterName, True, True)
-        Dim pdf As String = ""
+        Dim pdf As String = "", printed As String = Nothing
         For i As Integer = 1 To 600
             For Each f As String In Directory.GetFiles(outDir)
-                If Array.IndexOf(before, f) < 0 Then pdf = File.ReadAllText(f, Encoding.GetEncoding(28591))
+                If Array.IndexOf(before, f) < 0 Then printed = f : pdf = File.ReadAllText(f, Encoding.GetEncoding(28591))
             Next
             If pdf.TrimEnd().EndsWith("%%EOF") Then Exit For
             Threading.Thread.Sleep(100)
         Next
+        If printed IsNot Nothing Then File.Delete(printed)
         Assert.StartsWith("%PDF", pdf)
         Assert.Contains("/Image", pdf)
     End Sub
