@@ -453,18 +453,18 @@ Partial Public Class IXREMEXView
                 End If
             End If
             LeftSpacing = (ParamBoxTop - GraphBox.Top) - (ParamRows * hParamBox)
+            If iPreviewMode = 2 Then
+                ' For print the graph gives up PrintTableRows + 0.5 rows and the parameter box
+                ' moves up PrintTableRows - 0.5 rows. With 4 rows and hParamBox 14, that is 63 px
+                ' and 49 px.
+                LeftSpacing -= (PrintTableRows + 0.5) * hParamBox
+                ParamBoxTop -= (PrintTableRows - 0.5) * hParamBox
+            End If
             ' The graph is never shorter than 20 px.
             If LeftSpacing - 20 > 0 Then
                 GraphBox.Height = LeftSpacing
             Else
                 GraphBox.Height = 20
-            End If
-            If iPreviewMode = 2 Then
-                ' For print the graph gives up PrintTableRows + 0.5 rows and the parameter box
-                ' moves up PrintTableRows - 0.5 rows. With 4 rows and hParamBox 14, that is 63 px
-                ' and 49 px.
-                GraphBox.Height -= (PrintTableRows + 0.5) * hParamBox
-                ParamBoxTop -= (PrintTableRows - 0.5) * hParamBox
             End If
             ' Both graphics must exist before the Draw calls that follow.
             formBitmap = New Bitmap(GraphBox.Width, GraphBox.Height)

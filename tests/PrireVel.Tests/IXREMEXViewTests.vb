@@ -102,4 +102,24 @@ Public Class IXREMEXViewTests
         Assert.Contains("/Image", pdf)
     End Sub
 
+    ' A full spectrum (six traces, its measurement window and the marker table) is laid out on
+    ' the default printer's landscape page. The page is drawn by a preview controller, as
+    ' libgdiplus may fault finalizing a bitmap drawn onto a printer page.
+    <Fact>
+    Public Sub FullSpectrumPrintsInLandscape()
+        Dim file = Samples.WriteMS276xA(Samples.TempFile("ixremex"))
+        Dim xml = IO.File.ReadAllText(file), trace = xml.Substring(xml.IndexOf("<Trace "), xml.IndexOf("</Traces>") - xml.IndexOf("<Trace "))
+        For n = 2 To 6
+            xml = xml.Replace("</Traces>", trace.Replace("Trace1", "Trace" & n) & "</Traces>")
+        Next
+        IO.File.WriteAllText(file, xml)
+        Dim v = Load(file)
+        IO.File.Delete(file)
+        Assert.True(v.bMeasurementWindow)
+        Dim preview As New Drawing.Printing.PreviewPrintController()
+        CType(Member(v, "MyDoc"), Drawing.Printing.PrintDocument).PrintController = preview
+        v.PrintGraphNoDialog(True, True, True, New Drawing.Printing.PrinterSettings().PrinterName, True, True)
+        Assert.Single(preview.GetPreviewPageInfo())
+    End Sub
+
 End Class
