@@ -119,6 +119,7 @@ Partial Public Class IXREMEXView
                     Me.bShowMarkerTable = True
                     Me.SetupMarkerTable()
                     Me.ResetMarkerAmpl()
+                    Me.UpdateMarkerTableValues()
                     Me.SetUpControl()
 
                 Else

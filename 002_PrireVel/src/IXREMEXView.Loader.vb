@@ -110,6 +110,7 @@ Partial Public Class IXREMEXView
             End If
         Next
         markerTable.DataSource = markerTableModel
+        UpdateMarkerTableValues()
         ReadLimitValuesTrace2()
         ReadMeasurementWindow()
 

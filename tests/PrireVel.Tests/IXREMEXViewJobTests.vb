@@ -134,11 +134,13 @@ Public Class IXREMEXViewJobTests
         IO.File.Delete(file) : IO.File.Delete(csv) : IO.File.Delete(jpg)
     End Sub
 
-    ' Job 17: a marker preset brings a moved marker back; a point edited in the trace editor is
-    ' shown once the editor closes.
+    ' Job 17: a marker preset brings a moved marker back, and marker 2's row (a delta marker on
+    ' marker 1) its delta; a point edited in the trace editor is shown once the editor closes.
     <Fact>
     Public Sub MarkerPresetAndTraceEditor()
         Dim file = Samples.WriteMS2710xA(Samples.TempFile("ixremex"))
+        Dim xml = Replace(IO.File.ReadAllText(file), "OFF""/><Setting id=""MarkerReference"" value=""0", "DELT""/><Setting id=""MarkerReference"" value=""1", 1, 1)
+        IO.File.WriteAllText(file, Replace(xml, "MarkerState"" value=""0", "MarkerState"" value=""1", 1, 1))
         Dim preset = Path.ChangeExtension(file, "xml")
         Dim v = Load(file)
         AnswerFile(preset)
@@ -147,6 +149,7 @@ Public Class IXREMEXViewJobTests
         AnswerFile(preset)
         Click(v, "menuLoadPreset")
         Assert.Equal(1000.0, v.Markers(0).Freq, 3)
+        Assert.Equal(0.0, CType(Member(v, "markerTableModel"), List(Of IXREMEX.MarkerInfo))(1).XValue, 3)
         Click(v, "menuTraceEditor")
         Assert.True(v.Locked)
         Dim editor As Form = Member(v, "traceForm")

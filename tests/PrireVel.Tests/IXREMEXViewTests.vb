@@ -17,16 +17,24 @@ Public Class IXREMEXViewTests
     End Function
 
     ' Each family's file is drawn with its trace, marker 1 in the marker table and the upper limit.
+    ' Marker 2, made a delta marker on marker 1, shows its delta (0 Hz, its own -55.5 dB) there.
     <Theory>
     <InlineData("Port", "MS27102A", Nothing)>
     <InlineData("Modes", "MS2760A", Nothing)>
     <InlineData("Modes", "MS2090A", "0")>
     Public Sub LoadsEachFamilyAndDrawsIt(layout As String, model As String, sum As String)
         Dim file = Samples.Write(Samples.TempFile(If(sum Is Nothing, "ixremex", "fmspa")), layout, model, sum)
+        Dim xml = Replace(IO.File.ReadAllText(file), "OFF""/><Setting id=""MarkerReference"" value=""0", "DELT""/><Setting id=""MarkerReference"" value=""1", 1, 1)
+        IO.File.WriteAllText(file, Replace(xml, "MarkerState"" value=""0", "MarkerState"" value=""1", 1, 1))
+        If sum IsNot Nothing Then Checksum.Tools.ResetChecksum(file, "CHECKSUM_KEY_PLACEHOLDER")
         Dim v = Load(file)
         Assert.True(v.HaveData)
         Assert.Equal(1000.0, v.Markers(0).Freq, 6)
         Assert.Equal(-55.5, v.Markers(0).Power, 6)
+        Dim delta = CType(Member(v, "markerTableModel"), List(Of IXREMEX.MarkerInfo))(1)
+        Assert.Equal(IXREMEX.MarkerMode.Delta, delta.MarkerMode)
+        Assert.Equal(0.0, delta.XValue, 6)
+        Assert.Equal(-55.5, delta.YValue, 6)
         Assert.Equal(2, v.LimitNodeCount(0))
         Assert.Equal(-30.0F, v.LimitLines(0, 1, 1))
         Assert.True(Pixels(v, Yellow) > 100)
