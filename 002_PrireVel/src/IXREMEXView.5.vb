@@ -615,7 +615,7 @@ Partial Public Class IXREMEXView
                 ' If the file holds only one occurrence, Current becomes 0 and "- -" is returned.
                 Current = InStr(Current + 1, TraceData, (sPName & "="), vbTextCompare)
             End If
-            While Current > 0
+            While Current > 1
                 If (Mid(TraceData, Current - 1, 1) < " ") Then
                     Exit While
                 End If

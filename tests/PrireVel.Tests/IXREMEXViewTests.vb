@@ -44,13 +44,13 @@ Public Class IXREMEXViewTests
     End Sub
 
     ' Key=value text (a .lim file, or legacy text) opens on its own: its limit line over a
-    ' hidden placeholder trace. A value on the first line is not read, so a header line leads.
+    ' hidden placeholder trace. The key on the first line is read too.
     <Theory>
     <InlineData("lim")>
     <InlineData("ixremex")>
     Public Sub KeyValueTextLoadsItsLimitLine(ext As String)
         Dim text = Samples.TempFile(ext)
-        IO.File.WriteAllText(text, "# Limit" & vbCrLf & "LIM_LFLAGS_UP-1=4" & vbCrLf & "LIM_NUMPTS_UP-1=3" & vbCrLf & "LIM_FREQNC_UP0=950" & vbCrLf &
+        IO.File.WriteAllText(text, "LIM_LFLAGS_UP-1=4" & vbCrLf & "LIM_NUMPTS_UP-1=3" & vbCrLf & "LIM_FREQNC_UP0=950" & vbCrLf &
             "LIM_FREQNC_UP1=1000" & vbCrLf & "LIM_FREQNC_UP2=1050" & vbCrLf & "LIM_MAGNTD_UP0=-20" & vbCrLf &
             "LIM_MAGNTD_UP1=-25" & vbCrLf & "LIM_MAGNTD_UP2=-20" & vbCrLf)
         Dim v = Load(text)
