@@ -374,7 +374,7 @@ Partial Public Class IXREMEXView
                 formGraphics.FillRectangle(MyBrush, MyR)
 
                 If Annotations(i).Coords Then
-                    ssText = Format(GetPowerFromFreq(f) * iMul, "#0.000") & sUnits & " " & ScaleFrequency(f, 6, False)
+                    ssText = Format(GetPowerFromFreq(f) * iMul, "#0.000") & sUnits & " " & ScaleFrequency(f * 1000000, 6, False)
                     ssText = ssText & vbNewLine & Annotations(i).Text
                 Else
                     ssText = Annotations(i).Text
