@@ -17,16 +17,24 @@ Public Class IXREMEXViewTests
     End Function
 
     ' Each family's file is drawn with its trace, marker 1 in the marker table and the upper limit.
+    ' Marker 2, made a delta marker on marker 1, shows its delta (0 Hz, its own -55.5 dB) there.
     <Theory>
     <InlineData("Port", "MS27102A", Nothing)>
     <InlineData("Modes", "MS2760A", Nothing)>
     <InlineData("Modes", "MS2090A", "0")>
     Public Sub LoadsEachFamilyAndDrawsIt(layout As String, model As String, sum As String)
         Dim file = Samples.Write(Samples.TempFile(If(sum Is Nothing, "ixremex", "fmspa")), layout, model, sum)
+        Dim xml = Replace(IO.File.ReadAllText(file), "OFF""/><Setting id=""MarkerReference"" value=""0", "DELT""/><Setting id=""MarkerReference"" value=""1", 1, 1)
+        IO.File.WriteAllText(file, Replace(xml, "MarkerState"" value=""0", "MarkerState"" value=""1", 1, 1))
+        If sum IsNot Nothing Then Checksum.Tools.ResetChecksum(file, "CHECKSUM_KEY_PLACEHOLDER")
         Dim v = Load(file)
         Assert.True(v.HaveData)
         Assert.Equal(1000.0, v.Markers(0).Freq, 6)
         Assert.Equal(-55.5, v.Markers(0).Power, 6)
+        Dim delta = CType(Member(v, "markerTableModel"), List(Of IXREMEX.MarkerInfo))(1)
+        Assert.Equal(IXREMEX.MarkerMode.Delta, delta.MarkerMode)
+        Assert.Equal(0.0, delta.XValue, 6)
+        Assert.Equal(-55.5, delta.YValue, 6)
         Assert.Equal(2, v.LimitNodeCount(0))
         Assert.Equal(-30.0F, v.LimitLines(0, 1, 1))
         Assert.True(Pixels(v, Yellow) > 100)
@@ -36,13 +44,13 @@ Public Class IXREMEXViewTests
     End Sub
 
     ' Key=value text (a .lim file, or legacy text) opens on its own: its limit line over a
-    ' hidden placeholder trace. A value on the first line is not read, so a header line leads.
+    ' hidden placeholder trace. The key on the first line is read too.
     <Theory>
     <InlineData("lim")>
     <InlineData("ixremex")>
     Public Sub KeyValueTextLoadsItsLimitLine(ext As String)
         Dim text = Samples.TempFile(ext)
-        IO.File.WriteAllText(text, "# Limit" & vbCrLf & "LIM_LFLAGS_UP-1=4" & vbCrLf & "LIM_NUMPTS_UP-1=3" & vbCrLf & "LIM_FREQNC_UP0=950" & vbCrLf &
+        IO.File.WriteAllText(text, "LIM_LFLAGS_UP-1=4" & vbCrLf & "LIM_NUMPTS_UP-1=3" & vbCrLf & "LIM_FREQNC_UP0=950" & vbCrLf &
             "LIM_FREQNC_UP1=1000" & vbCrLf & "LIM_FREQNC_UP2=1050" & vbCrLf & "LIM_MAGNTD_UP0=-20" & vbCrLf &
             "LIM_MAGNTD_UP1=-25" & vbCrLf & "LIM_MAGNTD_UP2=-20" & vbCrLf)
         Dim v = Load(text)
@@ -100,6 +108,26 @@ Public Class IXREMEXViewTests
         IO.File.Delete(file)
         Assert.StartsWith("%PDF", pdf)
         Assert.Contains("/Image", pdf)
+    End Sub
+
+    ' A full spectrum (six traces, its measurement window and the marker table) is laid out on
+    ' the default printer's landscape page. The page is drawn by a preview controller, as
+    ' libgdiplus may fault finalizing a bitmap drawn onto a printer page.
+    <Fact>
+    Public Sub FullSpectrumPrintsInLandscape()
+        Dim file = Samples.WriteMS276xA(Samples.TempFile("ixremex"))
+        Dim xml = IO.File.ReadAllText(file), trace = xml.Substring(xml.IndexOf("<Trace "), xml.IndexOf("</Traces>") - xml.IndexOf("<Trace "))
+        For n = 2 To 6
+            xml = xml.Replace("</Traces>", trace.Replace("Trace1", "Trace" & n) & "</Traces>")
+        Next
+        IO.File.WriteAllText(file, xml)
+        Dim v = Load(file)
+        IO.File.Delete(file)
+        Assert.True(v.bMeasurementWindow)
+        Dim preview As New Drawing.Printing.PreviewPrintController()
+        CType(Member(v, "MyDoc"), Drawing.Printing.PrintDocument).PrintController = preview
+        v.PrintGraphNoDialog(True, True, True, New Drawing.Printing.PrinterSettings().PrinterName, True, True)
+        Assert.Single(preview.GetPreviewPageInfo())
     End Sub
 
 End Class
