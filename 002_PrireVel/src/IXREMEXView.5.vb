@@ -371,6 +371,9 @@ Partial Public Class IXREMEXView
         GraphBox.Left = 6 * Multiplier
         ' Nothing is sized or drawn when the target is 10 px or less in either direction.
         If MyTarget.Width > 10 And MyTarget.Height > 10 Then
+            ' The last layout's graphics are released before their bitmaps are replaced, so none
+            ' is finalized after its bitmap (which ends the program under libgdiplus).
+            If ctlGraphics IsNot Nothing Then ctlGraphics.Dispose() : formGraphics.Dispose()
             ctlBitmap = New Bitmap(MyTarget.Width, MyTarget.Height)
             ' These fonts are built only to measure line heights and are disposed straight after.
             TickXF = New Font("Arial", Multiplier)

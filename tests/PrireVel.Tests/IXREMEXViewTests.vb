@@ -88,33 +88,12 @@ Public Class IXREMEXViewTests
         IO.File.Delete(file)
     End Sub
 
-    ' Prints through the view's own print path to the default printer, the CUPS-PDF stand-in
+    ' A full spectrum (six traces, its measurement window and the marker table) prints through
+    ' the view's own print path, in landscape, to the default printer, the CUPS-PDF stand-in
     ' (stubs/printer/setup.sh): a complete PDF holding the drawn spectrum must come out.
     <Fact>
-    Public Sub PrintWritesAPageToTheDefaultPrinter()
+    Public Sub FullSpectrumPrintsToTheDefaultPrinter()
         Const outDir As String = "/var/spool/cups-pdf/out"
-        Dim file = Samples.WriteMS2710xA(Samples.TempFile("ixremex"))
-        Dim v = Load(file)
-        Dim before = Directory.GetFiles(outDir)
-        v.PrintGraphNoDialog(True, True, True, New Drawing.Printing.PrinterSettings().PrinterName, True, True)
-        Dim pdf = ""
-        For i = 1 To 600
-            For Each f In Directory.GetFiles(outDir)
-                If Array.IndexOf(before, f) < 0 Then pdf = IO.File.ReadAllText(f, System.Text.Encoding.GetEncoding(28591))
-            Next
-            If pdf.TrimEnd().EndsWith("%%EOF") Then Exit For
-            Threading.Thread.Sleep(100)
-        Next
-        IO.File.Delete(file)
-        Assert.StartsWith("%PDF", pdf)
-        Assert.Contains("/Image", pdf)
-    End Sub
-
-    ' A full spectrum (six traces, its measurement window and the marker table) is laid out on
-    ' the default printer's landscape page. The page is drawn by a preview controller, as
-    ' libgdiplus may fault finalizing a bitmap drawn onto a printer page.
-    <Fact>
-    Public Sub FullSpectrumPrintsInLandscape()
         Dim file = Samples.WriteMS276xA(Samples.TempFile("ixremex"))
         Dim xml = IO.File.ReadAllText(file), trace = xml.Substring(xml.IndexOf("<Trace "), xml.IndexOf("</Traces>") - xml.IndexOf("<Trace "))
         For n = 2 To 6
@@ -124,10 +103,19 @@ Public Class IXREMEXViewTests
         Dim v = Load(file)
         IO.File.Delete(file)
         Assert.True(v.bMeasurementWindow)
-        Dim preview As New Drawing.Printing.PreviewPrintController()
-        CType(Member(v, "MyDoc"), Drawing.Printing.PrintDocument).PrintController = preview
+        Dim before = Directory.GetFiles(outDir)
         v.PrintGraphNoDialog(True, True, True, New Drawing.Printing.PrinterSettings().PrinterName, True, True)
-        Assert.Single(preview.GetPreviewPageInfo())
+        Dim pdf = "", printed As String = Nothing
+        For i = 1 To 600
+            For Each f In Directory.GetFiles(outDir)
+                If Array.IndexOf(before, f) < 0 Then printed = f : pdf = IO.File.ReadAllText(f, System.Text.Encoding.GetEncoding(28591))
+            Next
+            If pdf.TrimEnd().EndsWith("%%EOF") Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        If printed IsNot Nothing Then IO.File.Delete(printed)
+        Assert.StartsWith("%PDF", pdf)
+        Assert.Contains("/Image", pdf)
     End Sub
 
 End Class
