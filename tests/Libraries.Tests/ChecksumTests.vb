@@ -1,6 +1,6 @@
 Public Class ChecksumTests
 
-    Private Const Key As String = "CHECKSUM_KEY_PLACEHOLDER"
+    Private Const Key As String = Checksum.ChecksumCalculator.PrivateKey
 
     Private Shared Function Verify(file As String) As Boolean
         Dim tmp As String = Path.GetTempFileName()

@@ -26,7 +26,7 @@ Public Class IXREMEXViewTests
         Dim file = Samples.Write(Samples.TempFile(If(sum Is Nothing, "ixremex", "fmspa")), layout, model, sum)
         Dim xml = Replace(IO.File.ReadAllText(file), "OFF""/><Setting id=""MarkerReference"" value=""0", "DELT""/><Setting id=""MarkerReference"" value=""1", 1, 1)
         IO.File.WriteAllText(file, Replace(xml, "MarkerState"" value=""0", "MarkerState"" value=""1", 1, 1))
-        If sum IsNot Nothing Then Checksum.Tools.ResetChecksum(file, "CHECKSUM_KEY_PLACEHOLDER")
+        If sum IsNot Nothing Then Checksum.Tools.ResetChecksum(file, Checksum.ChecksumCalculator.PrivateKey)
         Dim v = Load(file)
         Assert.True(v.HaveData)
         Assert.Equal(1000.0, v.Markers(0).Freq, 6)

@@ -36,7 +36,7 @@ Public Class MeasurementWindowTests
         Dim sum = If(model = "MS2090A", "0", Nothing)
         Dim file = Samples.Write(Samples.TempFile(If(sum Is Nothing, "ixremex", "fmspa")), layout, model, sum, S("DisplayMeasurement", display))
         IO.File.WriteAllText(file, IO.File.ReadAllText(file).Replace(NoSem, section))
-        If sum IsNot Nothing Then Checksum.Tools.ResetChecksum(file, "CHECKSUM_KEY_PLACEHOLDER")
+        If sum IsNot Nothing Then Checksum.Tools.ResetChecksum(file, Checksum.ChecksumCalculator.PrivateKey)
         Dim v As New IXREMEXView() With {.bShowMessages = False, .Size = New Size(800, 600)}
         v.LoadFromFile(file)
 

@@ -82,7 +82,7 @@ Public Module Samples
             "<Header><Model value=""" & model & """/><TimeStamp year=""2024"" month=""1"" day=""2"" hour=""3"" minute=""4"" second=""5""/></Header>" &
             "<Application><Settings>" & Setting("ImpedanceMatchingDevice", "M50") & "</Settings>" & body & "</Application>" & vbCrLf &
             "</Rendalor>" & vbCrLf)
-        If sum IsNot Nothing Then Checksum.Tools.ResetChecksum(file, "CHECKSUM_KEY_PLACEHOLDER")
+        If sum IsNot Nothing Then Checksum.Tools.ResetChecksum(file, Checksum.ChecksumCalculator.PrivateKey)
         Return file
     End Function
 
