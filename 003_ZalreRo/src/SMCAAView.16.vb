@@ -366,8 +366,9 @@ Partial Public Class SMCAAView
         LimitLineControl1.ShowLowerLimit = Me.GraphBoxes(0).bShowLowerLimit
 
 
+        ' Limit nodes are written x1e6 in every domain, as ReadLimitValuesRaptor divides them back.
         For j = 0 To GraphBoxes(0).LimitNodeCount(0) - 1
-            Dim abscissa As Double = GraphBoxes(0).LimitLines(0, 0, j) * point_factor
+            Dim abscissa As Double = GraphBoxes(0).LimitLines(0, 0, j) * 1.0E+6
             Dim ordinate As Double = GraphBoxes(0).LimitLines(0, 1, j)
             Console.WriteLine("Upper Limit points:  {0}: {1}, {2}", j, abscissa, ordinate)
             ' Points are stored flattened as x, y, x, y, ...
@@ -377,7 +378,7 @@ Partial Public Class SMCAAView
 
         'LOWER LIMIT
         For j = 0 To GraphBoxes(0).LimitNodeCount(1) - 1
-            Dim abscissa As Double = GraphBoxes(0).LimitLines(1, 0, j) * point_factor
+            Dim abscissa As Double = GraphBoxes(0).LimitLines(1, 0, j) * 1.0E+6
             Dim ordinate As Double = GraphBoxes(0).LimitLines(1, 1, j)
             Console.WriteLine("Lower Limit points:  {0}: {1}, {2}", j, abscissa, ordinate)
             lowerLimitPoints1.AddRange(New Double() {abscissa, ordinate})

@@ -8,7 +8,7 @@ namespace Raptor
     /// <summary>
     /// The upper and lower limit lines of one trace's graph. Point lists are flat x, y, x, y, ...
     /// nodes; setting a list or a show flag rewrites the XML nodes, so SaveAs keeps it.
-    /// A single line has no x in the file and spans the sweep's start to stop.
+    /// A single line without x in the file spans the sweep's start to stop.
     /// </summary>
     public class LimitLineControl
     {
@@ -157,19 +157,18 @@ namespace Raptor
             return points;
         }
 
-        /// <summary>One line between each two neighbouring nodes; a single line keeps no x.</summary>
+        /// <summary>One line between each two neighbouring nodes, each with its x.</summary>
         private void WritePoints(string type, LineMode mode, List<double> points)
         {
             var lines = Lines(type, mode, true);
             var result = new List<RendalorApplicationModesModeTraceLimitsLimitLimitLineControlLinesLine>();
-            bool withX = mode == LineMode.Segments;
             for (int i = 0; i + 3 < points.Count; i += 2)
             {
                 result.Add(new RendalorApplicationModesModeTraceLimitsLimitLimitLineControlLinesLine
                 {
                     id = (byte)result.Count,
-                    startX = points[i], startXSpecified = withX, startY = points[i + 1],
-                    stopX = points[i + 2], stopXSpecified = withX, stopY = points[i + 3],
+                    startX = points[i], startXSpecified = true, startY = points[i + 1],
+                    stopX = points[i + 2], stopXSpecified = true, stopY = points[i + 3],
                 });
             }
             lines.Line = result.ToArray();

@@ -294,6 +294,21 @@ Public Class SMCAAViewTests
         Assert.Equal(2000.0, view.SetMarker(1), 2)
         Assert.Equal(3, view.NodeCount(0))
         Assert.Equal(2000.0F, view.LimitNodeX(0, 1))
+
+        ' So are a DTF file's segmented line (0, 25 and 50 m) and a node added to a single line.
+        view.LoadFromFile(WriteSmcaa(Function(x) Segmented(x).Replace("""FREQ""", """DIST""").Replace("value=""RLOS", "value=""DTFR").
+            Replace("Limit graph=""RLOS", "Limit graph=""DTFR").Replace("X=""1000000000", "X=""0").Replace("X=""2000000000", "X=""25000000").Replace("X=""3000000000", "X=""50000000")))
+        ClickMenu("MenuItem21")
+        Assert.True(view.LoadFromFile(view.CurrentFileName))
+        Assert.Equal(25.0F, view.LimitNodeX(0, 1))
+        view.LoadFromFile(WriteSmcaa())
+        Dim box As SMCAAView.GraphBox = view.GraphBoxes(0)
+        Click(MouseButtons.Left, box.Location.Left + 1, box.Location.Top + CInt((15 - box.MaxY) * box.Location.Height / (box.MinY - box.MaxY)))
+        ClickMenu("menuAddNode")
+        ClickMenu("MenuItem21")
+        Assert.True(view.LoadFromFile(view.CurrentFileName))
+        Assert.Equal(3, view.NodeCount(0))
+        Assert.Equal(2000.0F, view.LimitNodeX(0, 1))
     End Sub
 
     ' Job 2: a tab-separated .txt trace (GHz, dB, degrees) is imported through LoadFromFile.
