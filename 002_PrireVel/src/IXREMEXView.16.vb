@@ -693,7 +693,8 @@ Partial Public Class IXREMEXView
         If use IsNot Nothing Then
             ' 0 is stored for Line and 1 for any other type.
             use.SetValue("Marker Type", IIf(iMarkerType = MarkerTypes.Line, 0, 1))
-            use.Close()
+            ' Flush, not Close: under Mono, closing this second writable handle marks the view's key deleted.
+            use.Flush()
         End If
 
     End Sub

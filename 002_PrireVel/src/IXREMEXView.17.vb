@@ -472,8 +472,8 @@ Partial Public Class IXREMEXView
             ' - Assign a string value to the key.
             regKey.SetValue("Operator Name", sNewOperatorName)
 
-            ' - Close the key.
-            regKey.Close()
+            ' - Flush, not Close: under Mono, closing this second writable handle marks the view's key deleted.
+            regKey.Flush()
          Catch ex As System.Exception
             ' Do nothing
          End Try
@@ -500,8 +500,8 @@ Partial Public Class IXREMEXView
             ' - Assign a string value to the key.
             regKey.SetValue("Tower Name", sNewTowerName)
 
-            ' - Close the key.
-            regKey.Close()
+            ' - Flush, not Close: under Mono, closing this second writable handle marks the view's key deleted.
+            regKey.Flush()
          Catch ex As System.Exception
             ' Do nothing
          End Try

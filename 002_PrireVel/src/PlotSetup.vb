@@ -190,7 +190,8 @@ Public Class PlotSetup
         Dim Key As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\CYRIREX\CurrentApp", True)
         ' Stored as 0 for Line and 1 for any other type.
         Key.SetValue("Marker Type", IIf(iMarkerType = MarkerTypes.Line, 0, 1))
-        Key.Close()
+        ' Flush, not Close: under Mono, closing this second writable handle marks the view's key deleted.
+        Key.Flush()
 
         DialogResult = System.Windows.Forms.DialogResult.OK
         Me.Close()

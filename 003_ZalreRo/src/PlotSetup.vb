@@ -442,7 +442,8 @@ Public Class PlotSetup
         ' and 1 for triangle. The key is opened writable.
         Dim key As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\CYRIREX\CurrentApp", True)
         key.SetValue("Marker Type", IIf(iMarkerType = 0, 0, 1))
-        key.Close()
+        ' Flush, not Close: under Mono, closing this second writable handle marks the view's key deleted.
+        key.Flush()
 
         'Distance Units
         If RadioTime.Checked = True Then

@@ -431,6 +431,14 @@ Public Class SMCAAViewTests
         Assert.Equal(2.0F, view.GraphBoxes(0).MaxY)
         Assert.Equal(40.0F, view.GraphBoxes(1).MaxY)
         Assert.True(view.Controls("lblSmoothing").Visible)
+        ' The view's registry key still takes the tower name after the dialog's OK.
+        AnswerDialog(Function(f) f.Text = "Enter Tower Name",
+                     Sub(dlg)
+                         dlg.Controls.OfType(Of TextBox)().First().Text = "Tower 7"
+                         dlg.AcceptButton.PerformClick()
+                     End Sub)
+        ClickMenu("MenuItem20")
+        Assert.Equal("Tower 7", view.sTowerName)
 
         Dim title As Rectangle = CType(GetType(SMCAAView).GetField("titleBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(view), Rectangle)
         AnswerDialog(Function(f) f.Text = "Enter Title",
