@@ -364,6 +364,7 @@ Partial Public Class IXREMEXView
          If markerTableModel(item.Tag - 1).MarkerMode = IXREMEX.MarkerMode.Off Then
             markerTableModel(item.Tag - 1).MarkerMode = IXREMEX.MarkerMode.Position
          End If
+         UpdateMarkerTableValues()
          markerTable.NotifyDataSourceChanged()
          AutoRedraw = True
       End If
@@ -400,6 +401,7 @@ Partial Public Class IXREMEXView
          If markerTableModel(imkrref).MarkerMode = IXREMEX.MarkerMode.Off Then
             markerTableModel(imkrref).MarkerMode = IXREMEX.MarkerMode.Position
          End If
+         UpdateMarkerTableValues()
          markerTable.NotifyDataSourceChanged()
          AutoRedraw = True
       End If

@@ -63,7 +63,8 @@ Public Class MainFormTests
     End Sub
 
     ' The Marker menu runs the shown view's peak and valley searches on marker 1, which lands on
-    ' the sample's highest and lowest point (MHz).
+    ' the sample's highest and lowest point (MHz). The spectrum sample's marker 2, a delta marker
+    ' on marker 1, keeps its table row at the new difference.
     <Theory>
     <InlineData("cable.smcaa", 2200.0, 1865.0)>
     <InlineData("spectrum.fmspa", 998.0, 1046.0)>
@@ -75,6 +76,10 @@ Public Class MainFormTests
             Dim marker As MenuItem = form.Menu.MenuItems(1)
             marker.MenuItems(0).MenuItems(0).PerformClick()
             Assert.Equal(peak, CDbl(view.SetMarker(1)), 3)
+            If TypeOf view Is PrireVel.IXREMEXView Then
+                Dim rows As List(Of PrireVel.IXREMEX.MarkerInfo) = view.GetType().GetField("markerTableModel", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(view)
+                Assert.Equal(1020.0 - peak, rows(1).XValue, 3)
+            End If
             marker.MenuItems(2).MenuItems(0).PerformClick()
             Assert.Equal(valley, CDbl(view.SetMarker(1)), 3)
         End Using
