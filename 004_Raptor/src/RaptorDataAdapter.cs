@@ -246,9 +246,9 @@ namespace Raptor
             // An unmapped unit string throws KeyNotFoundException. A missing setting yields " ",
             // which is also unmapped.
             get { return unitMapping.GetValue(GetAppModeSetting<string>("DistanceUnits")); }
-            // Changes only the stored unit string. distanceScale is computed once at load, so
-            // StartDistance and StopDistance keep using the old scale afterwards.
-            set { SetAppModeSetting<string>("DistanceUnits", unitMapping.GetKey(value)); }
+            // Changes the stored unit string and recomputes distanceScale, so StartDistance and
+            // StopDistance use the new scale afterwards.
+            set { SetAppModeSetting<string>("DistanceUnits", unitMapping.GetKey(value)); SetupParameters(); }
         }
 
         /// <summary>
@@ -1516,9 +1516,10 @@ namespace Raptor
                         csvBuilder.AppendLine();
                         csvBuilder.AppendLine("Limits");
                         string prefix = "";
-                        // No line break follows the domain row, so the first "Limit" heading is
-                        // appended on the same line.
+                        // The domain row ends with a line break, so the first "Limit" heading
+                        // starts on its own line.
                         csvBuilder.AppendFormat(prefix + "domain" + markerDelimiter + trace.Limits.domain);
+                        csvBuilder.AppendLine();
                         foreach (RendalorApplicationModesModeTraceLimitsLimit limit in trace.Limits.Limit)
                         {
                             csvBuilder.AppendLine("Limit");

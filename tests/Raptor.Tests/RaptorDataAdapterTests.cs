@@ -72,6 +72,7 @@ $@"<?xml version=""1.0"" encoding=""utf-8""?>
           <Setting id=""ActiveTrace"" value=""1"" />
           <Setting id=""DistanceUnits"" value=""{units}"" />
           <Setting id=""PropVelocity"" value=""0.8"" />
+          <Setting id=""StopDistance"" value=""10"" />
         </Settings>
         <Ports><Port name=""Port1""><Settings><Setting id=""PortSourcePowerRange"" value=""HIGH"" /></Settings></Port></Ports>
         <Traces>
@@ -138,6 +139,7 @@ $@"<?xml version=""1.0"" encoding=""utf-8""?>
     {
         var a = RaptorDataAdapter.CreateFromFile(Write(Xml()));
         a.DistanceUnits = DistanceUnits.Feet;
+        Assert.Equal(32.8084, a.StopDistance, 6);
         a.PropagationVelocity = 0.7;
         var marker = a.GetMarkerSettings(0, 1 - 1);
         marker.Type = MarkerSettings.MarkerType.DELTA;

@@ -385,6 +385,7 @@ Public Class SMCAAViewTests
         ClickMenu("menuCopy2Clip")
 
         Assert.Contains("1000", IO.File.ReadAllText(f(".csv")))
+        Assert.Contains("Limit", IO.File.ReadAllLines(f(".csv")))
         Assert.Contains("# MHz S", IO.File.ReadAllText(f(".s2p")))
         Assert.StartsWith("FREQ_START=1000000000", IO.File.ReadAllText(f(".dat")))
         Assert.Equal(IO.File.ReadAllText(view.CurrentFileName), Clipboard.GetText())
