@@ -1,6 +1,6 @@
 /*
  * Stand-in for the Windows system DLLs kernel32.dll and user32.dll under Mono, for the
- * entry points the program calls through its Declare statements (003_ZalreRo/src/modPlots.vb):
+ * entry points the program calls through its Declare statements (ZalreRo/modPlots.vb):
  *   kernel32: GetTempPathA, GetTempFileNameA   (real work: temp folder, unique temp file)
  *   user32:   GetKeyState                      (no key state is to be had: nothing pressed)
  * Built by win32.targets with gcc into libwin32stub.so; the assembly's .config maps
