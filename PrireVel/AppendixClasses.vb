@@ -1,4 +1,4 @@
-' Items of the Appendix (RendalorAppendix in Rendalor.2.vb): operator and tower carry a name,
+' Items of the Appendix (RendalorAppendix in RendalorElements.vb): operator and tower carry a name,
 ' title, subtitle and notes a value, overlays an id, a shown state and the overlay file name.
 <Serializable(), System.ComponentModel.DesignerCategory("code"), XmlType(AnonymousType:=True)>
 Public Class RendalorOperator

@@ -1,4 +1,4 @@
-' Appendix of the FMSpa file and its items, shaped as the root namespace's (Rendalor.2.vb,
+' Appendix of the FMSpa file and its items, shaped as the root namespace's (RendalorElements.vb,
 ' AppendixClasses.vb).
 Namespace FMSpa
     <Serializable(), System.ComponentModel.DesignerCategory("code"), XmlType(AnonymousType:=True)>

@@ -1,7 +1,7 @@
 Namespace Model6xA
     ''' <summary>
     ''' Root of the MS276xA file: the Modes > Mode layout without a Checksum element. The header,
-    ''' its time stamp and GPS are this namespace's (Rendalor.2.vb); their value elements and
+    ''' its time stamp and GPS are this namespace's (RendalorElements.vb); their value elements and
     ''' System are the root namespace's.
     ''' </summary>
     <Serializable(), System.ComponentModel.DesignerCategory("code"), XmlType(AnonymousType:=True), XmlRoot([Namespace]:="", IsNullable:=False)>
@@ -79,7 +79,7 @@ Namespace Model6xA
     End Class
 
     ''' <summary>
-    ''' As the root LimitControl (Rendalor.2.vb).
+    ''' As the root LimitControl (RendalorElements.vb).
     ''' </summary>
     <Serializable(), System.ComponentModel.DesignerCategory("code"), XmlType(AnonymousType:=True)>
     Public Class RendalorApplicationModesModeLimitControl
