@@ -1137,7 +1137,7 @@ namespace Raptor
         private void SetupParameters()
         {
             // The factor converts meters to feet: 1 m is 3.28084 ft. Any other unit keeps meters.
-            distanceScale = DistanceUnits == DistanceUnits.Feet ? 3.28084 : 1.0;
+            distanceScale = DistanceUnits == DistanceUnits.Feet ? Constants.MeterToFeetScale : 1.0;
         }
         
         private void ReadLimits()
