@@ -251,7 +251,7 @@ Public Class SMCAAViewTests
         Next
     End Sub
 
-    ' Job 3: a click on the marker table's row picks marker 1; typed digits and Enter move it; a key steps it.
+    ' A click on the marker table's row picks marker 1; typed digits and Enter move it; a key steps it.
     <Fact>
     Public Sub MarkerTableTypedEntryAndKeysMoveTheMarker()
         view.LoadFromFile(WriteSmcaa())
@@ -311,7 +311,7 @@ Public Class SMCAAViewTests
         Assert.Equal(2000.0F, view.LimitNodeX(0, 1))
     End Sub
 
-    ' Job 2: a tab-separated .txt trace (GHz, dB, degrees) is imported through LoadFromFile.
+    ' A tab-separated .txt trace (GHz, dB, degrees) is imported through LoadFromFile.
     <Fact>
     Public Sub ImportsTxtTrace()
         Dim file As String = IO.Path.Combine(dir, "feeder.txt")
@@ -329,7 +329,7 @@ Public Class SMCAAViewTests
         Assert.Equal("VNA Imported Measurement Data", view.sTitle)
     End Sub
 
-    ' Job 4: a segmented upper line; a click picks its first node, the node menus add, edit (frmNodeEdit) and level it.
+    ' A segmented upper line; a click picks its first node, the node menus add, edit (frmNodeEdit) and level it.
     <Fact>
     Public Sub NodeMenusEditASegmentedLimitLine()
         view.LoadFromFile(WriteSmcaa(AddressOf Segmented))
@@ -354,7 +354,7 @@ Public Class SMCAAViewTests
         Assert.True(view.GraphBoxes(0).bShowLowerLimit)
     End Sub
 
-    ' Job 5: in zoom mode a drag narrows the box; Undo Zoom brings back the file's scale.
+    ' In zoom mode a drag narrows the box; Undo Zoom brings back the file's scale.
     <Fact>
     Public Sub DragZoomsAndUndoZoomRestores()
         view.LoadFromFile(WriteSmcaa())
@@ -372,7 +372,7 @@ Public Class SMCAAViewTests
         Assert.Equal(30.0F, view.GraphBoxes(0).MaxY)
     End Sub
 
-    ' Job 7: CSV, Touchstone and .dat exports, and the file's text on the clipboard.
+    ' CSV, Touchstone and .dat exports, and the file's text on the clipboard.
     <Fact>
     Public Sub ExportsCsvS2pDatAndCopiesToClipboard()
         view.LoadFromFile(WriteSmcaa())
@@ -391,7 +391,7 @@ Public Class SMCAAViewTests
         Assert.Equal(IO.File.ReadAllText(view.CurrentFileName), Clipboard.GetText())
     End Sub
 
-    ' Job 8: the JPEG picture, the preview thumbnail written to a file, and the HTML report with its picture.
+    ' The JPEG picture, the preview thumbnail written to a file, and the HTML report with its picture.
     <Fact>
     Public Sub SavesPicturePreviewAndReport()
         Dim file As String = WriteSmcaa()
@@ -414,7 +414,7 @@ Public Class SMCAAViewTests
         Assert.Contains("Measurement Parameters", report)
     End Sub
 
-    ' Job 10: PlotSetup sets the return-loss scale and smoothing and adds a VSWR graph for the
+    ' PlotSetup sets the return-loss scale and smoothing and adds a VSWR graph for the
     ' file's one trace; a click on the title edits it.
     <Fact>
     Public Sub PlotSetupAndTitleEditing()

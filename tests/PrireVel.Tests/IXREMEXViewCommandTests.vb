@@ -3,10 +3,11 @@ Imports System.Reflection
 Imports System.Windows.Forms
 
 ''' <summary>
-''' Jobs 13 to 18 on a loaded view. Modal dialogs (node editor, display options, file dialogs,
-''' input boxes) are answered by a timer that runs inside their message loop.
+''' The view's menu commands, dialogs, exports and value queries on a loaded view. Modal dialogs
+''' (node editor, display options, file dialogs, input boxes) are answered by a timer that runs inside
+''' their message loop.
 ''' </summary>
-Public Class IXREMEXViewJobTests
+Public Class IXREMEXViewCommandTests
 
     Private Shared Sub Click(v As IXREMEXView, menu As String)
         CType(Member(v, menu), MenuItem).PerformClick()
@@ -33,7 +34,7 @@ Public Class IXREMEXViewJobTests
                End Sub)
     End Sub
 
-    ' Job 13: the node picked is edited in frmNodeEdit; the limit builder saves it with the file.
+    ' The node picked is edited in frmNodeEdit; the limit builder saves it with the file.
     <Fact>
     Public Sub EditedLimitNodeIsSavedWithTheFile()
         Dim file = Samples.WriteMS2710xA(Samples.TempFile("ixremex"))
@@ -54,7 +55,7 @@ Public Class IXREMEXViewJobTests
         IO.File.Delete(file)
     End Sub
 
-    ' Job 14: a drag in zoom mode narrows the scale and Undo Zoom restores it; the display
+    ' A drag in zoom mode narrows the scale and Undo Zoom restores it; the display
     ' options dialog turns the amplitude unit to dBuV (+107 dB at 50 ohm).
     <Fact>
     Public Sub ZoomUndoAndAmplitudeUnits()
@@ -82,7 +83,7 @@ Public Class IXREMEXViewJobTests
         IO.File.Delete(file)
     End Sub
 
-    ' Job 15: an overlay file is drawn over the trace; title and note come back after a save.
+    ' An overlay file is drawn over the trace; title and note come back after a save.
     <Fact>
     Public Sub OverlayTitleAndNoteAreShownAndSaved()
         Dim file = Samples.WriteMS276xA(Samples.TempFile("ixremex"))
@@ -114,7 +115,7 @@ Public Class IXREMEXViewJobTests
         IO.File.Delete(file) : IO.File.Delete(other)
     End Sub
 
-    ' Job 16: CSV export, JPEG with summary, preview, HTML report and the clipboard copy.
+    ' CSV export, JPEG with summary, preview, HTML report and the clipboard copy.
     <Fact>
     Public Sub ExportsPictureReportAndClipboard()
         Dim file = Samples.WriteMS20x0A(Samples.TempFile("fmspa"))
@@ -136,7 +137,7 @@ Public Class IXREMEXViewJobTests
         IO.File.Delete(file) : IO.File.Delete(csv) : IO.File.Delete(jpg)
     End Sub
 
-    ' Job 17: a marker preset brings a moved marker back, and marker 2's row (a delta marker on
+    ' A marker preset brings a moved marker back, and marker 2's row (a delta marker on
     ' marker 1) its delta; a limit-line preset a changed limit line; a point edited in the trace
     ' editor is shown once the editor closes.
     <Fact>
@@ -170,7 +171,7 @@ Public Class IXREMEXViewJobTests
         IO.File.Delete(file) : IO.File.Delete(preset) : IO.File.Delete(limits)
     End Sub
 
-    ' Job 18: the values the host asks for: trace points, trace bits, type and the GPS fix of
+    ' The values the host asks for: trace points, trace bits, type and the GPS fix of
     ' key=value text.
     <Fact>
     Public Sub ValueQueries()
