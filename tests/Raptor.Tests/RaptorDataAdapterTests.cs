@@ -102,26 +102,26 @@ $@"<?xml version=""1.0"" encoding=""utf-8""?>
     [Fact]
     public void LoadsFrequenciesPointsGraphsMarkersLimitsAndAppendix()
     {
-        var a = RaptorDataAdapter.CreateFromFile(Write(Xml()));
+        var adapter = RaptorDataAdapter.CreateFromFile(Write(Xml()));
 
-        Assert.Equal(new[] { 1e9, 2e9, 3e9 }, a.FrequencyPoints);
-        Assert.Equal(new[] { 0.5f, -0.25f, 0.125f, 0.75f, -1.5f, 2f }, a.GetTracePoints(0));
-        Assert.Equal(GraphType.ReturnLoss, a.GetGraphType(0));
-        Assert.Equal(GraphType.SWR, a.GetGraphType("Tr2"));
-        var marker = a.GetMarkerSettings(0, 0);
+        Assert.Equal(new[] { 1e9, 2e9, 3e9 }, adapter.FrequencyPoints);
+        Assert.Equal(new[] { 0.5f, -0.25f, 0.125f, 0.75f, -1.5f, 2f }, adapter.GetTracePoints(0));
+        Assert.Equal(GraphType.ReturnLoss, adapter.GetGraphType(0));
+        Assert.Equal(GraphType.SWR, adapter.GetGraphType("Tr2"));
+        var marker = adapter.GetMarkerSettings(0, 0);
         Assert.True(marker.IsOn && marker.IsNormal && marker.Initialized);
         Assert.Equal(2e9, marker.Position);
         Assert.Equal(GraphType.ReturnLoss, marker.GraphType);
-        var limits = a.GetLimits(0);
+        var limits = adapter.GetLimits(0);
         Assert.Equal(LimitLineControl.LineMode.Single, limits.ActiveLineMode);
         Assert.True(limits.SingleUpperLimitsEnabled && limits.ShowUpperLimit);
         Assert.False(limits.SegmentedLowerLimitsEnabled);
         Assert.Equal(new List<double> { 1e9, -10, 3e9, -12 }, limits.UpperSingleLimitPoints);
         Assert.Equal(new List<double> { 1e9, -40, 2e9, -30, 3e9, -35 }, limits.LowerSegmentedLimitPoints);
-        Assert.Equal("Feeder A", a.Appendix.Title);
-        Assert.True(a.Appendix.IsOverlayShown(0));
-        Assert.Equal("over.smcaa", a.Appendix.GetOverlayValue(0));
-        Assert.False(a.Appendix.IsOverlayShown(1));
+        Assert.Equal("Feeder A", adapter.Appendix.Title);
+        Assert.True(adapter.Appendix.IsOverlayShown(0));
+        Assert.Equal("over.smcaa", adapter.Appendix.GetOverlayValue(0));
+        Assert.False(adapter.Appendix.IsOverlayShown(1));
     }
 
     [Fact]
@@ -137,38 +137,38 @@ $@"<?xml version=""1.0"" encoding=""utf-8""?>
     [Fact]
     public void EditsSurviveSaveAsWithValidChecksum()
     {
-        var a = RaptorDataAdapter.CreateFromFile(Write(Xml()));
-        a.DistanceUnits = DistanceUnits.Feet;
-        Assert.Equal(32.8084, a.StopDistance, 6);
-        a.PropagationVelocity = 0.7;
-        var marker = a.GetMarkerSettings(0, 1 - 1);
+        var adapter = RaptorDataAdapter.CreateFromFile(Write(Xml()));
+        adapter.DistanceUnits = DistanceUnits.Feet;
+        Assert.Equal(32.8084, adapter.StopDistance, 6);
+        adapter.PropagationVelocity = 0.7;
+        var marker = adapter.GetMarkerSettings(0, 0);
         marker.Type = MarkerSettings.MarkerType.DELTA;
         marker.DisplayYValue = "-13.5";
-        var limits = a.GetLimits(0);
+        var limits = adapter.GetLimits(0);
         limits.ShowLowerLimit = true;
         limits.LowerSegmentedLimitPoints = new List<double> { 1e9, -50, 3e9, -45 };
-        a.Appendix.Tower = "T7";
-        a.Appendix.ShowOverlay(1, true);
+        adapter.Appendix.Tower = "T7";
+        adapter.Appendix.ShowOverlay(1, true);
         string saved = Path.Combine(dir, "saved.smcaa");
-        Assert.True(a.SaveAs(saved));
+        Assert.True(adapter.SaveAs(saved));
 
         Assert.True(ChecksumProvider.Instance().ValidateContent(File.ReadAllText(saved)));
-        var b = RaptorDataAdapter.CreateFromFile(saved);
-        Assert.Equal(DistanceUnits.Feet, b.DistanceUnits);
-        Assert.Equal(0.7, b.PropagationVelocity);
-        Assert.True(b.GetMarkerSettings(0, 0).IsDelta);
-        Assert.Equal("-13.5", b.GetMarkerSettings(0, 0).DisplayYValue);
-        Assert.True(b.GetLimits(0).SegmentedLowerLimitsEnabled);
-        Assert.Equal(new List<double> { 1e9, -50, 3e9, -45 }, b.GetLimits(0).LowerSegmentedLimitPoints);
-        Assert.Equal("T7", b.Appendix.Tower);
-        Assert.True(b.Appendix.IsOverlayShown(1));
+        var reloaded = RaptorDataAdapter.CreateFromFile(saved);
+        Assert.Equal(DistanceUnits.Feet, reloaded.DistanceUnits);
+        Assert.Equal(0.7, reloaded.PropagationVelocity);
+        Assert.True(reloaded.GetMarkerSettings(0, 0).IsDelta);
+        Assert.Equal("-13.5", reloaded.GetMarkerSettings(0, 0).DisplayYValue);
+        Assert.True(reloaded.GetLimits(0).SegmentedLowerLimitsEnabled);
+        Assert.Equal(new List<double> { 1e9, -50, 3e9, -45 }, reloaded.GetLimits(0).LowerSegmentedLimitPoints);
+        Assert.Equal("T7", reloaded.Appendix.Tower);
+        Assert.True(reloaded.Appendix.IsOverlayShown(1));
     }
 
     [Fact]
     public void CsvHoldsThePoints()
     {
-        var a = RaptorDataAdapter.CreateFromFile(Write(Xml()));
-        string csv = a.SerializeAsCSV(new DataExportOptions { MeasurementData = true, S11RealImag = true, Delimiter = ";" });
+        var adapter = RaptorDataAdapter.CreateFromFile(Write(Xml()));
+        string csv = adapter.SerializeAsCSV(new DataExportOptions { MeasurementData = true, S11RealImag = true, Delimiter = ";" });
         Assert.Contains("P_0;0.500000;-0.250000;1000000000.000000", csv);
         Assert.Contains("P_2;-1.500000;2.000000;3000000000.000000", csv);
         Assert.Contains("P_0;1.500000;1.250000;1000000000.000000", csv);
@@ -177,14 +177,14 @@ $@"<?xml version=""1.0"" encoding=""utf-8""?>
     [Fact]
     public void GraphTopAndBottomPerGraphType()
     {
-        var a = RaptorDataAdapter.CreateFromFile(Write(Xml()));
-        a.SetGraphTop(0, GraphType.ReturnLoss, -5);
-        a.SetGraphBottom(0, GraphType.SWR, 1.5);
-        Assert.Equal(-5, a.GetGraphTop(0, GraphType.ReturnLoss));
-        Assert.Equal(3, a.GetGraphTop(0, GraphType.SWR));
-        Assert.Equal(1.5, a.GetGraphBottom(0, GraphType.SWR));
-        Assert.Equal(-60, a.GetGraphBottom(0, GraphType.ReturnLoss));
-        Assert.Equal(-5, a.GetGraphTop(0));
+        var adapter = RaptorDataAdapter.CreateFromFile(Write(Xml()));
+        adapter.SetGraphTop(0, GraphType.ReturnLoss, -5);
+        adapter.SetGraphBottom(0, GraphType.SWR, 1.5);
+        Assert.Equal(-5, adapter.GetGraphTop(0, GraphType.ReturnLoss));
+        Assert.Equal(3, adapter.GetGraphTop(0, GraphType.SWR));
+        Assert.Equal(1.5, adapter.GetGraphBottom(0, GraphType.SWR));
+        Assert.Equal(-60, adapter.GetGraphBottom(0, GraphType.ReturnLoss));
+        Assert.Equal(-5, adapter.GetGraphTop(0));
     }
 
     [Fact]
