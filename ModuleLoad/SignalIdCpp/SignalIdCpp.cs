@@ -43,42 +43,42 @@ public unsafe partial class SignalId
 	{
 	}
 
-	public void CleanSubGrp(a1* udpCleanee)
+	public void CleanSubGrp(SubGrp* udpCleanee)
 	{
-		Module1.a((void*)(*(int*)udpCleanee));
-		Module1.a((void*)(*(int*)((nint)udpCleanee + 4)));
+		CRuntime.free((void*)(*(int*)udpCleanee));
+		CRuntime.free((void*)(*(int*)((nint)udpCleanee + 4)));
 	}
 
-	public void InitSubGrpList(a2* udpObj)
+	public void InitSubGrpList(SubGrpList* udpObj)
 	{
 		*(int*)((byte*)udpObj + 0) = 0;
 		*(int*)((byte*)udpObj + 4) = 0;
 	}
 
-	public int AppendSubGrpList(a2* udpList, float* fpSigInDBm, int* ipOriginalIdx, int iArrySize)
+	public int AppendSubGrpList(SubGrpList* udpList, float* fpSigInDBm, int* ipOriginalIdx, int iArrySize)
 	{
 		// A zeroed 16-byte node with next at offset 12; returns 1 on allocation failure without
 		// touching the list.
-		b2* i = (b2*)Module1.a(1u, 16u);
-		if (i == null)
+		SubGrpNode* node = (SubGrpNode*)CRuntime.calloc(1u, 16u);
+		if (node == null)
 		{
 			return 1;
 		}
-		InitSubGrp((a1*)i, fpSigInDBm, ipOriginalIdx, iArrySize);
-		*(int*)((byte*)i + 12) = 0;
+		InitSubGrp((SubGrp*)node, fpSigInDBm, ipOriginalIdx, iArrySize);
+		*(int*)((byte*)node + 12) = 0;
 		// An empty list takes the node as head; otherwise the tail is found by walking next links,
 		// so appending costs O(n).
 		if (*(int*)((byte*)udpList + 4) == 0)
 		{
-			*(int*)((byte*)udpList + 0) = (int)i;
+			*(int*)((byte*)udpList + 0) = (int)node;
 		}
 		else
 		{
-			for (b2* j = (b2*)(*(int*)((byte*)udpList + 0)); j != null; j = (b2*)(*(int*)((byte*)j + 12)))
+			for (SubGrpNode* cursor = (SubGrpNode*)(*(int*)((byte*)udpList + 0)); cursor != null; cursor = (SubGrpNode*)(*(int*)((byte*)cursor + 12)))
 			{
-				if (*(int*)((byte*)j + 12) == 0)
+				if (*(int*)((byte*)cursor + 12) == 0)
 				{
-					*(int*)((byte*)j + 12) = (int)i;
+					*(int*)((byte*)cursor + 12) = (int)node;
 					break;
 				}
 			}
@@ -87,22 +87,22 @@ public unsafe partial class SignalId
 		return 0;
 	}
 
-	public int CleanSubGrpList(a2* udpList)
+	public int CleanSubGrpList(SubGrpList* udpList)
 	{
-		b2* i = (b2*)(*(int*)((byte*)udpList + 0));
-		while (i != null)
+		SubGrpNode* cursor = (SubGrpNode*)(*(int*)((byte*)udpList + 0));
+		while (cursor != null)
 		{
 			// The next link is read before the node is freed so the walk never reads freed memory.
-			b2* j = i;
-			i = (b2*)(*(int*)((byte*)i + 12));
-			Module1.a(j);
+			SubGrpNode* node = cursor;
+			cursor = (SubGrpNode*)(*(int*)((byte*)cursor + 12));
+			CRuntime.free(node);
 		}
 		*(int*)((byte*)udpList + 0) = 0;
 		*(int*)((byte*)udpList + 4) = 0;
 		return 0;
 	}
 
-	public int InitIDInfo_old(a3* udpRecepient, sbyte* cpName, long llBW, long llCenterFreq, int iLowSNRFlag, float fSigNoiseDiff, int iInterferenceFlag)
+	public int InitIDInfo_old(IDInfo* udpRecepient, sbyte* cpName, long llBW, long llCenterFreq, int iLowSNRFlag, float fSigNoiseDiff, int iInterferenceFlag)
 	{
 		int num = 0;
 		// Name is truncated to 30 characters and always terminated.
@@ -125,7 +125,7 @@ public unsafe partial class SignalId
 		return 0;
 	}
 
-	public int InitIDInfo(a3* udpRecepient, sbyte* cpName, long llBW, long llCenterFreq, int iLowSNRFlag, float fSigNoiseDiff, int iInterferenceFlag, int iCarrierCnt, float fChannelPwr)
+	public int InitIDInfo(IDInfo* udpRecepient, sbyte* cpName, long llBW, long llCenterFreq, int iLowSNRFlag, float fSigNoiseDiff, int iInterferenceFlag, int iCarrierCnt, float fChannelPwr)
 	{
 		int num = 0;
 		while (num < 30)
@@ -149,53 +149,53 @@ public unsafe partial class SignalId
 		return 0;
 	}
 
-	public void InitIDInfoList(a5* udpObj)
+	public void InitIDInfoList(IDInfoList* udpObj)
 	{
 		*(int*)((byte*)udpObj + 0) = 0;
 		*(int*)((byte*)udpObj + 4) = 0;
 	}
 
-	public int AppendIDInfoNodeToList_old(a5* udpList, sbyte* cpName, long llBW, long llCenterFreq, int iLowSNRFlag, float fSigNoiseDiff, int iInterferenceFlag)
+	public int AppendIDInfoNodeToList_old(IDInfoList* udpList, sbyte* cpName, long llBW, long llCenterFreq, int iLowSNRFlag, float fSigNoiseDiff, int iInterferenceFlag)
 	{
 		return 0;
 	}
 
-	public int AppendIDInfoNodeToList(a5* udpList, sbyte* cpName, long llBW, long llCenterFreq, int iLowSNRFlag, float fSigNoiseDiff, int iInterferenceFlag, int iCarrierCnt, float fChannelPwr)
+	public int AppendIDInfoNodeToList(IDInfoList* udpList, sbyte* cpName, long llBW, long llCenterFreq, int iLowSNRFlag, float fSigNoiseDiff, int iInterferenceFlag, int iCarrierCnt, float fChannelPwr)
 	{
 		// An 80-byte zeroed node; returns 1 without changing the list if allocation fails.
-		a4* ptr = (a4*)Module1.a(1u, 80u);
-		if (ptr == null)
+		IDInfoNode* node = (IDInfoNode*)CRuntime.calloc(1u, 80u);
+		if (node == null)
 		{
 			return 1;
 		}
 		int num = 0;
-		sbyte* ptr2 = cpName;
+		sbyte* nameCursor = cpName;
 		// Copies at most 30 characters; the terminator goes at offset num, so the name field needs
 		// 31 bytes.
-		while ((*(sbyte*)((byte*)ptr + num) = *(sbyte*)((byte*)ptr2 + 0)) != 0 && ++num < 30)
+		while ((*(sbyte*)((byte*)node + num) = *(sbyte*)((byte*)nameCursor + 0)) != 0 && ++num < 30)
 		{
-			ptr2 = (sbyte*)((byte*)ptr2 + 1);
+			nameCursor = (sbyte*)((byte*)nameCursor + 1);
 		}
-		*(sbyte*)((byte*)ptr + num) = 0;
-		*(long*)((byte*)ptr + 48) = llBW;
-		*(long*)((byte*)ptr + 56) = llCenterFreq;
-		*(int*)((byte*)ptr + 32) = iLowSNRFlag;
-		*(int*)((byte*)ptr + 44) = iInterferenceFlag;
-		*(float*)((byte*)ptr + 64) = fSigNoiseDiff;
-		*(int*)((byte*)ptr + 40) = iCarrierCnt;
-		*(float*)((byte*)ptr + 68) = fChannelPwr;
-		*(int*)((byte*)ptr + 72) = 0;
+		*(sbyte*)((byte*)node + num) = 0;
+		*(long*)((byte*)node + 48) = llBW;
+		*(long*)((byte*)node + 56) = llCenterFreq;
+		*(int*)((byte*)node + 32) = iLowSNRFlag;
+		*(int*)((byte*)node + 44) = iInterferenceFlag;
+		*(float*)((byte*)node + 64) = fSigNoiseDiff;
+		*(int*)((byte*)node + 40) = iCarrierCnt;
+		*(float*)((byte*)node + 68) = fChannelPwr;
+		*(int*)((byte*)node + 72) = 0;
 		if (*(int*)((byte*)udpList + 4) == 0)
 		{
-			*(int*)((byte*)udpList + 0) = (int)ptr;
+			*(int*)((byte*)udpList + 0) = (int)node;
 		}
 		else
 		{
-			for (a4* i = (a4*)(*(int*)((byte*)udpList + 0)); i != null; i = (a4*)(*(int*)((byte*)i + 72)))
+			for (IDInfoNode* i = (IDInfoNode*)(*(int*)((byte*)udpList + 0)); i != null; i = (IDInfoNode*)(*(int*)((byte*)i + 72)))
 			{
 				if (*(int*)((byte*)i + 72) == 0)
 				{
-					*(int*)((byte*)i + 72) = (int)ptr;
+					*(int*)((byte*)i + 72) = (int)node;
 					break;
 				}
 			}
@@ -206,7 +206,7 @@ public unsafe partial class SignalId
 
 	public void RunAvgFilter6()
 	{
-		float num = SigArry[0];
+		float leavingSample = SigArry[0];
 		double num2 = SigArry[1] + (double)SigArry[0];
 		double num3 = SigArry[2] + num2;
 		double num4 = SigArry[3] + num3;
@@ -217,19 +217,19 @@ public unsafe partial class SignalId
 		SigArry[0] = num6;
 		if (6 < ArryLen)
 		{
-			int num7 = 1;
+			int slot = 1;
 			do
 			{
 				// Sliding window of 6: new mean = previous mean + (entering sample - leaving
-				// sample)/6. num holds the leaving sample's original value, saved before its slot
+				// sample)/6. leavingSample holds the leaving sample's original value, saved before its slot
 				// is overwritten.
-				double num8 = ((double)SigArry[num7 + 5] - (double)num) * 0.1666666716337204;
-				float num9 = (float)((double)SigArry[num7 - 1] + num8);
-				num = SigArry[num7];
-				SigArry[num7] = num9;
-				num7++;
+				double num8 = ((double)SigArry[slot + 5] - (double)leavingSample) * 0.1666666716337204;
+				float num9 = (float)((double)SigArry[slot - 1] + num8);
+				leavingSample = SigArry[slot];
+				SigArry[slot] = num9;
+				slot++;
 			}
-			while (num7 + 5 < ArryLen);
+			while (slot + 5 < ArryLen);
 		}
 		int i;
 		// Frequencies shift left by 5 so each smoothed value keeps a frequency from its window's
@@ -248,32 +248,30 @@ public unsafe partial class SignalId
 		// Clamped to 1..250; with 1 the loop is skipped and the data passes through unchanged
 		// apart from float rounding.
 		NumberAverages = ((NumberAverages < 1) ? 1 : ((NumberAverages > 250) ? 250 : NumberAverages));
-		float num = NumberAverages;
+		float averageCount = NumberAverages;
 		// Original value of sample 0, kept because slot 0 is overwritten with the window sum
 		// before the running update needs it.
-		float num2 = SigArry[0];
+		float leavingSample = SigArry[0];
 		for (int i = 1; i < NumberAverages; i++)
 		{
-			double num3 = (double)SigArry[0] + (double)SigArry[i];
-			SigArry[0] = (float)num3;
+			SigArry[0] = (float)((double)SigArry[0] + (double)SigArry[i]);
 		}
-		double num4 = (float)((double)SigArry[0] / (double)num);
-		SigArry[0] = (float)num4;
+		SigArry[0] = (float)((double)SigArry[0] / (double)averageCount);
 		if (NumberAverages < ArryLen)
 		{
-			int num5 = NumberAverages - 1;
-			int num6 = 1;
+			int windowOffset = NumberAverages - 1;
+			int slot = 1;
 			do
 			{
 				// Same running update as RunAvgFilter6 with window N: mean(k) = mean(k-1) +
 				// (x[k+N-1] - x[k-1])/N.
-				double num7 = ((double)SigArry[num6 + num5] - (double)num2) * (double)(1f / num);
-				float num8 = (float)((double)SigArry[num6 - 1] + num7);
-				num2 = SigArry[num6];
-				SigArry[num6] = num8;
-				num6++;
+				double num7 = ((double)SigArry[slot + windowOffset] - (double)leavingSample) * (double)(1f / averageCount);
+				float num8 = (float)((double)SigArry[slot - 1] + num7);
+				leavingSample = SigArry[slot];
+				SigArry[slot] = num8;
+				slot++;
 			}
-			while (num6 + num5 < ArryLen);
+			while (slot + windowOffset < ArryLen);
 		}
 		int num9 = NumberAverages - 1;
 		if (num9 < ArryLen)
@@ -294,29 +292,29 @@ public unsafe partial class SignalId
 
 	public float CalcMean(float* fpSigInDBm, int iArrySize)
 	{
-		float num = 0f;
+		float sum = 0f;
 		for (int i = 0; i < iArrySize; i++)
 		{
-			num = (float)((double)(*(float*)((byte*)fpSigInDBm + (long)i * 4L)) + (double)num);
+			sum = (float)((double)(*(float*)((byte*)fpSigInDBm + (long)i * 4L)) + (double)sum);
 		}
 		// Empty input divides 0 by 0 and returns NaN.
-		return (float)((double)num / (double)(float)iArrySize);
+		return (float)((double)sum / (double)(float)iArrySize);
 	}
 
 	public int NeighboringDecider(int iIdx1, int Idx2, int* ipNoise, int iNoiseArryLen)
 	{
-		// ipNoise must be sorted ascending; the inner scan stops at the first entry above num.
+		// ipNoise must be sorted ascending; the inner scan stops at the first entry above idx.
 		// Returns 1 if any index in iIdx1..Idx2 is listed.
-		for (int num = iIdx1; num <= Idx2; num++)
+		for (int idx = iIdx1; idx <= Idx2; idx++)
 		{
 			for (int num2 = 0; num2 < iNoiseArryLen; num2++)
 			{
-				int num3 = *(int*)((byte*)ipNoise + (long)num2 * 4L);
-				if (num == num3)
+				int noiseIdx = *(int*)((byte*)ipNoise + (long)num2 * 4L);
+				if (idx == noiseIdx)
 				{
 					return 1;
 				}
-				if (num < num3)
+				if (idx < noiseIdx)
 				{
 					break;
 				}
@@ -325,7 +323,7 @@ public unsafe partial class SignalId
 		return 0;
 	}
 
-	public int SignalClassifier_old(float* fpBW, float* fpCenterFreq, int* ipLowSNRFlag, float* fpSigNoiseDiff, int iArryLen, a5* udpIDInfo)
+	public int SignalClassifier_old(float* fpBW, float* fpCenterFreq, int* ipLowSNRFlag, float* fpSigNoiseDiff, int iArryLen, IDInfoList* udpIDInfo)
 	{
 		return 0;
 	}
@@ -346,43 +344,41 @@ public unsafe partial class SignalId
 	{
 		// Uses SpectrumLen, not ArryLen, so after filtering the span comes from FreqInHz entries
 		// that may no longer be shifted.
-		int num = SpectrumLen - 1;
-		double num2 = FreqInHz[num];
-		float num3 = (float)(num2 - (double)FreqInHz[0]);
+		float freqSpan = (float)((double)FreqInHz[SpectrumLen - 1] - (double)FreqInHz[0]);
 		double num4 = (double)fBandWidth * 0.5;
-		float num5 = (float)((double)fCenterFreq - num4);
-		float num6 = (float)((double)fCenterFreq + num4);
-		double num7 = ((double)num5 - (double)FreqInHz[0]) / num3;
+		float lowFreq = (float)((double)fCenterFreq - num4);
+		float highFreq = (float)((double)fCenterFreq + num4);
+		double num7 = ((double)lowFreq - (double)FreqInHz[0]) / freqSpan;
 		// Linear bin estimate: with 551 bins over 0-551 Hz, a band 100-200 Hz gives bins 100..200.
-		int num8 = (int)((float)SpectrumLen * num7);
-		num8 = ((num8 >= 0) ? num8 : 0);
-		double num9 = ((double)num6 - (double)FreqInHz[0]) / num3;
-		int num10 = (int)((float)SpectrumLen * num9);
+		int lowBin = (int)((float)SpectrumLen * num7);
+		lowBin = ((lowBin >= 0) ? lowBin : 0);
+		double num9 = ((double)highFreq - (double)FreqInHz[0]) / freqSpan;
+		int highBin = (int)((float)SpectrumLen * num9);
 		// Both ends are capped at the last bin; only the lower end is floored at 0, so a band
 		// entirely below the spectrum gives a negative upper bin and an empty sum.
-		if (num8 >= SpectrumLen)
+		if (lowBin >= SpectrumLen)
 		{
-			num8 = SpectrumLen - 1;
+			lowBin = SpectrumLen - 1;
 		}
-		if (num10 >= SpectrumLen)
+		if (highBin >= SpectrumLen)
 		{
-			num10 = SpectrumLen - 1;
+			highBin = SpectrumLen - 1;
 		}
-		float num11 = 0f;
-		for (int i = num8; i <= num10; i++)
+		float sumWatts = 0f;
+		for (int i = lowBin; i <= highBin; i++)
 		{
-			float num12 = SigArry[i];
+			float binDBm = SigArry[i];
 			// Each bin is converted from dBm to watts and the powers are added; dB values cannot
 			// be summed directly.
-			num11 = (float)((double)(float)((double)(float)Math.Pow(10.0, (double)num12 / 10.0) * 0.001) + (double)num11);
+			sumWatts = (float)((double)(float)((double)(float)Math.Pow(10.0, (double)binDBm / 10.0) * 0.001) + (double)sumWatts);
 		}
-		float num13 = num11;
+		float totalWatts = sumWatts;
 		// An empty or all-underflow sum is replaced by 1e-9 W (-60 dBm) so Log10 never sees 0.
-		if (num11 == 0f)
+		if (sumWatts == 0f)
 		{
-			num13 = 1E-09f;
+			totalWatts = 1E-09f;
 		}
-		*fpChannelPwr = (float)(Math.Log10((double)num13) * 10.0 + 30.0);
+		*fpChannelPwr = (float)(Math.Log10((double)totalWatts) * 10.0 + 30.0);
 	}
 
 	public float DBmToWatt(float fDBmPower)
@@ -399,19 +395,19 @@ public unsafe partial class SignalId
 		return (float)(Math.Log10((double)fWattPower) * 10.0 + 30.0);
 	}
 
-	public void RemoveLowSNR(a5* udpIDInfo)
+	public void RemoveLowSNR(IDInfoList* udpIDInfo)
 	{
-		int i = *(int*)((byte*)udpIDInfo + 4);
+		int remaining = *(int*)((byte*)udpIDInfo + 4);
 		// The count is read once and the next pointer is fetched before the node can be deleted,
 		// so deletion never breaks the walk.
-		for (a4* ptr = (a4*)(*(int*)((byte*)udpIDInfo + 0)); i > 0; i--)
+		for (IDInfoNode* next = (IDInfoNode*)(*(int*)((byte*)udpIDInfo + 0)); remaining > 0; remaining--)
 		{
-			a4* ptr2 = ptr;
-			ptr = (a4*)(*(int*)((byte*)ptr2 + 72));
+			IDInfoNode* node = next;
+			next = (IDInfoNode*)(*(int*)((byte*)node + 72));
 			// Entries with SNR difference below 10 dB are removed.
-			if (*(float*)((byte*)ptr2 + 64) < 10f)
+			if (*(float*)((byte*)node + 64) < 10f)
 			{
-				DeleteIDInfoNodeFromList(udpIDInfo, ptr2);
+				DeleteIDInfoNodeFromList(udpIDInfo, node);
 			}
 		}
 	}

@@ -5,7 +5,7 @@ namespace SignalIdCpp;
 
 /// <summary>List head: first node at +0, node count at +4 (the sub-group list).</summary>
 [StructLayout(LayoutKind.Explicit, Size = 8)]
-public struct a2
+public struct SubGrpList
 {
 	[FieldOffset(0)] public int Head;
 	[FieldOffset(4)] public int Count;
@@ -13,7 +13,7 @@ public struct a2
 
 /// <summary>List head: first node at +0, node count at +4 (the ID-info list).</summary>
 [StructLayout(LayoutKind.Explicit, Size = 8)]
-public struct a5
+public struct IDInfoList
 {
 	[FieldOffset(0)] public int Head;
 	[FieldOffset(4)] public int Count;
@@ -21,7 +21,7 @@ public struct a5
 
 /// <summary>Sub-group: owned copies of the levels (+0) and original indexes (+4), their length (+8).</summary>
 [StructLayout(LayoutKind.Explicit, Size = 12)]
-public struct a1
+public struct SubGrp
 {
 	[FieldOffset(0)] public int SigInDBm;
 	[FieldOffset(4)] public int OriginalIdx;
@@ -30,15 +30,15 @@ public struct a1
 
 /// <summary>Sub-group list node: a sub-group followed by the next link at +12.</summary>
 [StructLayout(LayoutKind.Explicit, Size = 16)]
-public struct b2
+public struct SubGrpNode
 {
-	[FieldOffset(0)] public a1 SubGrp;
+	[FieldOffset(0)] public SubGrp SubGrp;
 	[FieldOffset(12)] public int Next;
 }
 
 /// <summary>Signal ID information without the list link.</summary>
 [StructLayout(LayoutKind.Explicit, Size = 72)]
-public unsafe struct a3
+public unsafe struct IDInfo
 {
 	[FieldOffset(0)] public fixed sbyte Name[31];
 	[FieldOffset(32)] public int LowSNR;
@@ -50,20 +50,20 @@ public unsafe struct a3
 	[FieldOffset(68)] public float ChannelPwr;
 }
 
-/// <summary>ID-info list node: the fields of a3 followed by the next link at +72.</summary>
+/// <summary>ID-info list node: the fields of IDInfo followed by the next link at +72.</summary>
 [StructLayout(LayoutKind.Explicit, Size = 80)]
-public struct a4
+public struct IDInfoNode
 {
-	[FieldOffset(0)] public a3 Info;
+	[FieldOffset(0)] public IDInfo Info;
 	[FieldOffset(72)] public int Next;
 }
 
 public unsafe partial class SignalId
 {
-	public void InitSubGrp(a1* udpSubGrp, float* fpSigInDBm, int* ipOriginalIdx, int iArrySize)
+	public void InitSubGrp(SubGrp* udpSubGrp, float* fpSigInDBm, int* ipOriginalIdx, int iArrySize)
 	{
-		float* sig = (float*)Module1.a((uint)iArrySize, 4u);
-		int* idx = (int*)Module1.a((uint)iArrySize, 4u);
+		float* sig = (float*)CRuntime.calloc((uint)iArrySize, 4u);
+		int* idx = (int*)CRuntime.calloc((uint)iArrySize, 4u);
 		for (int i = 0; i < iArrySize; i++)
 		{
 			if (sig != null) sig[i] = fpSigInDBm[i];
@@ -74,10 +74,10 @@ public unsafe partial class SignalId
 		*(int*)((byte*)udpSubGrp + 8) = iArrySize;
 	}
 
-	public void DeleteIDInfoNodeFromList(a5* udpList, a4* udpNode)
+	public void DeleteIDInfoNodeFromList(IDInfoList* udpList, IDInfoNode* udpNode)
 	{
-		a4* prev = null;
-		for (a4* i = (a4*)(*(int*)((byte*)udpList + 0)); i != null; i = (a4*)(*(int*)((byte*)i + 72)))
+		IDInfoNode* prev = null;
+		for (IDInfoNode* i = (IDInfoNode*)(*(int*)((byte*)udpList + 0)); i != null; i = (IDInfoNode*)(*(int*)((byte*)i + 72)))
 		{
 			if (i == udpNode)
 			{
@@ -90,7 +90,7 @@ public unsafe partial class SignalId
 				{
 					*(int*)((byte*)prev + 72) = next;
 				}
-				Module1.a(i);
+				CRuntime.free(i);
 				*(int*)((byte*)udpList + 4) = *(int*)((byte*)udpList + 4) - 1;
 				return;
 			}

@@ -13,15 +13,15 @@ public unsafe class SignalIdTests
 	[Fact]
 	public void SubGroupListAppendsInOrderAndCleans()
 	{
-		a2 list;
+		SubGrpList list;
 		id.InitSubGrpList(&list);
 		float* sig = stackalloc float[] { -50f, -40f };
 		int* idx = stackalloc int[] { 7, 8 };
 		Assert.Equal(0, id.AppendSubGrpList(&list, sig, idx, 2));
 		Assert.Equal(0, id.AppendSubGrpList(&list, sig + 1, idx + 1, 1));
 		Assert.Equal(2, list.Count);
-		b2* first = (b2*)list.Head;
-		b2* second = (b2*)first->Next;
+		SubGrpNode* first = (SubGrpNode*)list.Head;
+		SubGrpNode* second = (SubGrpNode*)first->Next;
 		Assert.Equal(-40f, ((float*)first->SubGrp.SigInDBm)[1]);
 		Assert.Equal(8, ((int*)second->SubGrp.OriginalIdx)[0]);
 		Assert.Equal(0, second->Next);
@@ -34,7 +34,7 @@ public unsafe class SignalIdTests
 	[Fact]
 	public void RemoveLowSnrDropsEntriesUnder10dBAndKeepsOrder()
 	{
-		a5 list;
+		IDInfoList list;
 		id.InitIDInfoList(&list);
 		float[] snr = { 3f, 12f, 9.9f, 10f, 25f };
 		for (int i = 0; i < snr.Length; i++)
@@ -44,7 +44,7 @@ public unsafe class SignalIdTests
 		}
 		id.RemoveLowSNR(&list);
 		var kept = new List<string>();
-		for (a4* n = (a4*)list.Head; n != null; n = (a4*)n->Next)
+		for (IDInfoNode* n = (IDInfoNode*)list.Head; n != null; n = (IDInfoNode*)n->Next)
 			kept.Add(new string(n->Info.Name) + n->Info.CenterFreq);
 		Assert.Equal(new[] { "B5001", "D5003", "E5004" }, kept);
 		Assert.Equal(3, list.Count);

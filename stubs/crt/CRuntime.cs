@@ -1,10 +1,10 @@
-// Stand-in for the C runtime's calloc and free (Module1.a) that SignalIdCpp calls. SignalIdCpp keeps
+// Stand-in for the C runtime's calloc and free that SignalIdCpp calls. SignalIdCpp keeps
 // pointers as 32-bit ints, so the memory handed out must lie below 2 GB: one anonymous mapping at a
 // low hint address (it replaces no existing mapping), with a first-fit allocator over it.
 using System;
 using System.Runtime.InteropServices;
 
-internal static unsafe class Module1
+internal static unsafe class CRuntime
 {
 	private const long ArenaSize = 16 << 20;
 	private const int Header = 16;          // block size (long) and free flag (int), 16-byte aligned
@@ -38,7 +38,7 @@ internal static unsafe class Module1
 	}
 
 	/// <summary>calloc: count * size zeroed bytes, or null.</summary>
-	public static void* a(uint count, uint size)
+	public static void* calloc(uint count, uint size)
 	{
 		long need = ((long)count * size + Header + 15) & ~15L;
 		lock (sync)
@@ -67,7 +67,7 @@ internal static unsafe class Module1
 	}
 
 	/// <summary>free.</summary>
-	public static void a(void* p)
+	public static void free(void* p)
 	{
 		if (p == null) return;
 		lock (sync)
