@@ -53,13 +53,13 @@ namespace Raptor
         /// <summary>
         /// Gets the key given its associated value
         /// </summary>
-        /// <param name="eTyepe">A valid value to retrieve</param>
+        /// <param name="value">A valid value to retrieve</param>
         /// <returns> The key associated with the supplied value</returns>
-        public K GetKey(V eTyepe)
+        public K GetKey(V value)
         {
             // Looks the value up in the reverse map, which throws KeyNotFoundException for a value
             // it does not hold.
-            return Inverted[eTyepe];
+            return Inverted[value];
         }
     }
 }

@@ -270,8 +270,7 @@ namespace Raptor
                 // Throws if the header timestamp fields do not form a valid date, for example a
                 // month of 0.
                 RendalorHeaderTimeStamp ts = dataRoot.Header.TimeStamp;
-                string strDate = FormatDate(ts.day, ts.month, ts.year, ts.hour, ts.minute, ts.second );   
-                return strDate;
+                return FormatDate(ts.day, ts.month, ts.year, ts.hour, ts.minute, ts.second );   
             }
         }
 
@@ -372,7 +371,7 @@ namespace Raptor
                 string rfImmunity = GetAppModeSetting<string>("RfImmunity");
                 // Reads trace 0 only, and throws if that trace lacks SmoothingAperature. The
                 // setting id is spelled as the file spells it.
-                float smoothingAperture = (float)(GetTraceSetting<float>(0, "SmoothingAperature"));
+                float smoothingAperture = GetTraceSetting<float>(0, "SmoothingAperature");
                 
                 string model = dataRoot.Header.Model.value;
                 string optionsInstalled= dataRoot.Header.OptionsInstalled.value;
@@ -429,11 +428,11 @@ namespace Raptor
                 string timeStamp = RaptorDataAdapter.FormatDate(ts.day, ts.month, ts.year, ts.hour, ts.minute, ts.second);
                 
                 // Always empty here; it is passed through to MeasurementParameters as is.
-                string traceSummary = "";
+                string deviceName = "";
 
                 return new MeasurementParameters(startFrequency, stopFrequency, calibration,displayPointCount,
                 rfImmunity, smoothingAperture, model, optionsInstalled, externalSerialNumber, packageInfo,
-                timeStamp, traceSummary, averagingState, sweepCount,averagingFactor, cableLoss, propVelocity, distanceResolution, sourcePowerRange);                
+                timeStamp, deviceName, averagingState, sweepCount,averagingFactor, cableLoss, propVelocity, distanceResolution, sourcePowerRange);                
             }
         }
 
@@ -533,10 +532,9 @@ namespace Raptor
                     RaptorDataAdapter adapter = new RaptorDataAdapter();
                     // Read as Windows-1252, unlike CreateFromFile which uses UTF-8, so non-ASCII
                     // text may decode differently between the two paths.
-                    string xmlContent0 = File.ReadAllText(filename, Encoding.GetEncoding(1252));
-                    adapter.CreateXmlModel(xmlContent0);
+                    adapter.CreateXmlModel(File.ReadAllText(filename, Encoding.GetEncoding(1252)));
                     adapter.ReadApplicationModeSettings();
-                    traceCount = (int)adapter.GetAppModeSetting<int>("TotalTraceCount");
+                    traceCount = adapter.GetAppModeSetting<int>("TotalTraceCount");
             }
             catch (Exception)
             {
@@ -704,8 +702,7 @@ namespace Raptor
 
             foreach (RendalorApplicationModesModeTrace trace in dataRoot.Application.Modes.Mode.Traces)
             {
-                string rawPoints = trace.TraceData.Value;
-                byte[] points = Convert.FromBase64String(rawPoints);
+                byte[] points = Convert.FromBase64String(trace.TraceData.Value);
                 // Base64 decodes to 4-byte floats in machine byte order. Trailing bytes that do
                 // not fill a whole float are dropped by the integer division.
                 float[] floatPoints = new float[points.Length / sizeof(float)];
@@ -756,8 +753,7 @@ namespace Raptor
                     MarkerSettings[] markers = new MarkerSettings[12];
                     foreach (RendalorApplicationModesModeTraceMarkersMarker marker in markersSet.Marker)
                     {
-                        MarkerSettings markerSettings = MarkerSettings.CreateFrom(marker, trace.name, this);
-                        markers[index] = markerSettings;
+                        markers[index] = MarkerSettings.CreateFrom(marker, trace.name, this);
                         index++;
                     }
 
@@ -816,8 +812,7 @@ namespace Raptor
                     }
                 }
             }
-           object setting = this.appModeSettings[settingId];
-            RendalorApplicationModesModeSetting apmSetting = (RendalorApplicationModesModeSetting)setting;
+            RendalorApplicationModesModeSetting apmSetting = (RendalorApplicationModesModeSetting)this.appModeSettings[settingId];
 
             Type dataType = typeof(T);
 
@@ -855,8 +850,7 @@ namespace Raptor
                 // and gives true... only if " " parses; for bool it throws FormatException.
                 return (T)Convert.ChangeType(" ", typeof(T));
             }
-            object setting = this.portSettings[index][settingId];
-            RendalorApplicationModesModePortSetting portSetting = (RendalorApplicationModesModePortSetting)setting;
+            RendalorApplicationModesModePortSetting portSetting = (RendalorApplicationModesModePortSetting)this.portSettings[index][settingId];
 
             Type dataType = typeof(T);
 
@@ -880,16 +874,14 @@ namespace Raptor
         public T GetTraceSetting<T>(int traceIndex, string settingId)
         {
             // No missing-key fallback here: an absent setting throws KeyNotFoundException.
-            object setting = this.traceSettings[traceIndex][settingId];
-            RendalorApplicationModesModeTraceSetting tracesetting = (RendalorApplicationModesModeTraceSetting)setting;
+            RendalorApplicationModesModeTraceSetting tracesetting = (RendalorApplicationModesModeTraceSetting)this.traceSettings[traceIndex][settingId];
 
             return (T)Convert.ChangeType(tracesetting.value, typeof(T));
         }
         public T GetTraceSetting<T>(string traceName, string settingId)
         {
             // Throws KeyNotFoundException for an unknown trace name or setting id.
-            object setting = this.traceSettingsByName[traceName][settingId];
-            RendalorApplicationModesModeTraceSetting tracesetting = (RendalorApplicationModesModeTraceSetting)setting;
+            RendalorApplicationModesModeTraceSetting tracesetting = (RendalorApplicationModesModeTraceSetting)this.traceSettingsByName[traceName][settingId];
 
             return (T)Convert.ChangeType(tracesetting.value, typeof(T));
         }
@@ -1096,15 +1088,14 @@ namespace Raptor
                     dataRoot.Appendix.SubTitle = new AppendixSubTitle();
 
                     // Five overlay slots are created by default.
-                    dataRoot.Appendix.Overlays = new AppendixOverlay[5];
+                    dataRoot.Appendix.Overlays = new AppendixOverlay[Constants.MaxOverlays];
 
-                    for (int i = 0; i < 5; i++) {
+                    for (int i = 0; i < Constants.MaxOverlays; i++) {
                         dataRoot.Appendix.Overlays[i] = new AppendixOverlay();
                     }
 
                 }
-                AppendixInfo appendix = new AppendixInfo(dataRoot.Appendix);
-                return appendix;
+                return new AppendixInfo(dataRoot.Appendix);
             }
 
         }
@@ -1157,9 +1148,7 @@ namespace Raptor
                     // traces in limits.
                     if (limit.graph == traceGraphType)
                     {
-                        LimitLineControl boundedLimitLine =
-                            LimitLineControl.CreateFrom(limit, traceGraphType, StartFrequency, StopFrequency);
-                        limits.Add(boundedLimitLine);
+                        limits.Add(LimitLineControl.CreateFrom(limit, traceGraphType, StartFrequency, StopFrequency));
                         index++;
                         break;
                     }
@@ -1635,8 +1624,7 @@ namespace Raptor
                             y1 = tracePoints[pointIndex*2+1];
                             freq = freqPoints[pointIndex];
 
-                            string pointValue = "P_" + pointIndex.ToString();
-                            csvBuilder.AppendFormat(pointValue);
+                            csvBuilder.AppendFormat("P_" + pointIndex.ToString());
 
                             if (options.S11RealImag)
                             {
@@ -1803,14 +1791,12 @@ namespace Raptor
 
         public double VNAGraphTop(int traceIndex)
         {
-            string graphType = GetInternalGraphType(traceIndex);
             // Uses the trace's own graph code as the scale key, with scale 1.
-            return CalRefResLine(graphType, 1, traceIndex, true);
+            return CalRefResLine(GetInternalGraphType(traceIndex), 1, traceIndex, true);
         }
         public double VNAGraphBottom(int traceIndex)
         {
-            string graphType = GetInternalGraphType(traceIndex);
-            return CalRefResLine(graphType, 1, traceIndex, false);
+            return CalRefResLine(GetInternalGraphType(traceIndex), 1, traceIndex, false);
         }
 
         #region Private Fields

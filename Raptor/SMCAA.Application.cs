@@ -127,7 +127,7 @@ namespace SMCAA
         [XmlAttribute] public string value { get; set; }
     }
 
-    /// <summary>Limits of a trace, as 003's RaptorCAA twins name them.</summary>
+    /// <summary>Limits of a trace, as ZalreRo's RaptorCAA twins name them.</summary>
     public class RendalorApplicationModesModeTraceLimits
     {
         [XmlElement("Limit")]

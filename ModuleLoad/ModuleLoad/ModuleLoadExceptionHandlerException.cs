@@ -41,9 +41,9 @@ internal class ModuleLoadExceptionHandlerException : ModuleLoadException
 	public override string ToString()
 	{
 		// A missing inner or nested exception becomes empty text so the format never prints null.
-		string text = ((InnerException != null) ? InnerException.ToString() : string.Empty);
-		string text2 = ((NestedException != null) ? NestedException.ToString() : string.Empty);
-		string result = string.Format(formatString, GetType(), Message ?? string.Empty, text ?? string.Empty, text2 ?? string.Empty);
+		string innerText = ((InnerException != null) ? InnerException.ToString() : string.Empty);
+		string nestedText = ((NestedException != null) ? NestedException.ToString() : string.Empty);
+		string result = string.Format(formatString, GetType(), Message ?? string.Empty, innerText ?? string.Empty, nestedText ?? string.Empty);
 		GC.KeepAlive(this);
 		return result;
 	}
