@@ -1,9 +1,9 @@
 Imports System.Math
 Imports System.Net.Mail
 Imports System.Windows.Forms.VisualStyles.VisualStyleElement
-Imports Preset_DORLARIO
-Imports TraceEdit_DORLARIO
-Imports Checksum_DORLARIO
+Imports Preset
+Imports TraceEdit
+Imports Checksum
 
 
 Partial Public Class IXREMEXView

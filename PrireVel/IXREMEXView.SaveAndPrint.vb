@@ -7,7 +7,7 @@ Imports System.IO
 Imports System.Math
 Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
-Imports PrireVel.modPlots
+Imports ZalreRo.modPlots
 Partial Public Class IXREMEXView
     Inherits System.Windows.Forms.UserControl
 
