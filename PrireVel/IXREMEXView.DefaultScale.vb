@@ -191,7 +191,7 @@ Partial Public Class IXREMEXView
                 ' For units 4, 5, 7 and 9 the step is a tenth of the top level, so an unclamped
                 ' range runs from DefMaxY down to 0. Other units use SCALE, falling back to 10
                 ' when it is below 1.
-                If iUnits <> 4 And iUnits <> 5 And iUnits <> 9 And iUnits <> 7 Then
+                If iUnits <> AmplitudeUnits.V And iUnits <> AmplitudeUnits.W And iUnits <> NoiseUnits.dBs_per_Hz And iUnits <> AmplitudeUnits.A Then
                     DefStepY = rVal(ExtractParameter("SCALE", -1, 1, ""))
                     If DefStepY < 1 Then DefStepY = 10
                 Else
@@ -261,7 +261,7 @@ Partial Public Class IXREMEXView
                 End If
 
 
-                If iUnits <> 4 And iUnits <> 5 And iUnits <> 9 And iUnits <> 7 Then
+                If iUnits <> AmplitudeUnits.V And iUnits <> AmplitudeUnits.W And iUnits <> NoiseUnits.dBs_per_Hz And iUnits <> AmplitudeUnits.A Then
                     DefStepY = rVal(ExtractParameter("SCALE", -1, 1, ""))
                     If DefStepY < 1 Then DefStepY = 10
                 Else

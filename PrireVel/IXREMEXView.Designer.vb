@@ -78,11 +78,11 @@ Partial Public Class IXREMEXView
         Me.menuTextSmaller = New System.Windows.Forms.MenuItem()
         Me.menuTextSmallest = New System.Windows.Forms.MenuItem()
         Me.MenuItem8 = New System.Windows.Forms.MenuItem()
-        Me.MenuItem6 = New System.Windows.Forms.MenuItem()
+        Me.menuClipboard = New System.Windows.Forms.MenuItem()
         Me.menuCopyBitmap = New System.Windows.Forms.MenuItem()
         Me.menuCopy2Clip = New System.Windows.Forms.MenuItem()
         Me.MenuItem11 = New System.Windows.Forms.MenuItem()
-        Me.MenuItem14 = New System.Windows.Forms.MenuItem()
+        Me.menuFile = New System.Windows.Forms.MenuItem()
         Me.menuSaveFile = New System.Windows.Forms.MenuItem()
         Me.menuSaveBitmap = New System.Windows.Forms.MenuItem()
         Me.menuExport = New System.Windows.Forms.MenuItem()
@@ -90,8 +90,8 @@ Partial Public Class IXREMEXView
         Me.MenuItem16 = New System.Windows.Forms.MenuItem()
         Me.menuFileTitle = New System.Windows.Forms.MenuItem()
         Me.menuFileSubtitle = New System.Windows.Forms.MenuItem()
-        Me.MenuItem19 = New System.Windows.Forms.MenuItem()
-        Me.MenuItem22 = New System.Windows.Forms.MenuItem()
+        Me.menuFileOperatorName = New System.Windows.Forms.MenuItem()
+        Me.menuFileTowerName = New System.Windows.Forms.MenuItem()
         Me.MenuItem5 = New System.Windows.Forms.MenuItem()
         Me.menuUndoZoom = New System.Windows.Forms.MenuItem()
         Me.MenuItem21 = New System.Windows.Forms.MenuItem()
@@ -128,14 +128,14 @@ Partial Public Class IXREMEXView
         Me.OFFToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.TraceToolBar = New System.Windows.Forms.ToolBar()
         Me.refButton = New System.Windows.Forms.ToolBarButton()
-        Me.lastButton = New System.Windows.Forms.ToolBarButton()
+        Me.markerTraceButton = New System.Windows.Forms.ToolBarButton()
         Me.PanelEntry.SuspendLayout()
         Me.markerModeMenu.SuspendLayout()
         Me.SuspendLayout()
         '
         'PopupGraphMenu
         '
-        Me.PopupGraphMenu.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.menuDisplayOptions, Me.MenuItem4, Me.MenuMarkersHead, Me.MenuItem7, Me.menuViewLimitLines, Me.MenuItem2, Me.MenuAnnotations, Me.MenuItem17, Me.MenuMouseFunctions, Me.MenuItem3, Me.menuTextSize, Me.MenuItem8, Me.MenuItem6, Me.MenuItem11, Me.MenuItem14, Me.MenuItem5, Me.menuUndoZoom, Me.MenuItem21, Me.menuMarkerPreset, Me.MenuItem23, Me.menuLimitLinePreset, Me.MenuItem13, Me.menuTraceEditor})
+        Me.PopupGraphMenu.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.menuDisplayOptions, Me.MenuItem4, Me.MenuMarkersHead, Me.MenuItem7, Me.menuViewLimitLines, Me.MenuItem2, Me.MenuAnnotations, Me.MenuItem17, Me.MenuMouseFunctions, Me.MenuItem3, Me.menuTextSize, Me.MenuItem8, Me.menuClipboard, Me.MenuItem11, Me.menuFile, Me.MenuItem5, Me.menuUndoZoom, Me.MenuItem21, Me.menuMarkerPreset, Me.MenuItem23, Me.menuLimitLinePreset, Me.MenuItem13, Me.menuTraceEditor})
         '
         'menuDisplayOptions
         '
@@ -358,11 +358,11 @@ Partial Public Class IXREMEXView
         Me.MenuItem8.Index = 11
         Me.MenuItem8.Text = "-"
         '
-        'MenuItem6
+        'menuClipboard
         '
-        Me.MenuItem6.Index = 12
-        Me.MenuItem6.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.menuCopyBitmap, Me.menuCopy2Clip})
-        Me.MenuItem6.Text = "Clipboard"
+        Me.menuClipboard.Index = 12
+        Me.menuClipboard.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.menuCopyBitmap, Me.menuCopy2Clip})
+        Me.menuClipboard.Text = "Clipboard"
         '
         'menuCopyBitmap
         '
@@ -380,11 +380,11 @@ Partial Public Class IXREMEXView
         Me.MenuItem11.Index = 13
         Me.MenuItem11.Text = "-"
         '
-        'MenuItem14
+        'menuFile
         '
-        Me.MenuItem14.Index = 14
-        Me.MenuItem14.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.menuSaveFile, Me.menuSaveBitmap, Me.menuExport, Me.menuPrint, Me.MenuItem16, Me.menuFileTitle, Me.menuFileSubtitle, Me.MenuItem19, Me.MenuItem22})
-        Me.MenuItem14.Text = "File"
+        Me.menuFile.Index = 14
+        Me.menuFile.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.menuSaveFile, Me.menuSaveBitmap, Me.menuExport, Me.menuPrint, Me.MenuItem16, Me.menuFileTitle, Me.menuFileSubtitle, Me.menuFileOperatorName, Me.menuFileTowerName})
+        Me.menuFile.Text = "File"
         '
         'menuSaveFile
         '
@@ -423,15 +423,15 @@ Partial Public Class IXREMEXView
         Me.menuFileSubtitle.Index = 6
         Me.menuFileSubtitle.Text = "Edit Measurement Title ..."
         '
-        'MenuItem19
+        'menuFileOperatorName
         '
-        Me.MenuItem19.Index = 7
-        Me.MenuItem19.Text = "Edit Operator Name"
+        Me.menuFileOperatorName.Index = 7
+        Me.menuFileOperatorName.Text = "Edit Operator Name"
         '
-        'MenuItem22
+        'menuFileTowerName
         '
-        Me.MenuItem22.Index = 8
-        Me.MenuItem22.Text = "Edit Tower Name"
+        Me.menuFileTowerName.Index = 8
+        Me.menuFileTowerName.Text = "Edit Tower Name"
         '
         'MenuItem5
         '
@@ -645,7 +645,7 @@ Partial Public Class IXREMEXView
         '
         'TraceToolBar
         '
-        Me.TraceToolBar.Buttons.AddRange(New System.Windows.Forms.ToolBarButton() {Me.refButton, Me.lastButton})
+        Me.TraceToolBar.Buttons.AddRange(New System.Windows.Forms.ToolBarButton() {Me.refButton, Me.markerTraceButton})
         Me.TraceToolBar.Dock = System.Windows.Forms.DockStyle.None
         Me.TraceToolBar.Location = New System.Drawing.Point(0, 0)
         Me.TraceToolBar.Name = "TraceToolBar"
@@ -658,11 +658,11 @@ Partial Public Class IXREMEXView
         Me.refButton.Style = System.Windows.Forms.ToolBarButtonStyle.DropDownButton
         Me.refButton.Text = "Trace 1"
         '
-        'lastButton
+        'markerTraceButton
         '
-        Me.lastButton.DropDownMenu = Me.MkrTraceMenu
-        Me.lastButton.Style = System.Windows.Forms.ToolBarButtonStyle.DropDownButton
-        Me.lastButton.Text = "Marker"
+        Me.markerTraceButton.DropDownMenu = Me.MkrTraceMenu
+        Me.markerTraceButton.Style = System.Windows.Forms.ToolBarButtonStyle.DropDownButton
+        Me.markerTraceButton.Text = "Marker"
         '
         'IXREMEXView
         '

@@ -80,7 +80,7 @@ Partial Public Class IXREMEXView
 
         'Write the Center Frequency and Span labels at the top of the graph.
         'Follow the priority laid out in ProcessXData.
-        Dim i2 As Int16 = 1
+        Dim headerRow As Int16 = 1
         Dim sLabels() As String = {"Trace 1: ", "Trace 2: ", "Trace 3: ", "Trace 4: ", "Trace 5: ", "Trace 6: "}
 
         'This was changed from If Span> 0 then
@@ -91,7 +91,7 @@ Partial Public Class IXREMEXView
         ' span under 10 kHz when the labels are formatted.
         If ZeroSpan Then
 
-            WriteXLabel(sLabels(i2 - 1) & "Center Freq: " & ScaleFrequency(FreqCenter * 1000000, 3, False), -1, 0, 1, False)
+            WriteXLabel(sLabels(headerRow - 1) & "Center Freq: " & ScaleFrequency(FreqCenter * 1000000, 3, False), -1, 0, 1, False)
             WriteXLabel("Span: " & ScaleFrequency(FreqSpan, -1, False), 0, 0, 1, False)
             WriteXLabel("Sweep Time: " & ScaleFrequency(ZeroSpanSweepTime, 4, ZeroSpan), 1, 0, 1, False)
             spanValue = 0
@@ -102,15 +102,15 @@ Partial Public Class IXREMEXView
             If bXGridLines = True Or bDrawXLabels = True Then
                 DrawXLabels()
             End If
-            ' TraceStatus is a bit mask from &H1 for trace 1 up to &H20 for trace 6. i2 counts
+            ' TraceStatus is a bit mask from &H1 for trace 1 up to &H20 for trace 6. headerRow counts
             ' header rows below the graph, so each shown trace takes the next row.
-            If MyX IsNot Nothing And (TraceStatus And &H1) Then
+            If MyX IsNot Nothing And (TraceStatus And AvailableTraces.Trace1) Then
                 'Just display the label in the center of the graph
                 If TraceCount = 1 Then
                     ' MinX and MaxX are in MHz. With 99.5 and 100.5 the header shows a 100 MHz
                     ' centre and a 1 MHz span, and spanValue becomes 1000.
-                    WriteXLabel(sLabels(i2 - 1) & "Center Freq: " & ScaleFrequency((MaxX + MinX) / 2 * 1.0E+06, -1, False), -1, 0, i2)
-                    WriteXLabel("Span: " & ScaleFrequency((MaxX - MinX) * 1.0E+06, -1, False), i2, 0, 1)
+                    WriteXLabel(sLabels(headerRow - 1) & "Center Freq: " & ScaleFrequency((MaxX + MinX) / 2 * 1.0E+06, -1, False), -1, 0, headerRow)
+                    WriteXLabel("Span: " & ScaleFrequency((MaxX - MinX) * 1.0E+06, -1, False), headerRow, 0, 1)
                     Try
                         spanValue = (MaxX - MinX) * 1000
                     Catch ex As Exception
@@ -120,19 +120,19 @@ Partial Public Class IXREMEXView
                     ' With several traces, trace 1's header uses the stored FreqCenter and
                     ' FreqSpan rather than the axis limits. The last argument adds a colour square
                     ' when MyYPos is 1.
-                    WriteXLabel(sLabels(i2 - 1) & "Center Freq: " & ScaleFrequency(FreqCenter * 1.0E+06, -1, False), -1, 0, i2, MyYPos = 1)
-                    WriteXLabel("Span: " & ScaleFrequency(FreqSpan * 1.0E+06, -1, False), i2, 0, 1)
+                    WriteXLabel(sLabels(headerRow - 1) & "Center Freq: " & ScaleFrequency(FreqCenter * 1.0E+06, -1, False), -1, 0, headerRow, MyYPos = 1)
+                    WriteXLabel("Span: " & ScaleFrequency(FreqSpan * 1.0E+06, -1, False), headerRow, 0, 1)
                     Try
                         spanValue = (FreqSpan * 1000)
                     Catch ex As Exception
                         spanValue = -1
                     End Try
                 End If
-                i2 += 1
+                headerRow += 1
             Else
-                If TraceStatus And 1 Then
-                    WriteXLabel(sLabels(i2 - 1) & "Center Freq: " & ScaleFrequency((MaxX + MinX) / 2, -1, False), -1, 0, i2)
-                    WriteXLabel("Span: " & ScaleFrequency(MaxX - MinX * 1, -1, False), i2, 0, 1)
+                If TraceStatus And AvailableTraces.Trace1 Then
+                    WriteXLabel(sLabels(headerRow - 1) & "Center Freq: " & ScaleFrequency((MaxX + MinX) / 2, -1, False), -1, 0, headerRow)
+                    WriteXLabel("Span: " & ScaleFrequency(MaxX - MinX * 1, -1, False), headerRow, 0, 1)
                 End If
 
                 Try
@@ -146,68 +146,68 @@ Partial Public Class IXREMEXView
 
         ' Each shown trace overwrites spanValue, so the X-axis precision follows the
         ' highest-numbered trace whose bit is set in TraceStatus, even in zero span.
-        If MyX1 IsNot Nothing And (TraceStatus And &H2) Then
+        If MyX1 IsNot Nothing And (TraceStatus And AvailableTraces.Trace2) Then
             'Just display the label in the center of the graph
             Dim xSt = MyX1(0)
             Dim xSp = MyX1(UBound(MyX1))
-            WriteXLabel(sLabels(1) & "Center Freq: " & ScaleFrequency(FreqCenter2 * 1.0E+06, -1, False), -1, 1, i2, MyYPos = 2)
-            WriteXLabel("Span: " & ScaleFrequency(FreqSpan2 * 1.0E+06, -1, False), 1, 1, i2)
+            WriteXLabel(sLabels(1) & "Center Freq: " & ScaleFrequency(FreqCenter2 * 1.0E+06, -1, False), -1, 1, headerRow, MyYPos = 2)
+            WriteXLabel("Span: " & ScaleFrequency(FreqSpan2 * 1.0E+06, -1, False), 1, 1, headerRow)
             Try
                 spanValue = (FreqSpan2 * 1000)
             Catch ex As Exception
                 spanValue = -1
             End Try
-            i2 += 1
+            headerRow += 1
         End If
 
-        If MyX2 IsNot Nothing And (TraceStatus And &H4) Then
+        If MyX2 IsNot Nothing And (TraceStatus And AvailableTraces.Trace3) Then
             'Just display the label in the center of the graph
             Dim xSt = MyX2(0)
             Dim xSp = MyX2(UBound(MyX2))
-            WriteXLabel(sLabels(2) & "Center Freq: " & ScaleFrequency(FreqCenter3 * 1.0E+06, -1, False), -1, 2, i2, MyYPos = 3)
-            WriteXLabel("Span: " & ScaleFrequency(FreqSpan3 * 1.0E+06, -1, False), 1, 2, i2)
+            WriteXLabel(sLabels(2) & "Center Freq: " & ScaleFrequency(FreqCenter3 * 1.0E+06, -1, False), -1, 2, headerRow, MyYPos = 3)
+            WriteXLabel("Span: " & ScaleFrequency(FreqSpan3 * 1.0E+06, -1, False), 1, 2, headerRow)
             Try
                 spanValue = FreqSpan3 * 1000
             Catch ex As Exception
                 spanValue = -1
             End Try
-            i2 += 1
+            headerRow += 1
         End If
 
-        If MyX3 IsNot Nothing And (TraceStatus And &H8) Then
+        If MyX3 IsNot Nothing And (TraceStatus And AvailableTraces.Trace4) Then
             'Just display the label in the center of the graph
             Dim xSt = MyX3(0)
             Dim xSp = MyX3(UBound(MyX3))
-            WriteXLabel(sLabels(3) & "Center Freq: " & ScaleFrequency(FreqCenter4 * 1.0E+06, -1, False), -1, 3, i2, MyYPos = 4)
-            WriteXLabel("Span: " & ScaleFrequency(FreqSpan4 * 1.0E+06, -1, False), 1, 3, i2)
+            WriteXLabel(sLabels(3) & "Center Freq: " & ScaleFrequency(FreqCenter4 * 1.0E+06, -1, False), -1, 3, headerRow, MyYPos = 4)
+            WriteXLabel("Span: " & ScaleFrequency(FreqSpan4 * 1.0E+06, -1, False), 1, 3, headerRow)
             Try
                 spanValue = FreqSpan4 * 1000
             Catch ex As Exception
                 spanValue = -1
             End Try
-            i2 += 1
+            headerRow += 1
         End If
 
-        If MyX4 IsNot Nothing And (TraceStatus And &H10) Then
+        If MyX4 IsNot Nothing And (TraceStatus And AvailableTraces.Trace5) Then
             'Just display the label in the center of the graph
             Dim xSt = MyX4(0)
             Dim xSp = MyX4(UBound(MyX4))
-            WriteXLabel(sLabels(4) & "Center Freq: " & ScaleFrequency(FreqCenter5 * 1.0E+06, -1, False), -1, 4, i2, MyYPos = 5)
-            WriteXLabel("Span: " & ScaleFrequency(FreqSpan5 * 1.0E+06, -1, False), 1, 4, i2)
+            WriteXLabel(sLabels(4) & "Center Freq: " & ScaleFrequency(FreqCenter5 * 1.0E+06, -1, False), -1, 4, headerRow, MyYPos = 5)
+            WriteXLabel("Span: " & ScaleFrequency(FreqSpan5 * 1.0E+06, -1, False), 1, 4, headerRow)
             Try
                 spanValue = FreqSpan5 * 1000
             Catch ex As Exception
                 spanValue = -1
             End Try
-            i2 += 1
+            headerRow += 1
         End If
 
-        If MyX5 IsNot Nothing And (TraceStatus And &H20) Then
+        If MyX5 IsNot Nothing And (TraceStatus And AvailableTraces.Trace6) Then
             'Just display the label in the center of the graph
             Dim xSt = MyX5(0)
             Dim xSp = MyX5(UBound(MyX5))
-            WriteXLabel(sLabels(5) & "Center Freq: " & ScaleFrequency(FreqCenter6 * 1.0E+06, -1, False), -1, 5, i2, MyYPos = 6)
-            WriteXLabel("Span: " & ScaleFrequency(FreqSpan6 * 1.0E+06, -1, False), 1, 5, i2)
+            WriteXLabel(sLabels(5) & "Center Freq: " & ScaleFrequency(FreqCenter6 * 1.0E+06, -1, False), -1, 5, headerRow, MyYPos = 6)
+            WriteXLabel("Span: " & ScaleFrequency(FreqSpan6 * 1.0E+06, -1, False), 1, 5, headerRow)
             Try
                 spanValue = FreqSpan6 * 1000
             Catch ex As Exception

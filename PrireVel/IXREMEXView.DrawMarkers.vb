@@ -10,7 +10,7 @@ Partial Public Class IXREMEXView
 
     Private Sub DrawMarkers()
         Dim Pen As Pen
-        Dim BlueBrush As SolidBrush
+        Dim markerBrush As SolidBrush
         Dim LineBottom As Integer
         Dim LineTop As Integer
         Dim Y As Single
@@ -22,13 +22,13 @@ Partial Public Class IXREMEXView
 
         fontscale = GetFontScale()
         Pen = New Pen(cMarkerColor, 1) 'zoom - use Top and height of GraphBox here
-        BlueBrush = New SolidBrush(cMarkerColor)
-        Dim Arial10B As New Font("Arial", fontscale, FontStyle.Bold)
+        markerBrush = New SolidBrush(cMarkerColor)
+        Dim labelFont As New Font("Arial", fontscale, FontStyle.Bold)
         mBackBrush = New SolidBrush(cMarkerColor)
 
         On Error Resume Next
         For i = 0 To UBound(Markers)
-            If Markers(i).State And 1 Then 'Marker is on
+            If Markers(i).State And MarkerStates.Enable Then 'Marker is on
                 ' When marker 1 is the reference, only marker 1 is drawn.
                 If Not bMarker1asReference Or i = 0 Then
                     If i = ActiveMarker Then
@@ -84,7 +84,7 @@ Partial Public Class IXREMEXView
                             Case MarkerTypes.Cirlce
                                 ctlGraphics.DrawEllipse(Pen, x, Y, 7, 7)
                             Case MarkerTypes.Box
-                                ctlGraphics.FillRectangle(BlueBrush, x - 3, Y - 3, 7, 7)
+                                ctlGraphics.FillRectangle(markerBrush, x - 3, Y - 3, 7, 7)
                             Case MarkerTypes.Triangle
                                 ctlGraphics.DrawLine(Pen, x, Y, x + 4, Y + 8)
                                 ctlGraphics.DrawLine(Pen, x + 4, Y + 8, x - 4, Y + 8)
@@ -96,7 +96,7 @@ Partial Public Class IXREMEXView
                                 If Y > GraphBox.Top + GraphBox.Height Then Y = GraphBox.Top + GraphBox.Height
                                 ' Bit &H8000 marks a fixed marker, which is drawn as an X cross
                                 ' instead of a triangle.
-                                If (Markers(i).State And &H8000) = &H8000 Then
+                                If (Markers(i).State And MarkerState.Fixed) = MarkerState.Fixed Then
                                     ctlGraphics.DrawLine(Pen, x - 6, Y - 6, x + 6, Y + 6)
                                     ctlGraphics.DrawLine(Pen, x - 6, Y + 6, x + 6, Y - 6)
                                 Else
@@ -108,23 +108,23 @@ Partial Public Class IXREMEXView
                         End Select
                         If bShowMarkerNumbers Then
                             s = Format((i + 1), "")
-                            Dim LBL As Integer
-                            LBL = ctlGraphics.MeasureString(s, Arial10B).Width
+                            Dim labelWidth As Integer
+                            labelWidth = ctlGraphics.MeasureString(s, labelFont).Width
                             ' The number sits one text height plus 10 pixels above the marker and
                             ' is clamped to the graph box.
-                            Y = Y - ctlGraphics.MeasureString(s, Arial10B).Height - 10
+                            Y = Y - ctlGraphics.MeasureString(s, labelFont).Height - 10
                             If Y < GraphBox.Top Then Y = GraphBox.Top
                             If Y > GraphBox.Top + GraphBox.Height - 1 Then Y = GraphBox.Top + GraphBox.Height - 1
                             ' Labels are centred on symbol markers. For line markers the label
                             ' ends at the line.
-                            If iMarkerType <> MarkerTypes.Line Then LBL = LBL / 2
+                            If iMarkerType <> MarkerTypes.Line Then labelWidth = labelWidth / 2
                             ' Delta markers show their number, "Δ" and the reference, e.g. "2Δ1",
                             ' shifted 7 more pixels left to fit the longer label.
-                            If (Markers(i).State And &H20) = &H20 Then 'delta marker
+                            If (Markers(i).State And MarkerStates.DeltaRef) = MarkerStates.DeltaRef Then 'delta marker
                                 s = s & "Δ" & CStr(Markers(i).ref)
-                                ctlGraphics.DrawString(s, Arial10B, mBackBrush, x - LBL - 7, Y)
+                                ctlGraphics.DrawString(s, labelFont, mBackBrush, x - labelWidth - 7, Y)
                             Else
-                                ctlGraphics.DrawString(s, Arial10B, mBackBrush, x - LBL, Y)
+                                ctlGraphics.DrawString(s, labelFont, mBackBrush, x - labelWidth, Y)
                             End If
                         End If
                     End If
@@ -133,15 +133,15 @@ Partial Public Class IXREMEXView
         Next
 
         Pen.Dispose()
-        BlueBrush.Dispose()
+        markerBrush.Dispose()
         mBackBrush.Dispose()
-        Arial10B.Dispose()
+        labelFont.Dispose()
     End Sub
 
 
     Private Sub DrawMarkers_THD()
         Dim Pen As Pen
-        Dim BlueBrush As SolidBrush
+        Dim markerBrush As SolidBrush
         Dim Y As Single
         Dim x As Integer
         Dim s As String
@@ -151,8 +151,8 @@ Partial Public Class IXREMEXView
 
         fontscale = GetFontScale()
         Pen = New Pen(cMarkerColor, 1) 'zoom - use Top and height of GraphBox here
-        BlueBrush = New SolidBrush(cMarkerColor)
-        Dim Arial10B As New Font("Arial", fontscale, FontStyle.Bold)
+        markerBrush = New SolidBrush(cMarkerColor)
+        Dim labelFont As New Font("Arial", fontscale, FontStyle.Bold)
         mBackBrush = New SolidBrush(cMarkerColor)
 
 
@@ -174,30 +174,30 @@ Partial Public Class IXREMEXView
 
                 ' The first THD marker is filled and the others are outlined.
                 If i = 0 Then
-                    ctlGraphics.FillEllipse(BlueBrush, x - 3, Y - 6, 6, 6)
+                    ctlGraphics.FillEllipse(markerBrush, x - 3, Y - 6, 6, 6)
                 Else
                     ctlGraphics.DrawEllipse(Pen, x - 3, Y - 6, 6, 6)
                 End If
 
                 s = Format((i + 1), "")
-                Dim LBL As Integer
-                LBL = ctlGraphics.MeasureString(s, Arial10B).Width
-                Y = Y - ctlGraphics.MeasureString(s, Arial10B).Height - 10
+                Dim labelWidth As Integer
+                labelWidth = ctlGraphics.MeasureString(s, labelFont).Width
+                Y = Y - ctlGraphics.MeasureString(s, labelFont).Height - 10
                 If Y < GraphBox.Top Then Y = GraphBox.Top
                 If Y > GraphBox.Top + GraphBox.Height - 1 Then Y = GraphBox.Top + GraphBox.Height - 1
-                LBL = LBL / 2
+                labelWidth = labelWidth / 2
 
 
-                ctlGraphics.DrawString(i + 1, Arial10B, mBackBrush, x - LBL, Y)
+                ctlGraphics.DrawString(i + 1, labelFont, mBackBrush, x - labelWidth, Y)
 
             End If
         Next
 
 
         Pen.Dispose()
-        BlueBrush.Dispose()
+        markerBrush.Dispose()
         mBackBrush.Dispose()
-        Arial10B.Dispose()
+        labelFont.Dispose()
     End Sub
 
     Private Sub ClearMarkers()
@@ -343,7 +343,7 @@ Partial Public Class IXREMEXView
         Dim TriggerStartTime As Double
         fontscale = GetFontScale()
         Dim mFont As New Font("Arial", fontscale)
-        Dim marker8 As New Font("Arial", fontscale, FontStyle.Bold)
+        Dim boldFont As New Font("Arial", fontscale, FontStyle.Bold)
         Dim mForeBrush As New SolidBrush(cTableFore)
         Dim mBackBrush As New SolidBrush(cTableBack)
 
@@ -402,7 +402,7 @@ Partial Public Class IXREMEXView
         markerTable.Draw(ctlGraphics)
 
         mFont.Dispose()
-        marker8.Dispose()
+        boldFont.Dispose()
         mForeBrush.Dispose()
         mBackBrush.Dispose()
         backpen.Dispose()
@@ -427,7 +427,7 @@ Partial Public Class IXREMEXView
         iTextRows = 0
         fontscale = GetFontScale()
         Dim mFont As New Font("Arial", fontscale)
-        Dim marker8 As New Font("Arial", fontscale, FontStyle.Bold)
+        Dim boldFont As New Font("Arial", fontscale, FontStyle.Bold)
         Dim mForeBrush As New SolidBrush(cTableFore)
         Dim mBackBrush As New SolidBrush(cTableBack)
 
@@ -484,7 +484,7 @@ Partial Public Class IXREMEXView
         ' entries.
         For i = 0 To 11 'marker 12
             ' With compression on, only markers whose on bit is set get a row.
-            If Not bCompressMarkerTable Or (Markers(i).State And &H1) > 0 Then
+            If Not bCompressMarkerTable Or (Markers(i).State And MarkerStates.Enable) > 0 Then
                 VisibleMarkerRows(iTextRows) = i
                 R = iTextRows * RowHeight + 1 + NewTop
                 If i = ActiveMarker Then
@@ -508,23 +508,23 @@ Partial Public Class IXREMEXView
                         Exit For
                     End If
                 Next
-                If Not bDeltaRow And Markers(nMkr).State And 1 Then
+                If Not bDeltaRow And Markers(nMkr).State And MarkerStates.Enable Then
 
                     newfont = mFont
                     If i = ActiveMarker And Not bDeltaActive Then
-                        newfont = marker8
+                        newfont = boldFont
                     End If
 
 
                     ' Mode comes from the state bits, first match wins: &H10000 Normal, &H20
                     ' Delta, &H8000 Fixed.
-                    If (Markers(nMkr).State And &H10000) = &H10000 Then
+                    If (Markers(nMkr).State And MarkerStates.Reference) = MarkerStates.Reference Then
                         PrintOnControl("Normal", mFont, mForeBrush, CInt(DistSpace + 0.7 * C), R)
 
 
-                    ElseIf (Markers(nMkr).State And &H20) = &H20 Then
+                    ElseIf (Markers(nMkr).State And MarkerStates.DeltaRef) = MarkerStates.DeltaRef Then
                         PrintOnControl("Delta", mFont, mForeBrush, CInt(DistSpace + 0.7 * C), R)
-                    ElseIf (Markers(nMkr).State And &H8000) = &H8000 Then
+                    ElseIf (Markers(nMkr).State And MarkerState.Fixed) = MarkerState.Fixed Then
                         PrintOnControl("Fixed", mFont, mForeBrush, CInt(DistSpace + 0.7 * C), R)
                     End If
 
@@ -558,7 +558,7 @@ Partial Public Class IXREMEXView
 
                 End If
                 newfont = mFont
-                If bDeltaRow And Markers(nMkr).State And 1 Then
+                If bDeltaRow And Markers(nMkr).State And MarkerStates.Enable Then
                     If bMarker1asReference Then
                         iNewRefMkr = 0 ' the very first
                     Else
@@ -581,7 +581,7 @@ Partial Public Class IXREMEXView
 
 
                     If i = ActiveMarker And bDeltaActive Then
-                        newfont = marker8
+                        newfont = boldFont
                     End If
 
                     'FIX_Marker
@@ -644,7 +644,7 @@ Partial Public Class IXREMEXView
             iTextRows = iTextRows + 1
         Next
         mFont.Dispose()
-        marker8.Dispose()
+        boldFont.Dispose()
         mForeBrush.Dispose()
         mBackBrush.Dispose()
         backpen.Dispose()

@@ -100,9 +100,9 @@ Partial Public Class IXREMEXView
         SetupMarkerTable()
         ReadMarkerValues()
         For I = 0 To 11
-            If (Markers(I).State And 1) = 1 Then
+            If (Markers(I).State And MarkerStates.Enable) = MarkerStates.Enable Then
                 Dim mi As IXREMEX.MarkerInfo = IXREMEX.MarkerInfo.Create(I + 1, GetMarkerModeFromState(Markers(I).State), Markers(I).Freq, Markers(I).Power, Markers(I).Trace + 1)
-                If (Markers(I).State And 32) = 32 Then mi.MarkerReference = Markers(I).ref
+                If (Markers(I).State And MarkerStates.DeltaRef) = MarkerStates.DeltaRef Then mi.MarkerReference = Markers(I).ref
                 mi.MarkerState = 1
                 markerTableModel.Add(mi)
             Else

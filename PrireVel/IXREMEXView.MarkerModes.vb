@@ -90,47 +90,47 @@ Partial Public Class IXREMEXView
     Private Sub SaveIXREMEXLimitLines()
         ' Slot 0 supplies the upper limit and slot 1 the lower limit. The LimitNodeCount entries
         ' feed the same two slots, in the same order.
-        Dim ll1 = ixremexModel.GetLimitObject(0)
-        Dim ll2 = ixremexModel.GetLimitObject(1)
+        Dim limitSettingsUpper = ixremexModel.GetLimitObject(0)
+        Dim limitSettingsLower = ixremexModel.GetLimitObject(1)
         ' When both node counts are zero the model is left untouched, so no empty limit objects
         ' are created.
         If Not (LimitNodeCount(0) = 0 And LimitNodeCount(1) = 0) Then
             Dim numberOfNodes As Short = LimitNodeCount(0) + LimitNodeCount(1)
 
             ' If we have no limit lines yet, make two to populate
-            If (ll1 Is Nothing) Then ll1 = ixremexModel.CreateLimit()
-            If (ll2 Is Nothing) Then ll2 = ixremexModel.CreateLimit()
+            If (limitSettingsUpper Is Nothing) Then limitSettingsUpper = ixremexModel.CreateLimit()
+            If (limitSettingsLower Is Nothing) Then limitSettingsLower = ixremexModel.CreateLimit()
             ' Create some control information if needed.
-            If (ll1.Control Is Nothing) Then
-                ll1.Control = ixremexModel.CreateLimitControl()
+            If (limitSettingsUpper.Control Is Nothing) Then
+                limitSettingsUpper.Control = ixremexModel.CreateLimitControl()
                 ' Set the Data property to empty text for now. This object is not being used by the IXREMEXView
-                ll1.Control.Data = New String(-1) {}
+                limitSettingsUpper.Control.Data = New String(-1) {}
             End If
-            If (ll2.Control Is Nothing) Then
-                ll2.Control = ixremexModel.CreateLimitControl()
-                ll2.Control.Data = New String(-1) {}
+            If (limitSettingsLower.Control Is Nothing) Then
+                limitSettingsLower.Control = ixremexModel.CreateLimitControl()
+                limitSettingsLower.Control.Data = New String(-1) {}
             End If
             ' Create the other limits if needed
-            Dim du As Double = CDbl(ixremexModel.GetSpectrumSetting("DisplayReferenceLevelOffset").value)
-            Dim lu = ll1.Upper
-            Dim ll = ll2.Lower
-            If lu Is Nothing Then
-                lu = ixremexModel.CreateLimitUpper()
-                lu.Data = New String(-1) {}
+            Dim refOffset As Double = CDbl(ixremexModel.GetSpectrumSetting("DisplayReferenceLevelOffset").value)
+            Dim upperLimit = limitSettingsUpper.Upper
+            Dim lowerLimit = limitSettingsLower.Lower
+            If upperLimit Is Nothing Then
+                upperLimit = ixremexModel.CreateLimitUpper()
+                upperLimit.Data = New String(-1) {}
             End If
-            If ll Is Nothing Then
-                ll = ixremexModel.CreateLimitLower()
-                ll.Data = New String(-1) {}
+            If lowerLimit Is Nothing Then
+                lowerLimit = ixremexModel.CreateLimitLower()
+                lowerLimit.Data = New String(-1) {}
             End If
             ' The builder always receives a non-Nothing Data array, even when the model held
             ' Nothing.
-            If lu.Data Is Nothing OrElse lu.Data.Length = 0 Then
-                lu.Data = New String(-1) {}
+            If upperLimit.Data Is Nothing OrElse upperLimit.Data.Length = 0 Then
+                upperLimit.Data = New String(-1) {}
             End If
-            If ll.Data Is Nothing OrElse ll.Data.Length = 0 Then
-                ll.Data = New String(-1) {}
+            If lowerLimit.Data Is Nothing OrElse lowerLimit.Data.Length = 0 Then
+                lowerLimit.Data = New String(-1) {}
             End If
-            ixremexModel.LimitsBuilder.Build(LimitNodeCount, lu, ll1, ll, ll2, LimitLines, du)
+            ixremexModel.LimitsBuilder.Build(LimitNodeCount, upperLimit, limitSettingsUpper, lowerLimit, limitSettingsLower, LimitLines, refOffset)
         End If
     End Sub
 
@@ -331,7 +331,7 @@ Partial Public Class IXREMEXView
 
             ' set the marker state
             Markers(mIndex).State = MarkerStates.Enable Or
-                                    32
+                                    MarkerStates.DeltaRef
 
             ' When no reference exists, the first free slot is turned into a position marker and
             ' used as the reference.

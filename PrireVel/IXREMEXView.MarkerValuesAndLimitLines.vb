@@ -96,7 +96,7 @@ Partial Public Class IXREMEXView
                 ' A marker with State bit 1 clear that lies outside MinX..MaxX is recentred. With
                 ' MinX 100 and MaxX 200 it moves to 150, and its level and trace index are taken
                 ' at that point.
-                If ((Markers(i).State And 1) = 0 And (Markers(i).Freq < MinX Or Markers(i).Freq > MaxX)) Then
+                If ((Markers(i).State And MarkerStates.Enable) = 0 And (Markers(i).Freq < MinX Or Markers(i).Freq > MaxX)) Then
                     Markers(i).Freq = (MinX + MaxX) / 2
                     Markers(i).Power = GetPowerFromFreq(Markers(i).Freq)
                     Markers(i).Point = GetMarkerIndex(Markers(i).Freq)
@@ -177,7 +177,6 @@ Partial Public Class IXREMEXView
     ''' 0.6.
     ''' </summary>
     Private Function GetMarkerIndex(ByRef freqValue As Double) As Int32
-        Dim lRes As Int32
 
         Dim i As Int16
 
@@ -186,8 +185,8 @@ Partial Public Class IXREMEXView
         End If
 
         ' Int16 limits MyX to 32767 samples before this overflows.
-        Dim v As Int16 = UBound(MyX)
-        For i = 0 To v - 1
+        Dim lastIndex As Int16 = UBound(MyX)
+        For i = 0 To lastIndex - 1
             If MyX(i) > freqValue Then Exit For
         Next i
 
@@ -196,8 +195,7 @@ Partial Public Class IXREMEXView
                 i -= 1
             End If
         End If
-        lRes = i
-        Return lRes
+        Return i
     End Function
 
     ''' <summary>
@@ -209,27 +207,27 @@ Partial Public Class IXREMEXView
         Dim new_best As Int16 = -9
         Dim i As Int16
         Dim new_is_delta As Boolean = False
-        Dim XX As Integer
+        Dim graphX As Integer
         If InBox(X, Y, GraphBox) = True Then
-            XX = X - GraphBox.Left
+            graphX = X - GraphBox.Left
             For i = 0 To UBound(Markers)
                 ' CType(True, Int32) is -1, so the And keeps bit 1 whenever the condition holds.
                 ' While marker 1 is the reference, this first pass considers only marker 0.
-                If (Markers(i).State And 1 And CType((bMarker1asReference = False Or i = 0), Int32)) Then
-                    If Math.Abs(XX - ScaleX(Markers(i).Freq)) < diff Then
+                If (Markers(i).State And MarkerStates.Enable And CType((bMarker1asReference = False Or i = 0), Int32)) Then
+                    If Math.Abs(graphX - ScaleX(Markers(i).Freq)) < diff Then
                         new_best = i
-                        diff = Math.Abs(XX - ScaleX(Markers(i).Freq))
+                        diff = Math.Abs(graphX - ScaleX(Markers(i).Freq))
                     End If
                 End If
             Next i
             ' The second pass covers every shown marker. A strictly closer hit found here marks
             ' the selection as delta.
             For i = 0 To UBound(Markers)
-                If (Markers(i).State And 1) Then
-                    If Math.Abs(XX - ScaleX(Markers(i).Freq)) < diff Then
+                If (Markers(i).State And MarkerStates.Enable) Then
+                    If Math.Abs(graphX - ScaleX(Markers(i).Freq)) < diff Then
                         new_best = i
                         new_is_delta = True
-                        diff = Math.Abs(XX - ScaleX(Markers(i).Freq))
+                        diff = Math.Abs(graphX - ScaleX(Markers(i).Freq))
                     End If
                 End If
             Next i
@@ -238,7 +236,7 @@ Partial Public Class IXREMEXView
                 If (SelectMarker = True) Then
 
                     ' A marker with State bit 32768 set cannot be selected.
-                    If (Markers(new_best).State And 32768) = 32768 Then
+                    If (Markers(new_best).State And MarkerState.Fixed) = MarkerState.Fixed Then
                         Return False
                     End If
                     ActiveMarker = new_best
@@ -408,29 +406,29 @@ Partial Public Class IXREMEXView
     End Property
 
     Private Sub DrawLimitLines()
-        Dim n66 As New Pen(cLimitLines)
-        Dim n66B As New SolidBrush(cLimitLines)
-        Dim n56 As Int16
+        Dim nodePen As New Pen(cLimitLines)
+        Dim nodeBrush As New SolidBrush(cLimitLines)
+        Dim node As Int16
         Dim X As Single, Y As Single
         Dim X1 As Single, Y1 As Single
         Dim kk As Int16
 
-        Dim penGreen As New Pen(cLimitLines)
-        Dim penBlue As New Pen(cLimitLines)
+        Dim upperLinePen As New Pen(cLimitLines)
+        Dim lowerLinePen As New Pen(cLimitLines)
 
         ' Separate colours apply only when both are set; otherwise both lines use green.
         If Not UpperLimitLineColor.IsEmpty And Not LowerLimitLineColor.IsEmpty Then
-            penGreen.Color = UpperLimitLineColor
-            penBlue.Color = LowerLimitLineColor
+            upperLinePen.Color = UpperLimitLineColor
+            lowerLinePen.Color = LowerLimitLineColor
         Else
-            penGreen = Pens.Green
-            penBlue = Pens.Green
+            upperLinePen = Pens.Green
+            lowerLinePen = Pens.Green
         End If
 
         ' Preview mode 2 with a monochrome page draws both lines in black.
         If (iPreviewMode = 2 And Not MyDoc.DefaultPageSettings.Color) Then
-            penGreen = Pens.Black
-            penBlue = Pens.Black
+            upperLinePen = Pens.Black
+            lowerLinePen = Pens.Black
 
         End If
 
@@ -468,40 +466,40 @@ Partial Public Class IXREMEXView
                         End If
                     End If
                 End If
-                For n56 = 0 To LimitNodeCount(kk) - 1
-                    If LimitLines(kk, 0, n56) <> Single.MinValue AndAlso LimitLines(kk, 1, n56) <> Single.MinValue Then
-                        X = ScaleX(LimitLines(kk, 0, n56))
-                        Y = ScaleY(ConvertUnits(LimitLines(kk, 1, n56), iUnits, 50), GraphBox)
+                For node = 0 To LimitNodeCount(kk) - 1
+                    If LimitLines(kk, 0, node) <> Single.MinValue AndAlso LimitLines(kk, 1, node) <> Single.MinValue Then
+                        X = ScaleX(LimitLines(kk, 0, node))
+                        Y = ScaleY(ConvertUnits(LimitLines(kk, 1, node), iUnits, 50), GraphBox)
                         ' A node whose scaled Y exceeds Int32.MaxValue is skipped along with its
                         ' segment. A segment whose far end does so is also skipped.
                         If Y <= Int32.MaxValue Then
-                            If n56 < LimitNodeCount(kk) - 1 Then
-                                If LimitLines(kk, 0, n56 + 1) <> Single.MinValue AndAlso LimitLines(kk, 1, n56 + 1) <> Single.MinValue Then
-                                    X1 = ScaleX(LimitLines(kk, 0, n56 + 1))
-                                    Y1 = ScaleY(ConvertUnits(LimitLines(kk, 1, n56 + 1), iUnits, 50), GraphBox)
+                            If node < LimitNodeCount(kk) - 1 Then
+                                If LimitLines(kk, 0, node + 1) <> Single.MinValue AndAlso LimitLines(kk, 1, node + 1) <> Single.MinValue Then
+                                    X1 = ScaleX(LimitLines(kk, 0, node + 1))
+                                    Y1 = ScaleY(ConvertUnits(LimitLines(kk, 1, node + 1), iUnits, 50), GraphBox)
                                     If Y1 > Int32.MaxValue Then Continue For
                                     If kk = 0 Then
-                                        formGraphics.DrawLine(penGreen, X, Y, X1, Y1)
+                                        formGraphics.DrawLine(upperLinePen, X, Y, X1, Y1)
                                     Else
-                                        formGraphics.DrawLine(penBlue, X, Y, X1, Y1)
+                                        formGraphics.DrawLine(lowerLinePen, X, Y, X1, Y1)
 
                                     End If
                                 End If
                             End If
                             ' The active node is drawn as a 7x7 square, other nodes as 5x5 dots,
                             ' both centred on the node.
-                            If ActiveLine = kk And ActiveNode = n56 Then
-                                formGraphics.DrawRectangle(n66, X - 3, Y - 3, 7, 7)
+                            If ActiveLine = kk And ActiveNode = node Then
+                                formGraphics.DrawRectangle(nodePen, X - 3, Y - 3, 7, 7)
                             Else
-                                formGraphics.FillEllipse(n66B, X - 2, Y - 2, 5, 5)
+                                formGraphics.FillEllipse(nodeBrush, X - 2, Y - 2, 5, 5)
                             End If
                         End If
                     End If
-                Next n56
+                Next node
             End If
         Next kk
-        n66.Dispose()
-        n66B.Dispose()
+        nodePen.Dispose()
+        nodeBrush.Dispose()
     End Sub
 
     Private Sub ReadLimitValues()
@@ -530,10 +528,10 @@ Partial Public Class IXREMEXView
         If LimitNodeCount(0) > 321 Then LimitNodeCount(0) = 321
 
         For i = 0 To LimitNodeCount(0) - 1
-            Dim i1 As String
-            i1 = Format(i, "")
+            Dim nodeSuffix As String
+            nodeSuffix = Format(i, "")
 
-            dData = rVal(ExtractParameter("LIM_FREQNC_UP" & i1, -1, 1.0, ""))
+            dData = rVal(ExtractParameter("LIM_FREQNC_UP" & nodeSuffix, -1, 1.0, ""))
 
 
             If dData > 100000 Then
@@ -546,9 +544,9 @@ Partial Public Class IXREMEXView
             ' On platform "D" the upper magnitudes are used without subtracting RefLevelOffset.
             ' The lower line always subtracts it.
             If IsDispPlatform = False Then
-                dData = rVal(ExtractParameter("LIM_MAGNTD_UP" & i1, -1, 1.0, "")) - RefLevelOffset
+                dData = rVal(ExtractParameter("LIM_MAGNTD_UP" & nodeSuffix, -1, 1.0, "")) - RefLevelOffset
             Else
-                dData = rVal(ExtractParameter("LIM_MAGNTD_UP" & i1, -1, 1.0, ""))
+                dData = rVal(ExtractParameter("LIM_MAGNTD_UP" & nodeSuffix, -1, 1.0, ""))
             End If
 
             If Math.Abs(dData) > 1000 Then
@@ -567,9 +565,9 @@ Partial Public Class IXREMEXView
         LimitNodeCount(1) = rVal(ExtractParameter("LIM_NUMPTS_LO-1", -1, 1.0, ""))
         If LimitNodeCount(1) > 321 Then LimitNodeCount(1) = 321
         For i = 0 To LimitNodeCount(1) - 1
-            Dim i1 As String
-            i1 = Format(i, "")
-            dData = rVal(ExtractParameter("LIM_FREQNC_LO" & i1, -1, 1.0, ""))
+            Dim nodeSuffix As String
+            nodeSuffix = Format(i, "")
+            dData = rVal(ExtractParameter("LIM_FREQNC_LO" & nodeSuffix, -1, 1.0, ""))
 
 
             If dData > 100000 Then
@@ -577,7 +575,7 @@ Partial Public Class IXREMEXView
             End If
             LimitLines(1, 0, i) = dData
 
-            dData = rVal(ExtractParameter("LIM_MAGNTD_LO" & i1, -1, 1.0, "")) - RefLevelOffset
+            dData = rVal(ExtractParameter("LIM_MAGNTD_LO" & nodeSuffix, -1, 1.0, "")) - RefLevelOffset
 
             If Math.Abs(dData) > 1000 Then
                 dData = dData / 1000

@@ -88,7 +88,7 @@ Partial Public Class IXREMEXView
                 MinY = (MinY + MaxY) / 2.0# - 1
                 MaxY = MinY + 2
             End If
-            If iUnits = 4 Or iUnits = 5 Then
+            If iUnits = AmplitudeUnits.V Or iUnits = AmplitudeUnits.W Then
                 ' For example, MaxY 50 gives StepY 5.
                 StepY = MaxY / 10.0#
             End If
@@ -433,14 +433,14 @@ Partial Public Class IXREMEXView
     End Sub
 
     ''' <summary>
-    ''' Moves an edited node that falls outside the axes back to 3 pixels inside the edge. EmFr
-    ''' holds the amplitude span per pixel of height, and EmPo the frequency span per pixel of
+    ''' Moves an edited node that falls outside the axes back to 3 pixels inside the edge. powerPerPixel
+    ''' holds the amplitude span per pixel of height, and freqPerPixel the frequency span per pixel of
     ''' width. For example, an axis of -100..0 on 400 pixels gives 0.25 per pixel, so a power above
     ''' 0 becomes -0.75.
     ''' </summary>
     Private Sub CheckForEditNodeOverflow()
-        Dim EmFr As Single = CSng((MaxY - MinY) / GraphBox.Height)
-        Dim EmPo As Single = CSng((MaxX - MinX) / GraphBox.Width)
+        Dim powerPerPixel As Single = CSng((MaxY - MinY) / GraphBox.Height)
+        Dim freqPerPixel As Single = CSng((MaxX - MinX) / GraphBox.Width)
         Dim EditFreq As Single = frmNodeEdit.EditNodeFrequency
         Dim EditPowr As Single = frmNodeEdit.EditNodePower
         Dim Pmax As Double = Math.Max(MaxY, MinY)
@@ -448,17 +448,17 @@ Partial Public Class IXREMEXView
         Dim Fmax As Double = Math.Max(MaxX, MinX)
         Dim Fmin As Double = Math.Min(MaxX, MinX)
 
-        If EditPowr > Pmax Then EditPowr = CSng(Pmax - 3 * EmFr)
-        If EditPowr < Pmin Then EditPowr = CSng(Pmin + 3 * EmFr)
-        If EditFreq > Fmax Then EditFreq = CSng(Fmax - 3 * EmPo)
-        If EditFreq < Fmin Then EditFreq = CSng(Fmin + 3 * EmPo)
+        If EditPowr > Pmax Then EditPowr = CSng(Pmax - 3 * powerPerPixel)
+        If EditPowr < Pmin Then EditPowr = CSng(Pmin + 3 * powerPerPixel)
+        If EditFreq > Fmax Then EditFreq = CSng(Fmax - 3 * freqPerPixel)
+        If EditFreq < Fmin Then EditFreq = CSng(Fmin + 3 * freqPerPixel)
 
         frmNodeEdit.EditNodeFrequency = EditFreq
         frmNodeEdit.EditNodePower = EditPowr
 
     End Sub
 
-    Private Sub menuEditLine_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuTraceEditor.Click
+    Private Sub menuTraceEditor_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuTraceEditor.Click
         ' start TraceEditor
         If CurrentFileName = "[Untitled]" Then
             menuSaveFile_Click(sender, New System.EventArgs)
@@ -689,12 +689,12 @@ Partial Public Class IXREMEXView
     Private Sub SaveMarkerType()
         ' Save the marker type.
         ' 0 = Line; 1 = Inverted Triangle
-        Dim use As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\CYRIREX\CurrentApp", True)
-        If use IsNot Nothing Then
+        Dim regKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\CYRIREX\CurrentApp", True)
+        If regKey IsNot Nothing Then
             ' 0 is stored for Line and 1 for any other type.
-            use.SetValue("Marker Type", IIf(iMarkerType = MarkerTypes.Line, 0, 1))
+            regKey.SetValue("Marker Type", IIf(iMarkerType = MarkerTypes.Line, 0, 1))
             ' Flush, not Close: under Mono, closing this second writable handle marks the view's key deleted.
-            use.Flush()
+            regKey.Flush()
         End If
 
     End Sub

@@ -17,7 +17,7 @@ Partial Public Class IXREMEXView
 
         Dim iX As Integer = e.X
         Dim iY As Integer = e.Y
-        Dim Status_Renamed As String = ""
+        Dim coordText As String = ""
 
         ' Only MouseDown in DragOverlay mode sets dragInitiator, so leaving that mode cancels
         ' it. This runs before the BlockMouseEvents check, so the flag is cleared even while
@@ -74,7 +74,7 @@ Partial Public Class IXREMEXView
                     ' Freq, so this loop must run before the active marker moves below; moving
                     ' it first would make every dDelta zero.
                     For i = 0 To 11
-                        If (Markers(i).State And &H20) = &H20 Then 'is it a delta marker?
+                        If (Markers(i).State And MarkerStates.DeltaRef) = MarkerStates.DeltaRef Then 'is it a delta marker?
                             If Markers(i).ref = ActiveMarker + 1 Then
                                 dDelta = fX - Markers(ActiveMarker).Freq
                                 SetMarker2Freq(Markers(i).Freq + dDelta, i)
@@ -94,14 +94,14 @@ Partial Public Class IXREMEXView
                     ' The second argument to ScaleFreq is chosen by magnitude: 9 at 1000 or
                     ' more, 6 at 1 or more, and 3 below 1.
                     If myFreq >= 1000 Then
-                        Status_Renamed = Format(Amp, "#0.000") & sUnits & " @ " & ScaleFreq(myFreq, 9)
+                        coordText = Format(Amp, "#0.000") & sUnits & " @ " & ScaleFreq(myFreq, 9)
                     ElseIf myFreq >= 1 Then
-                        Status_Renamed = Format(Amp, "#0.000") & sUnits & " @ " & ScaleFreq(myFreq, 6)
+                        coordText = Format(Amp, "#0.000") & sUnits & " @ " & ScaleFreq(myFreq, 6)
                     Else
-                        Status_Renamed = Format(Amp, "#0.000") & sUnits & " @ " & ScaleFreq(myFreq, 3)
+                        coordText = Format(Amp, "#0.000") & sUnits & " @ " & ScaleFreq(myFreq, 3)
                     End If
 
-                    ShowCoords(Status_Renamed, GraphBox, iX, iY)
+                    ShowCoords(coordText, GraphBox, iX, iY)
 
                 ElseIf ActiveLine > -1 And ActiveNode > -1 Then
 
@@ -266,7 +266,7 @@ Partial Public Class IXREMEXView
 
         If ActiveMarker < 0 Then Exit Sub
 
-        If (Markers(ActiveMarker).State And &H20) = &H20 Then 'is it a delta marker?
+        If (Markers(ActiveMarker).State And MarkerStates.DeltaRef) = MarkerStates.DeltaRef Then 'is it a delta marker?
 
             ' get reference point
             Dim ref As Integer = Markers(ActiveMarker).ref - 1
@@ -283,7 +283,7 @@ Partial Public Class IXREMEXView
             ' units, so a delta is a ratio and is not multiplied by ampTransform.Scale. For
             ' example, powers 2 and 0.5 give 4. The other codes are dB units, so a delta is a
             ' scaled difference.
-            If (iUnits = 5 Or iUnits = 4 Or iUnits = 7) Then
+            If (iUnits = AmplitudeUnits.W Or iUnits = AmplitudeUnits.V Or iUnits = AmplitudeUnits.A) Then
                 markerTableModel(ActiveMarker).YValue = Markers(ActiveMarker).Power / refPower
             Else
                 markerTableModel(ActiveMarker).YValue = (Markers(ActiveMarker).Power - refPower) * ampTransform.Scale
@@ -309,7 +309,7 @@ Partial Public Class IXREMEXView
         Dim refMarker As Integer
 
         For marker = 0 To 11
-            If (Markers(marker).State And &H20) = &H20 Then 'is it a delta marker?
+            If (Markers(marker).State And MarkerStates.DeltaRef) = MarkerStates.DeltaRef Then 'is it a delta marker?
 
                 ' get reference point
                 refMarker = Markers(marker).ref - 1
@@ -321,7 +321,7 @@ Partial Public Class IXREMEXView
 
                 ' Same linear-versus-dB rule as UpdateActiveMarkerValue: ratio for V, W and A,
                 ' scaled difference otherwise.
-                If (iUnits = 5 Or iUnits = 4 Or iUnits = 7) Then
+                If (iUnits = AmplitudeUnits.W Or iUnits = AmplitudeUnits.V Or iUnits = AmplitudeUnits.A) Then
                     markerTableModel(marker).YValue = Markers(marker).Power / refPower
                 Else
                     markerTableModel(marker).YValue = (Markers(marker).Power - refPower) * ampTransform.Scale
@@ -610,7 +610,7 @@ Partial Public Class IXREMEXView
     Private Sub txtMarkerEntry_KeyPress(sender As Object, e As KeyPressEventArgs) Handles txtMarkerEntry.KeyPress
         If e.KeyChar = vbCr AndAlso ActiveMarker > -1 AndAlso IsNumeric(txtMarkerEntry.Text) Then
             e.Handled = True
-            If (Markers(ActiveMarker).State And &H8000) <> &H8000 Then
+            If (Markers(ActiveMarker).State And MarkerState.Fixed) <> MarkerState.Fixed Then
                 Dim Value As Double = CDbl(txtMarkerEntry.Text)
                 markerEntryKeypress = True
                 If bDeltaActive AndAlso Markers(ActiveMarker).ref > 0 Then
@@ -678,7 +678,7 @@ Partial Public Class IXREMEXView
         Dim l As Integer
         Dim t As Integer
         Dim fontS As Single = GetFontScale()
-        Dim TheFont As New System.Drawing.Font("Arial", CSng(fontS))
+        Dim TheFont As New System.Drawing.Font("Arial", fontS)
         Dim TheColor As New System.Drawing.SolidBrush(cTextColor)
         Dim theBG As New System.Drawing.SolidBrush(cBackground)
 
@@ -686,8 +686,8 @@ Partial Public Class IXREMEXView
         h = CInt(Me.CreateGraphics.MeasureString(Coords, TheFont).Height)
 
         ' The label sits 4 pixels right of and above the pointer.
-        l = CInt(X + 4)
-        t = CInt((Y - h - 4))
+        l = X + 4
+        t = (Y - h - 4)
 
         ' If the label would pass the right edge of the box, it is moved left by its width
         ' plus 8.

@@ -16,12 +16,12 @@ Partial Public Class IXREMEXView
         Dim markerMode As IXREMEX.MarkerMode = IXREMEX.MarkerMode.Off
         ' Bit 1 means the marker is on. Among the mode bits, 65536 wins over 32, and 32 wins over
         ' 32768. A marker that is on but has none of these bits set still maps to Off.
-        If (markerState And 1) = 1 Then
-            If (markerState And 65536) = 65536 Then
+        If (markerState And MarkerStates.Enable) = MarkerStates.Enable Then
+            If (markerState And MarkerStates.Reference) = MarkerStates.Reference Then
                 markerMode = IXREMEX.MarkerMode.Position
-            ElseIf (markerState And 32) = 32 Then
+            ElseIf (markerState And MarkerStates.DeltaRef) = MarkerStates.DeltaRef Then
                 markerMode = IXREMEX.MarkerMode.Delta
-            ElseIf (markerState And 32768) = 32768 Then
+            ElseIf (markerState And Global.PrireVel.MarkerState.Fixed) = Global.PrireVel.MarkerState.Fixed Then
                 markerMode = IXREMEX.MarkerMode.Fixed
             End If
         Else
@@ -83,7 +83,7 @@ Partial Public Class IXREMEXView
                         ' An off marker outside MinX to MaxX is moved to the centre of the range,
                         ' with its power and point recomputed. Markers that are on keep their
                         ' mapped position even when it is out of range.
-                        If (Me.Markers(runMarker).State And 1) = 0 Then
+                        If (Me.Markers(runMarker).State And MarkerStates.Enable) = 0 Then
                             If (Me.Markers(runMarker).Freq < Me.MinX) Or (Me.Markers(runMarker).Freq > Me.MaxX) Then
                                 Me.Markers(runMarker).Freq = (Me.MinX + Me.MaxX) / 2.0
                                 Markers(runMarker).Power = GetPowerFromFreq(Markers(runMarker).Freq)
@@ -92,19 +92,19 @@ Partial Public Class IXREMEXView
                         End If
 
                         MarkerFreq = MinX + ((MarkerFreq - dX) / (currentPos - dX) * (MaxX - MinX))
-                        If (Me.Markers(runMarker).State And 1) = 1 Then
+                        If (Me.Markers(runMarker).State And MarkerStates.Enable) = MarkerStates.Enable Then
                             Dim mode As IXREMEX.MarkerMode = GetMarkerModeFromState(Me.Markers(runMarker).State)
 
                             ' Marker numbers and trace numbers are passed one-based.
                             Dim mi As IXREMEX.MarkerInfo = IXREMEX.MarkerInfo.Create(runMarker + 1, mode, Me.Markers(runMarker).Freq, Me.Markers(runMarker).Power, Me.Markers(runMarker).Trace + 1)
 
                             ' A reference marker is stored only when the delta bit, 32, is set.
-                            If ((Me.Markers(runMarker).State And 32) = 32) Then
+                            If ((Me.Markers(runMarker).State And MarkerStates.DeltaRef) = MarkerStates.DeltaRef) Then
                                 mi.MarkerReference = Me.Markers(runMarker).Ref
                             End If
 
 
-                            If (Me.Markers(runMarker).State And 1) = 1 Then
+                            If (Me.Markers(runMarker).State And MarkerStates.Enable) = MarkerStates.Enable Then
                                 mi.MarkerState = 1
                             End If
                             Me.markerTableModel.Add(mi)

@@ -60,8 +60,8 @@ Partial Public Class IXREMEXView
                 ' Marker ids are 1-based; an id of 0 or less leaves that marker untouched.
                 iiMarker = Markers(jj).id - 1
                 If iiMarker >= 0 Then
-                    If (Markers(jj).State And &H1) = &H1 Then
-                        If (Markers(jj).State And &H20) = &H20 Then 'delta
+                    If (Markers(jj).State And MarkerStates.Enable) = MarkerStates.Enable Then
+                        If (Markers(jj).State And MarkerStates.DeltaRef) = MarkerStates.DeltaRef Then 'delta
                             Dim referencemarker As Integer = Markers(jj).ref
                             ' ref is a 1-based marker number, so the reference is Markers(ref -
                             ' 1); for example, -30 against a reference of -10 stores -20.
@@ -75,7 +75,7 @@ Partial Public Class IXREMEXView
                         End If
                         ' Position is tested before delta, so a marker with both bits is saved as
                         ' POS even though its value above was stored as a delta.
-                        If (Markers(jj).State And 65536) = 65536 Then 'pos
+                        If (Markers(jj).State And MarkerStates.Reference) = MarkerStates.Reference Then 'pos
                             ixremexModel(iiMarker, "MarkerMode").value = "POS"
                             If ZeroSpan Then
                                 ixremexModel(iiMarker, "MarkerPositionZeroSpan").value = Markers(jj).Freq * 1000000
@@ -83,7 +83,7 @@ Partial Public Class IXREMEXView
                                 ixremexModel(iiMarker, "MarkerPosition").value = Markers(jj).Freq * 1000000
                             End If
 
-                        ElseIf (Markers(jj).State And &H20) = &H20 Then 'delta
+                        ElseIf (Markers(jj).State And MarkerStates.DeltaRef) = MarkerStates.DeltaRef Then 'delta
                             ixremexModel(iiMarker, "MarkerMode").value = "DELT"
                             Dim refEnum As Integer = Markers(jj).ref
                             ixremexModel(iiMarker, "MarkerMode").value = "DELT"
@@ -94,7 +94,7 @@ Partial Public Class IXREMEXView
                             Else
                                 ixremexModel(iiMarker, "MarkerPosition").value = Markers(jj).Freq * 1000000
                             End If
-                        ElseIf (Markers(jj).State And &H8000) = &H8000 Then
+                        ElseIf (Markers(jj).State And MarkerState.Fixed) = MarkerState.Fixed Then
                             ixremexModel(iiMarker, "MarkerMode").value = "FIX"
                             If ZeroSpan Then
                                 ixremexModel(iiMarker, "MarkerPositionZeroSpan").value = Markers(jj).Freq * 1000000

@@ -761,7 +761,7 @@ Partial Public Class IXREMEXView
             ' Out of range the getter returns False and the setter does nothing.
             If MarkerNumber > 0 And MarkerNumber <= UBound(Markers) + 1 Then
                 ' Bit 0 of State is the on/off flag.
-                SetMarkerState = Markers(MarkerNumber - 1).State And 1
+                SetMarkerState = Markers(MarkerNumber - 1).State And MarkerStates.Enable
             End If
         End Get
         Set(ByVal Value As Boolean)
@@ -785,7 +785,7 @@ Partial Public Class IXREMEXView
     Public Property SetDeltaMarkerState(ByVal MarkerNumber As Short) As Boolean
         Get
             If MarkerNumber > 0 And MarkerNumber <= UBound(Markers) + 1 Then
-                SetDeltaMarkerState = Markers(MarkerNumber - 1).State And 1
+                SetDeltaMarkerState = Markers(MarkerNumber - 1).State And MarkerStates.Enable
             End If
         End Get
         Set(ByVal Value As Boolean)

@@ -160,21 +160,21 @@ Partial Public Class IXREMEXView
         '   has determined that the file is valid, and is available for reading.
         Dim hldr() As String, sTmp As String, ptCount, ptPlace, LastPtPlace As Integer
         Dim y(550) As Double, x(550) As Double
-        Dim Dummy, TestVal As Double, I As Integer, lCount As Integer
+        Dim firstFreq, lastFreq As Double, I As Integer, lCount As Integer
 
         ptCount = 0
         ptPlace = 0
         LastPtPlace = 0
 
 
-        Dummy = rVal(ExtractParameter("LIM_FREQNC_UP0", -1, 1, ""))  ' read first value
-        ' TestVal ends up holding the last frequency read. With a count of zero or less the loop
-        ' never runs and TestVal stays 0.
+        firstFreq = rVal(ExtractParameter("LIM_FREQNC_UP0", -1, 1, ""))  ' read first value
+        ' lastFreq ends up holding the last frequency read. With a count of zero or less the loop
+        ' never runs and lastFreq stays 0.
         For I = 0 To rVal(ExtractParameter("LIM_NUMPTS_UP-1", -1, 1, "")) - 1
-            TestVal = rVal(ExtractParameter("LIM_FREQNC_UP" & I, -1, 1, ""))
+            lastFreq = rVal(ExtractParameter("LIM_FREQNC_UP" & I, -1, 1, ""))
         Next
 
-        If Dummy <> 0 Or TestVal <> 0 Then  ' indicates data populated in trace1
+        If firstFreq <> 0 Or lastFreq <> 0 Then  ' indicates data populated in trace1
             ptCount = 550
             LastPtPlace = -1
             ptPlace = 0
@@ -245,7 +245,7 @@ Partial Public Class IXREMEXView
             iUnits = 0
             ' Assigns the result of the comparison, so ZeroSpan is set when the first and last
             ' limit frequencies are equal.
-            ZeroSpan = dummy = TestVal
+            ZeroSpan = firstFreq = lastFreq
 
             ' ReDim without Preserve makes 551 zeroed elements, indices 0 to 550, so x(550) below
             ' is in range and MydBm gets all zeros.
@@ -257,15 +257,15 @@ Partial Public Class IXREMEXView
             End If
             ActiveMeasurement = 0
             MydBm = y.Clone()
-            x(0) = dummy
-            x(550) = TestVal
+            x(0) = firstFreq
+            x(550) = lastFreq
             SetData(x, y, lCount - 1)
             Call GetDefaultScaleFromFilelimit(True)
 
             ReadMarkerValues()
             ReadLimitValueslimit()
             ' Midpoint of the first and last frequency: 100 and 200 give 150.
-            FreqCenter = (TestVal + dummy) / 2
+            FreqCenter = (lastFreq + firstFreq) / 2
             xLbl = "Frequency (MHz)"
             yLbl = sUnits
             bShowMarkerTable = False
@@ -416,7 +416,7 @@ Partial Public Class IXREMEXView
                     ' VB's True is -1, so subtracting the comparison adds one for each marker
                     ' kept. Without compression every marker counts; with it, only markers whose
                     ' State has bit 0 set.
-                    iCount -= (((bCompressMarkerTable And ((Markers(iCount2).State And &H1) = 0))) = False)
+                    iCount -= (((bCompressMarkerTable And ((Markers(iCount2).State And MarkerStates.Enable) = 0))) = False)
                 Next iCount2
                 iMarkerRows = iCount - 1
                 ' iCount started at 1, so iMarkerRows is the number of kept markers. One extra row
@@ -544,7 +544,7 @@ Partial Public Class IXREMEXView
         ' Given the P-Name (sPName), extract its value from the given file contents
 
         Dim Current, para As Long
-        Dim sTmp As String, foo As Double
+        Dim sTmp As String, scaledValue As Double
 
         ExtractParameterFromFileContents = ""
         ' Fixes "." as the decimal sign for IsNumeric and Format. The culture stays set on the
@@ -572,12 +572,12 @@ Partial Public Class IXREMEXView
                 If para > Current Then
                     sTmp = Mid(fileContents, Current, para - Current)
                     If IsNumeric(sTmp) Then
-                        foo = Multiplier * Val(sTmp)
-                        sTmp = Format(foo, "")
+                        scaledValue = Multiplier * Val(sTmp)
+                        sTmp = Format(scaledValue, "")
                         If Resolution >= 0 And Resolution < 15 Then
                             ' The mask is "#0." followed by Resolution zeros. Resolution 2 turns
                             ' 1234.5 into "1234.50".
-                            sTmp = Format(foo, Strings.Left("#0.000000000000000", Resolution + 3))
+                            sTmp = Format(scaledValue, Strings.Left("#0.000000000000000", Resolution + 3))
                             If Resolution = 9 Then
                                 ' With nine decimals, spaces go before the last six and the last
                                 ' three digits, so 1.5 becomes "1.500 000 000".
@@ -605,7 +605,7 @@ Partial Public Class IXREMEXView
         '  the TraceData holds a valid file that is ready to be read
 
         Dim Current, para As Long
-        Dim sTmp As String, foo As Double
+        Dim sTmp As String, scaledValue As Double
 
         ExtractParameter = ""
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
@@ -631,10 +631,10 @@ Partial Public Class IXREMEXView
                 If para > Current Then
                     sTmp = Mid(TraceData, Current, para - Current)
                     If IsNumeric(sTmp) Then
-                        foo = Multiplier * Val(sTmp)
-                        sTmp = Format(foo, "")
+                        scaledValue = Multiplier * Val(sTmp)
+                        sTmp = Format(scaledValue, "")
                         If Resolution >= 0 And Resolution < 15 Then
-                            sTmp = Format(foo, Strings.Left("#0.000000000000000", Resolution + 3))
+                            sTmp = Format(scaledValue, Strings.Left("#0.000000000000000", Resolution + 3))
                             If Resolution = 9 Then
                                 sTmp = Strings.Left(sTmp, Len(sTmp) - 6) & " " & Strings.Right(sTmp, 6)
                                 sTmp = Strings.Left(sTmp, Len(sTmp) - 3) & " " & Strings.Right(sTmp, 3)

@@ -318,7 +318,7 @@ Partial Public Class IXREMEXView
    ''' value is first scaled down by 1E12, so 5E12 becomes 5, before conversion.
    ''' </summary>
    Public Sub ConvertToDbM(ByVal iUnits As Integer, ByVal Y() As Double)
-      If iUnits = 4 Or iUnits = 5 Then
+      If iUnits = AmplitudeUnits.V Or iUnits = AmplitudeUnits.W Then
          Dim I As Short
          ' The Short counter limits arrays to 32767 points.
          For I = 0 To Y.Length - 1 : Y(I) = Y(I) / 1.0E+12 : Next I
@@ -510,11 +510,11 @@ Partial Public Class IXREMEXView
          AutoRedraw = True
       End If
    End Sub
-   Private Sub MenuItem19_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem19.Click
+   Private Sub menuFileOperatorName_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuFileOperatorName.Click
       OperatorNameChange()
    End Sub
 
-   Private Sub MenuItem22_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem22.Click
+   Private Sub menuFileTowerName_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuFileTowerName.Click
       TowerNameChange()
    End Sub
 

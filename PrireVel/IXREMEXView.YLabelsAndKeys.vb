@@ -489,7 +489,7 @@ Partial Public Class IXREMEXView
             Select Case keyData
                 Case Keys.Home
                     ' Markers with &H8000 set in State are never moved by keys or the wheel.
-                    If (Markers(ActiveMarker).State And &H8000) = &H8000 Then
+                    If (Markers(ActiveMarker).State And MarkerState.Fixed) = MarkerState.Fixed Then
                         'do nothing
                     ElseIf bDeltaActive Then
                         Markers(ActiveMarker).Point = 0
@@ -503,7 +503,7 @@ Partial Public Class IXREMEXView
                     retVal = True
                 Case Keys.End
                     Point = UBound(MyX)
-                    If (Markers(ActiveMarker).State And &H8000) = &H8000 Then
+                    If (Markers(ActiveMarker).State And MarkerState.Fixed) = MarkerState.Fixed Then
                         'do nothing
                     ElseIf bDeltaActive Then
                         Markers(ActiveMarker).Point = Point
@@ -516,7 +516,7 @@ Partial Public Class IXREMEXView
                     End If
                     retVal = True
                 Case Keys.Right
-                    If (Markers(ActiveMarker).State And &H8000) = &H8000 Then
+                    If (Markers(ActiveMarker).State And MarkerState.Fixed) = MarkerState.Fixed Then
                         'do nothing
                     ElseIf bDeltaActive Then
                         ' Finds the last point at or below the marker and steps one past it. A
@@ -537,7 +537,7 @@ Partial Public Class IXREMEXView
                     End If
                     retVal = True
                 Case Keys.Left
-                    If (Markers(ActiveMarker).State And &H8000) = &H8000 Then
+                    If (Markers(ActiveMarker).State And MarkerState.Fixed) = MarkerState.Fixed Then
                         'do nothing
                     ElseIf bDeltaActive Then
                         ' Mirrors the Right search: it finds the first point at or above the
@@ -557,7 +557,7 @@ Partial Public Class IXREMEXView
                     End If
                     retVal = True
                 Case Keys.PageDown
-                    If (Markers(ActiveMarker).State And &H8000) = &H8000 Then
+                    If (Markers(ActiveMarker).State And MarkerState.Fixed) = MarkerState.Fixed Then
                     ElseIf bDeltaActive Then
                         ' Jumps 25 points, clamped to the last point.
                         Point = Markers(ActiveMarker).Point + 25
@@ -573,7 +573,7 @@ Partial Public Class IXREMEXView
                     End If
                     retVal = True
                 Case Keys.PageUp
-                    If (Markers(ActiveMarker).State And &H8000) = &H8000 Then
+                    If (Markers(ActiveMarker).State And MarkerState.Fixed) = MarkerState.Fixed Then
                     ElseIf bDeltaActive Then
                         Point = Markers(ActiveMarker).Point - 25
                         If Point < 0 Then Point = 0
@@ -589,7 +589,7 @@ Partial Public Class IXREMEXView
                     retVal = True
                 Case Keys.Clear
                     ' Delta mode toggles only when State bit 1 is set; otherwise it is forced off.
-                    bDeltaActive = CBool(Not bDeltaActive) And CBool(Markers(ActiveMarker).State And 1)
+                    bDeltaActive = CBool(Not bDeltaActive) And CBool(Markers(ActiveMarker).State And MarkerStates.Enable)
                     retVal = True
                 Case Keys.Up
             End Select
@@ -645,12 +645,12 @@ Partial Public Class IXREMEXView
     End Function
 
     Private Sub Control_MouseWheel(sender As Object, e As MouseEventArgs) Handles Me.MouseWheel
-        Dim Step1, temp As Int32
+        Dim wheelStep, newPoint As Int32
         Dim px As Integer
 
         ' Squaring makes the wheel accelerate. One notch (120) moves 1 and two notches in one
         ' event (240) move 4. A delta under 120 rounds to 0.
-        Step1 = Math.Sign(e.Delta) * ((e.Delta / 120) ^ 2)
+        wheelStep = Math.Sign(e.Delta) * ((e.Delta / 120) ^ 2)
         If markerTable.Contains(e.Location.X, e.Location.Y) Then
             'hide explicitly since when scrolling down, the control passed in is the bitmap, not the table, so events for the table don't get fired.
             If markerModeControl IsNot Nothing Then
@@ -669,29 +669,29 @@ Partial Public Class IXREMEXView
             Exit Sub
 
         ElseIf bTraceSmoothing And InBox(e.X, e.Y, SmoothingBox) Then
-            ChangeSmoothingPercent(SmoothingPercent, Step1)
+            ChangeSmoothingPercent(SmoothingPercent, wheelStep)
         ElseIf ActiveMarker > -1 Then
-            If (Markers(ActiveMarker).State And &H8000) = &H8000 Then Exit Sub
+            If (Markers(ActiveMarker).State And MarkerState.Fixed) = MarkerState.Fixed Then Exit Sub
 
             ' Clamped to the point range; frequency and power come from the marker's own trace.
-            temp = Markers(ActiveMarker).Point + Step1
-            If temp < 0 Then temp = 0
-            If temp > UBound(MyX) Then
-                temp = UBound(MyX)
+            newPoint = Markers(ActiveMarker).Point + wheelStep
+            If newPoint < 0 Then newPoint = 0
+            If newPoint > UBound(MyX) Then
+                newPoint = UBound(MyX)
             End If
 
-            Markers(ActiveMarker).Point = temp
-            Markers(ActiveMarker).Freq = TraceXSelector(Markers(ActiveMarker).Trace)(temp)
-            Markers(ActiveMarker).Power = TraceYSelector(Markers(ActiveMarker).Trace)(temp)
+            Markers(ActiveMarker).Point = newPoint
+            Markers(ActiveMarker).Freq = TraceXSelector(Markers(ActiveMarker).Trace)(newPoint)
+            Markers(ActiveMarker).Power = TraceYSelector(Markers(ActiveMarker).Trace)(newPoint)
 
             'Update the markertable values if the active marker is a reference in the active delta
             For px = 0 To 11
-                If (Markers(px).State And 32) = 32 Then
+                If (Markers(px).State And MarkerStates.DeltaRef) = MarkerStates.DeltaRef Then
                     ' Ref counts markers from 1. Units 4, 5 and 7 give a ratio, and all others a
                     ' difference.
                     If Markers(px).Ref = ActiveMarker + 1 Then
                         markerTableModel(px).XValue = Markers(px).Freq - Markers(ActiveMarker).Freq
-                        If iUnits = 5 Or iUnits = 4 Or iUnits = 7 Then
+                        If iUnits = AmplitudeUnits.W Or iUnits = AmplitudeUnits.V Or iUnits = AmplitudeUnits.A Then
                             markerTableModel(px).YValue = Markers(px).Power / Markers(ActiveMarker).Power
                         Else
                             markerTableModel(px).YValue = Markers(px).Power - Markers(ActiveMarker).Power
@@ -701,22 +701,22 @@ Partial Public Class IXREMEXView
             Next px
 
         ElseIf ActiveMarker > -1 Then
-            If (Markers(ActiveMarker).State And &H8000) = &H8000 Then Exit Sub
-            temp = Markers(ActiveMarker).Point + Step1
-            If temp < 0 Then temp = 0
-            If temp > UBound(MyX) Then temp = UBound(MyX)
-            Markers(ActiveMarker).Point = temp
-            Markers(ActiveMarker).Freq = MyX(temp)
+            If (Markers(ActiveMarker).State And MarkerState.Fixed) = MarkerState.Fixed Then Exit Sub
+            newPoint = Markers(ActiveMarker).Point + wheelStep
+            If newPoint < 0 Then newPoint = 0
+            If newPoint > UBound(MyX) Then newPoint = UBound(MyX)
+            Markers(ActiveMarker).Point = newPoint
+            Markers(ActiveMarker).Freq = MyX(newPoint)
         Else
 
-            ' Each X edge moves by Step1 sample spacings and each Y edge by Step1/(10*iMul), so
+            ' Each X edge moves by wheelStep sample spacings and each Y edge by wheelStep/(10*iMul), so
             ' turning the wheel away from the user widens the view. With a spacing of 2 and iMul
             ' of 1, one notch moves the X edges by 2 and the Y edges by 0.1.
-            MinX -= (Step1 * (MyX(1) - MyX(0)))
-            MaxX += (Step1 * (MyX(1) - MyX(0)))
+            MinX -= (wheelStep * (MyX(1) - MyX(0)))
+            MaxX += (wheelStep * (MyX(1) - MyX(0)))
 
-            MinY -= Step1 / (iMul * 10)
-            MaxY += Step1 / (iMul * 10)
+            MinY -= wheelStep / (iMul * 10)
+            MaxY += wheelStep / (iMul * 10)
 
             'make sure these are ok
             Call ValidateScaling()

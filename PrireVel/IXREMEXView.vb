@@ -186,8 +186,8 @@ Partial Public Class IXREMEXView
     Private semMask As SemMask
     Friend WithEvents MenuItem13 As System.Windows.Forms.MenuItem
     Friend WithEvents menuTraceEditor As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem19 As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem22 As System.Windows.Forms.MenuItem
+    Friend WithEvents menuFileOperatorName As System.Windows.Forms.MenuItem
+    Friend WithEvents menuFileTowerName As System.Windows.Forms.MenuItem
     Friend WithEvents MenuItem21 As System.Windows.Forms.MenuItem
     Friend WithEvents menuMarkerPreset As MenuItem
     Friend WithEvents menuSavePreset As MenuItem
@@ -243,8 +243,8 @@ Partial Public Class IXREMEXView
     Friend WithEvents menuTextMedium As System.Windows.Forms.MenuItem
     Friend WithEvents menuTextSmaller As System.Windows.Forms.MenuItem
     Friend WithEvents menuTextSmallest As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem6 As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem14 As System.Windows.Forms.MenuItem
+    Friend WithEvents menuClipboard As System.Windows.Forms.MenuItem
+    Friend WithEvents menuFile As System.Windows.Forms.MenuItem
     Friend WithEvents MenuItem11 As System.Windows.Forms.MenuItem
     Friend WithEvents menuMarkersNumbers As System.Windows.Forms.MenuItem
     Friend WithEvents MenuItem15 As System.Windows.Forms.MenuItem
@@ -279,7 +279,7 @@ Partial Public Class IXREMEXView
 
 #End Region
 
-    Private lastButton As System.Windows.Forms.ToolBarButton
+    Private markerTraceButton As System.Windows.Forms.ToolBarButton
     Private refButton As System.Windows.Forms.ToolBarButton
 
 End Class

@@ -327,7 +327,7 @@ Public Class MarkerTable
 
             ' Mode 0 means the marker is off. rowValid keeps this for the hit tests in
             ' HandleMouseUp.
-            If m.MarkerMode <> 0 Then
+            If m.MarkerMode <> IXREMEX.MarkerMode.Off Then
                 enableState = True
                 rowValid(i) = True
             Else
@@ -343,7 +343,7 @@ Public Class MarkerTable
             End If
 
             'Function
-            If m.MarkerFunction = 0 Then
+            If m.MarkerFunction = IXREMEX.MarkerFunction.None Then
                 fktext = "None"
             Else
                 ' Any marker function, and the Fixed mode below, make the row read-only. Its
@@ -475,7 +475,7 @@ Public Class MarkerTable
             'delta state
             If CBool(m.MarkerMode) And
             ((InstrumentModel <> InstrumentModelClass.MS276XA) Or (InstrumentModel = InstrumentModelClass.MS276XA And
-            ((m.MarkerState And 1) = 1))) Then
+            ((m.MarkerState And MarkerStates.Enable) = MarkerStates.Enable))) Then
 
                 Dim freqPrecision As NewFrequencyPrecision = NewFrequencyPrecision.Hz
 

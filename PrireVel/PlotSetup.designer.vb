@@ -28,7 +28,7 @@ Partial Class PlotSetup
         Me.OpenFileDialog = New System.Windows.Forms.OpenFileDialog()
         Me.PlotTabControl = New System.Windows.Forms.TabControl()
         Me.DataTabPage = New System.Windows.Forms.TabPage()
-        Me.GroupBox1 = New System.Windows.Forms.GroupBox()
+        Me.PlotScalingGroupBox = New System.Windows.Forms.GroupBox()
         Me.txtSpan = New System.Windows.Forms.TextBox()
         Me.Label12 = New System.Windows.Forms.Label()
         Me.txtFreqCenter = New System.Windows.Forms.TextBox()
@@ -80,7 +80,7 @@ Partial Class PlotSetup
         Me.Label3 = New System.Windows.Forms.Label()
         Me.PlotTabControl.SuspendLayout()
         Me.DataTabPage.SuspendLayout()
-        Me.GroupBox1.SuspendLayout()
+        Me.PlotScalingGroupBox.SuspendLayout()
         Me.OverlayTabPage.SuspendLayout()
         Me.GroupBox3.SuspendLayout()
         Me.GroupBox5.SuspendLayout()
@@ -116,7 +116,7 @@ Partial Class PlotSetup
         '
         'DataTabPage
         '
-        Me.DataTabPage.Controls.Add(Me.GroupBox1)
+        Me.DataTabPage.Controls.Add(Me.PlotScalingGroupBox)
         Me.DataTabPage.Controls.Add(Me.RadioMarkerLine)
         Me.DataTabPage.Controls.Add(Me.RadioMarkerTriangle)
         Me.DataTabPage.Controls.Add(Me.Label22)
@@ -138,31 +138,31 @@ Partial Class PlotSetup
         Me.DataTabPage.TabIndex = 0
         Me.DataTabPage.Text = "Data Display Options"
         '
-        'GroupBox1
+        'PlotScalingGroupBox
         '
-        Me.GroupBox1.Controls.Add(Me.txtSpan)
-        Me.GroupBox1.Controls.Add(Me.Label12)
-        Me.GroupBox1.Controls.Add(Me.txtFreqCenter)
-        Me.GroupBox1.Controls.Add(Me.Label11)
-        Me.GroupBox1.Controls.Add(Me.cmboScaleMode)
-        Me.GroupBox1.Controls.Add(Me.Label10)
-        Me.GroupBox1.Controls.Add(Me.txtFreqMax)
-        Me.GroupBox1.Controls.Add(Me.txtFreqMin)
-        Me.GroupBox1.Controls.Add(Me.txtAmpMax)
-        Me.GroupBox1.Controls.Add(Me.txtAmpMin)
-        Me.GroupBox1.Controls.Add(Me.Label7)
-        Me.GroupBox1.Controls.Add(Me.Label8)
-        Me.GroupBox1.Controls.Add(Me.Label6)
-        Me.GroupBox1.Controls.Add(Me.Label5)
-        Me.GroupBox1.Controls.Add(Me.Label4)
-        Me.GroupBox1.Controls.Add(Me.Label1)
-        Me.GroupBox1.Controls.Add(Me.Label9)
-        Me.GroupBox1.Location = New System.Drawing.Point(13, 6)
-        Me.GroupBox1.Name = "GroupBox1"
-        Me.GroupBox1.Size = New System.Drawing.Size(602, 257)
-        Me.GroupBox1.TabIndex = 0
-        Me.GroupBox1.TabStop = False
-        Me.GroupBox1.Text = "Plot Scaling"
+        Me.PlotScalingGroupBox.Controls.Add(Me.txtSpan)
+        Me.PlotScalingGroupBox.Controls.Add(Me.Label12)
+        Me.PlotScalingGroupBox.Controls.Add(Me.txtFreqCenter)
+        Me.PlotScalingGroupBox.Controls.Add(Me.Label11)
+        Me.PlotScalingGroupBox.Controls.Add(Me.cmboScaleMode)
+        Me.PlotScalingGroupBox.Controls.Add(Me.Label10)
+        Me.PlotScalingGroupBox.Controls.Add(Me.txtFreqMax)
+        Me.PlotScalingGroupBox.Controls.Add(Me.txtFreqMin)
+        Me.PlotScalingGroupBox.Controls.Add(Me.txtAmpMax)
+        Me.PlotScalingGroupBox.Controls.Add(Me.txtAmpMin)
+        Me.PlotScalingGroupBox.Controls.Add(Me.Label7)
+        Me.PlotScalingGroupBox.Controls.Add(Me.Label8)
+        Me.PlotScalingGroupBox.Controls.Add(Me.Label6)
+        Me.PlotScalingGroupBox.Controls.Add(Me.Label5)
+        Me.PlotScalingGroupBox.Controls.Add(Me.Label4)
+        Me.PlotScalingGroupBox.Controls.Add(Me.Label1)
+        Me.PlotScalingGroupBox.Controls.Add(Me.Label9)
+        Me.PlotScalingGroupBox.Location = New System.Drawing.Point(13, 6)
+        Me.PlotScalingGroupBox.Name = "PlotScalingGroupBox"
+        Me.PlotScalingGroupBox.Size = New System.Drawing.Size(602, 257)
+        Me.PlotScalingGroupBox.TabIndex = 0
+        Me.PlotScalingGroupBox.TabStop = False
+        Me.PlotScalingGroupBox.Text = "Plot Scaling"
         '
         'txtSpan
         '
@@ -633,8 +633,8 @@ Partial Class PlotSetup
         Me.PlotTabControl.ResumeLayout(False)
         Me.DataTabPage.ResumeLayout(False)
         Me.DataTabPage.PerformLayout()
-        Me.GroupBox1.ResumeLayout(False)
-        Me.GroupBox1.PerformLayout()
+        Me.PlotScalingGroupBox.ResumeLayout(False)
+        Me.PlotScalingGroupBox.PerformLayout()
         Me.OverlayTabPage.ResumeLayout(False)
         Me.GroupBox3.ResumeLayout(False)
         Me.GroupBox5.ResumeLayout(False)
@@ -680,7 +680,7 @@ Partial Class PlotSetup
     Friend WithEvents chkLowerLimit As System.Windows.Forms.CheckBox
     Friend WithEvents chkUpperLimit As System.Windows.Forms.CheckBox
     Friend WithEvents cmboTextSize As System.Windows.Forms.ComboBox
-    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents PlotScalingGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents Label1 As System.Windows.Forms.Label
     Friend WithEvents Label4 As System.Windows.Forms.Label
     Friend WithEvents Label5 As System.Windows.Forms.Label

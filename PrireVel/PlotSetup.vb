@@ -76,8 +76,8 @@ Public Class PlotSetup
         Me.txtFreqCenter.Text = nFreqCenter.ToString("#0.000000")
         ' Center is rebuilt as the midpoint when the stored value differs at six decimals, e.g.
         ' 100 and 200 give 150.000000.
-        If CDbl(nFreqCenter.ToString("#0.000000")) <> (Val(txtFreqMax.Text) + Val(txtFreqMin.Text)) / 2.0 Then txtFreqCenter.Text = CStr(Format((Val(txtFreqMax.Text) + Val(txtFreqMin.Text)) / 2.0, "0.000000"))
-        If CDbl(nFreqSpan.ToString("#0.000000")) <> Val(txtFreqMax.Text) + Val(txtFreqMin.Text) Then txtSpan.Text = CStr(Format(Val(txtFreqMax.Text) - Val(txtFreqMin.Text), "0.000000")) Else txtSpan.Text = nFreqSpan.ToString("#0.000000")
+        If CDbl(nFreqCenter.ToString("#0.000000")) <> (Val(txtFreqMax.Text) + Val(txtFreqMin.Text)) / 2.0 Then txtFreqCenter.Text = Format((Val(txtFreqMax.Text) + Val(txtFreqMin.Text)) / 2.0, "0.000000")
+        If CDbl(nFreqSpan.ToString("#0.000000")) <> Val(txtFreqMax.Text) + Val(txtFreqMin.Text) Then txtSpan.Text = Format(Val(txtFreqMax.Text) - Val(txtFreqMin.Text), "0.000000") Else txtSpan.Text = nFreqSpan.ToString("#0.000000")
 
         Me.txtAmpMin.Text = nAmpMin.ToString("#0.000000000000000000000")
         Me.txtAmpMax.Text = nAmpMax.ToString("#0.000000000000000000000")
@@ -241,12 +241,12 @@ Public Class PlotSetup
         EnableButtons()
     End Sub
     Private Sub bttnUpOverlay_Click(sender As Object, e As System.EventArgs) Handles bttnUpOverlay.Click
-        Dim itempButton As Object
+        Dim item As Object
         If listOverlays.SelectedIndex > 0 Then
             Dim Selected As Integer = listOverlays.SelectedIndex
-            itempButton = listOverlays.Items.Item(Selected)
+            item = listOverlays.Items.Item(Selected)
             listOverlays.Items.Item(Selected) = listOverlays.Items.Item(Selected - 1)
-            listOverlays.Items.Item(Selected - 1) = itempButton
+            listOverlays.Items.Item(Selected - 1) = item
         End If
         EnableButtons()
     End Sub
@@ -323,9 +323,9 @@ Public Class PlotSetup
                     Dim txt As String = TxtBox.Text.Trim
                     Dim txtVal As Single = CSng(-Val(txt))
                     If txt.IndexOf(CultureDot) < 0 Then
-                        TxtBox.Text = CStr(Format(txtVal, "#0"))
+                        TxtBox.Text = Format(txtVal, "#0")
                     Else
-                        TxtBox.Text = CStr(txtVal.ToString("#0." & "00000000000".Substring(0, txt.Length - txt.IndexOf(CultureDot) - 1)))
+                        TxtBox.Text = txtVal.ToString("#0." & "00000000000".Substring(0, txt.Length - txt.IndexOf(CultureDot) - 1))
                     End If
                 End If
                 e.Handled = True
@@ -344,7 +344,7 @@ Public Class PlotSetup
         iLowerNodeCount = 0
     End Sub
 
-    Private Sub GroupBox1_Enter(sender As Object, e As EventArgs) Handles GroupBox1.Enter
+    Private Sub PlotScalingGroupBox_Enter(sender As Object, e As EventArgs) Handles PlotScalingGroupBox.Enter
 
     End Sub
 
@@ -357,9 +357,9 @@ Public Class PlotSetup
         ' Writing "0" raises this handler again, which then finds a non-empty text.
         If (txtSpan.Text = "") Then txtSpan.Text = CStr(0)
         nFreqSpan = CDbl(txtSpan.Text)
-        txtFreqMax.Text = CStr(Format(CDbl(txtFreqCenter.Text) + (nFreqSpan / 2.0), "0.000000"))
+        txtFreqMax.Text = Format(CDbl(txtFreqCenter.Text) + (nFreqSpan / 2.0), "0.000000")
         nFreqMax = CDbl(txtFreqMax.Text)
-        txtFreqMin.Text = CStr(Format(CDbl(txtFreqCenter.Text) - (nFreqSpan / 2.0), "0.000000"))
+        txtFreqMin.Text = Format(CDbl(txtFreqCenter.Text) - (nFreqSpan / 2.0), "0.000000")
         nFreqMin = CDbl(txtFreqMin.Text)
 
     End Sub
@@ -370,7 +370,7 @@ Public Class PlotSetup
     ''' the impedance.
     ''' </summary>
     Private Sub cmboScaleMode_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmboScaleMode.SelectedIndexChanged
-        If cmboScaleMode.SelectedIndex = 5 Or units = 5 Then
+        If cmboScaleMode.SelectedIndex = AmplitudeUnits.W Or units = AmplitudeUnits.W Then
             txtAmpMax.Text = modPlots.Convert2DataUnits(Double.Parse(txtAmpMax.Text), units, cmboScaleMode.SelectedIndex).ToString
             txtAmpMin.Text = modPlots.Convert2DataUnits(Double.Parse(txtAmpMin.Text), units, cmboScaleMode.SelectedIndex).ToString
         Else
