@@ -1,6 +1,6 @@
 Imports System.Drawing.Drawing2D
 Imports System.Windows.Forms
-Imports RaptorDataSource
+Imports Raptor
 Imports ZalreRo.modPlots
 
 Partial Public Class SMCAAView

@@ -2,7 +2,6 @@ Imports System.Runtime.Serialization.Formatters.Binary
 Imports System.Security.Cryptography
 Imports Preset.XMLFileStuff
 Imports Raptor
-Imports RaptorDataSource
 Imports ZalreRo.modPlots
 Imports ZalreRo.modSMCAA
 Imports TraceDataStuff

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports TraceEdit
-Imports RaptorDataSource
+Imports Raptor
 Imports System.Numerics
 Imports System.Drawing.Printing
 

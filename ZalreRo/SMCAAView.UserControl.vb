@@ -1,6 +1,6 @@
 Imports System.IO
 Imports System.Drawing.Image
-Imports RaptorDataSource2.Raptor
+Imports Raptor
 Imports System.Math
 Imports ZalreRo.modPlots
 Imports System.Text.RegularExpressions

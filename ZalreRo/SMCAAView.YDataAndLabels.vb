@@ -15,7 +15,7 @@ Imports Microsoft.VisualBasic.FileIO.FileSystem
 
 Imports TraceEdit
 Imports Checksum
-Imports RaptorDataSource
+Imports Raptor
 
 Partial Public Class SMCAAView
 	Inherits System.Windows.Forms.UserControl

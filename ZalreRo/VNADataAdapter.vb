@@ -1,5 +1,5 @@
 Imports Common
-Imports RaptorDataSource
+Imports Raptor
 
 Public Class VNADataAdapter
     Implements IDataAdapter
