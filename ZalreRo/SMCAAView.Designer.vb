@@ -41,13 +41,13 @@ Partial Class SMCAAView
         Me.menuCopyBitmap = New System.Windows.Forms.MenuItem()
         Me.menuCopy2Clip = New System.Windows.Forms.MenuItem()
         Me.menuSaveFile = New System.Windows.Forms.MenuItem()
-        Me.MenuItem21 = New System.Windows.Forms.MenuItem()
+        Me.menuSaveDataFile = New System.Windows.Forms.MenuItem()
         Me.menuSaveBitmap = New System.Windows.Forms.MenuItem()
         Me.menuExport = New System.Windows.Forms.MenuItem()
         Me.MenuExports2p = New System.Windows.Forms.MenuItem()
         Me.menuPrint = New System.Windows.Forms.MenuItem()
-        Me.MenuItem20 = New System.Windows.Forms.MenuItem()
-        Me.MenuItem18 = New System.Windows.Forms.MenuItem()
+        Me.menuEditTowerName = New System.Windows.Forms.MenuItem()
+        Me.menuEditOperatorName = New System.Windows.Forms.MenuItem()
         Me.MenuItem22 = New System.Windows.Forms.MenuItem()
         Me.menuMarkerPreset = New System.Windows.Forms.MenuItem()
         Me.menuSavePreset = New System.Windows.Forms.MenuItem()
@@ -77,7 +77,7 @@ Partial Class SMCAAView
         '
         'PopupGraphMenu
         '
-        Me.PopupGraphMenu.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.menuDataDisplayDialog, Me.MenuItem4, Me.MenuMarkersHead, Me.menuViewLimitLines, Me.menuExpandPlot, Me.MenuMouseFunctions, Me.menuUndoZoom, Me.MenuItem3, Me.menuTextLargest, Me.menuTextLarger, Me.menuTextMedium, Me.menuTextSmaller, Me.menuTextSmallest, Me.MenuItem5, Me.menuCopyBitmap, Me.menuCopy2Clip, Me.menuSaveFile, Me.MenuItem21, Me.menuSaveBitmap, Me.menuExport, Me.MenuExports2p, Me.menuPrint, Me.MenuItem20, Me.MenuItem18, Me.MenuItem22, Me.menuMarkerPreset, Me.MenuItem23, Me.menuLimitLinePreset})
+        Me.PopupGraphMenu.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.menuDataDisplayDialog, Me.MenuItem4, Me.MenuMarkersHead, Me.menuViewLimitLines, Me.menuExpandPlot, Me.MenuMouseFunctions, Me.menuUndoZoom, Me.MenuItem3, Me.menuTextLargest, Me.menuTextLarger, Me.menuTextMedium, Me.menuTextSmaller, Me.menuTextSmallest, Me.MenuItem5, Me.menuCopyBitmap, Me.menuCopy2Clip, Me.menuSaveFile, Me.menuSaveDataFile, Me.menuSaveBitmap, Me.menuExport, Me.MenuExports2p, Me.menuPrint, Me.menuEditTowerName, Me.menuEditOperatorName, Me.MenuItem22, Me.menuMarkerPreset, Me.MenuItem23, Me.menuLimitLinePreset})
         '
         'menuDataDisplayDialog
         '
@@ -245,10 +245,10 @@ Partial Class SMCAAView
         Me.menuSaveFile.Shortcut = System.Windows.Forms.Shortcut.CtrlS
         Me.menuSaveFile.Text = "Save Data File As ..."
         '
-        'MenuItem21
+        'menuSaveDataFile
         '
-        Me.MenuItem21.Index = 17
-        Me.MenuItem21.Text = "Save Data File"
+        Me.menuSaveDataFile.Index = 17
+        Me.menuSaveDataFile.Text = "Save Data File"
         '
         'menuSaveBitmap
         '
@@ -271,15 +271,15 @@ Partial Class SMCAAView
         Me.menuPrint.Shortcut = System.Windows.Forms.Shortcut.CtrlR
         Me.menuPrint.Text = "Print"
         '
-        'MenuItem20
+        'menuEditTowerName
         '
-        Me.MenuItem20.Index = 22
-        Me.MenuItem20.Text = "Edit Tower Name"
+        Me.menuEditTowerName.Index = 22
+        Me.menuEditTowerName.Text = "Edit Tower Name"
         '
-        'MenuItem18
+        'menuEditOperatorName
         '
-        Me.MenuItem18.Index = 23
-        Me.MenuItem18.Text = "Edit Operator Name"
+        Me.menuEditOperatorName.Index = 23
+        Me.menuEditOperatorName.Text = "Edit Operator Name"
         '
         'MenuItem22
         '
@@ -448,7 +448,7 @@ Partial Class SMCAAView
         Me.PerformLayout()
 
     End Sub
-    Friend WithEvents MenuItem18 As System.Windows.Forms.MenuItem
+    Friend WithEvents menuEditOperatorName As System.Windows.Forms.MenuItem
     Friend WithEvents MenuExports2p As System.Windows.Forms.MenuItem
 
 End Class

@@ -315,7 +315,7 @@ Partial Public Class SMCAAView
         PeakSearch(menuBottom.Tag - 1, False, 0, 1, False)
     End Sub
 
-    Private Sub MenuItem20_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Marker1ToPeak_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         PeakSearch(0, False, 0, 1, False)
     End Sub
 
@@ -445,20 +445,20 @@ Partial Public Class SMCAAView
 
 #End Region
 
-    Private Sub MenuItem20_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Marker1ToValley_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         PeakSearch(0, False, 0, 0, True)
     End Sub
 
 
-    Private Sub MenuItem18_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem18.Click
+    Private Sub menuEditOperatorName_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuEditOperatorName.Click
         OperatorNameChange()
     End Sub
 
-    Private Sub MenuItem20_Click_2(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem20.Click
+    Private Sub menuEditTowerName_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuEditTowerName.Click
         TowerNameChange()
     End Sub
 
-    Private Sub MenuItem21_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem21.Click
+    Private Sub menuSaveDataFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuSaveDataFile.Click
         Dim fileName = CurrentFileName
         SaveFile(fileName)
     End Sub

@@ -37,8 +37,8 @@ Partial Public Class SMCAAView
 
     Dim bExportMag2 As Boolean = True                                 'F01 Support for common file format for internal use.
 
-    Friend WithEvents MenuItem20 As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem21 As System.Windows.Forms.MenuItem
+    Friend WithEvents menuEditTowerName As System.Windows.Forms.MenuItem
+    Friend WithEvents menuSaveDataFile As System.Windows.Forms.MenuItem
     Friend WithEvents MenuItem22 As System.Windows.Forms.MenuItem
     Friend WithEvents menuMarkerPreset As System.Windows.Forms.MenuItem
     Friend WithEvents menuSavePreset As System.Windows.Forms.MenuItem

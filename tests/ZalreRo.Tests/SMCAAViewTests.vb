@@ -180,7 +180,7 @@ Public Class SMCAAViewTests
         Dim file As String = WriteVna()
         view.LoadFromFile(file)
         view.Title = "Feeder B"
-        ClickMenu("MenuItem21")
+        ClickMenu("menuSaveDataFile")
 
         Assert.True(view.LoadFromFile(file))
         Assert.Equal("Feeder B", view.sTitle)
@@ -283,7 +283,7 @@ Public Class SMCAAViewTests
         view.LoadFromFile(WriteSmcaa(AddressOf Segmented))
         view.Title = "Feeder B"
 
-        ClickMenu("MenuItem21")
+        ClickMenu("menuSaveDataFile")
 
         Dim again As New SMCAAView
         again.GetPreview(view.CurrentFileName)
@@ -298,14 +298,14 @@ Public Class SMCAAViewTests
         ' So are a DTF file's segmented line (0, 25 and 50 m) and a node added to a single line.
         view.LoadFromFile(WriteSmcaa(Function(x) Segmented(x).Replace("""FREQ""", """DIST""").Replace("value=""RLOS", "value=""DTFR").
             Replace("Limit graph=""RLOS", "Limit graph=""DTFR").Replace("X=""1000000000", "X=""0").Replace("X=""2000000000", "X=""25000000").Replace("X=""3000000000", "X=""50000000")))
-        ClickMenu("MenuItem21")
+        ClickMenu("menuSaveDataFile")
         Assert.True(view.LoadFromFile(view.CurrentFileName))
         Assert.Equal(25.0F, view.LimitNodeX(0, 1))
         view.LoadFromFile(WriteSmcaa())
         Dim box As SMCAAView.GraphBox = view.GraphBoxes(0)
         Click(MouseButtons.Left, box.Location.Left + 1, box.Location.Top + CInt((15 - box.MaxY) * box.Location.Height / (box.MinY - box.MaxY)))
         ClickMenu("menuAddNode")
-        ClickMenu("MenuItem21")
+        ClickMenu("menuSaveDataFile")
         Assert.True(view.LoadFromFile(view.CurrentFileName))
         Assert.Equal(3, view.NodeCount(0))
         Assert.Equal(2000.0F, view.LimitNodeX(0, 1))
@@ -438,7 +438,7 @@ Public Class SMCAAViewTests
                          dlg.Controls.OfType(Of TextBox)().First().Text = "Tower 7"
                          dlg.AcceptButton.PerformClick()
                      End Sub)
-        ClickMenu("MenuItem20")
+        ClickMenu("menuEditTowerName")
         Assert.Equal("Tower 7", view.sTowerName)
 
         Dim title As Rectangle = CType(GetType(SMCAAView).GetField("titleBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(view), Rectangle)
