@@ -14,7 +14,7 @@ Partial Public Class SMCAAView
         Dim i As Integer
         Dim j As Integer
         Dim iRow As Short
-        Dim bUpper As Boolean
+        Dim bMarkerOn As Boolean
         Dim bDelta As Boolean
         Dim tFont As System.Drawing.Font
         Dim tWidth As Int32
@@ -45,18 +45,18 @@ Partial Public Class SMCAAView
 
         ' Row pitch is text height plus 6 pixels, e.g. 14 + 6 = 20.
         i = ctlGraphics.MeasureString("Hy", tFont).Height + 6
-        bUpper = False
+        bMarkerOn = False
         bDelta = False
         iMarkerRows = 0
         For j = 0 To MarkerUbound
             If AppVersion < MarkerAppVersionCutoff Then
-                bUpper = (MyData.Markers(j).State And 1) > 0
+                bMarkerOn = (MyData.Markers(j).State And 1) > 0
             Else
-                bUpper = MyData.MarkerList(MyData.ActiveChannel).State(j).IsOn
+                bMarkerOn = MyData.MarkerList(MyData.ActiveChannel).State(j).IsOn
                 bDelta = MyData.MarkerList(MyData.ActiveChannel).DeltaState(j).IsOn
             End If
             ' Older versions leave bDelta False, so only the main marker state counts there.
-            If bUpper Or bDelta Then iMarkerRows = j + 1
+            If bMarkerOn Or bDelta Then iMarkerRows = j + 1
         Next j
         ' Rows run up to the highest marker that is on, plus one more, capped at 8. With markers 0
         ' and 2 on this gives 4 rows, and with 20-pixel rows the table top is Height - 85.
@@ -185,11 +185,11 @@ Partial Public Class SMCAAView
                         MyData.bDeltaActive = True
                     End If
                     If AppVersion < MarkerAppVersionCutoff Then
-                        bUpper = (MyData.Markers(iRow).State And 1) = 0
+                        bMarkerOn = (MyData.Markers(iRow).State And 1) = 0
                     Else
-                        bUpper = MyData.MarkerList(MyData.ActiveChannel).State(iRow).IsOn
+                        bMarkerOn = MyData.MarkerList(MyData.ActiveChannel).State(iRow).IsOn
                     End If
-                    If bUpper Then
+                    If bMarkerOn Then
                         If AppVersion < MarkerAppVersionCutoff Then
                             ' Older versions keep the on flag in bit 0; the &HFFFE mask clears
                             ' only that bit of the delta state.
@@ -226,7 +226,7 @@ Partial Public Class SMCAAView
                     And Not MyData.iDrawComplexMode = DrawModes.Smith) Then
                 Dim MyPen As New System.Drawing.Pen(cLimitLines)
                 Dim OldBrush As System.Drawing.SolidBrush = New System.Drawing.SolidBrush(cLimitLines)
-                Dim iNodeCount As Int16
+                Dim iNode As Int16
                 Dim x0 As Single
                 Dim y0 As Single
                 Dim Index As Short
@@ -274,18 +274,18 @@ Partial Public Class SMCAAView
 
                         ' A failure on one node skips only the rest of that node's drawing; the
                         ' loop carries on.
-                        For iNodeCount = 0 To gBox.LimitNodeCount(Index) - 1
+                        For iNode = 0 To gBox.LimitNodeCount(Index) - 1
                             Try
-                                x0 = iBox.Left + ScaleX(gBox.LimitLines(Index, 0, iNodeCount), gBox)
-                                Dim y As Double = LimitScale(gBox.LimitLines(Index, 1, iNodeCount), gBox)
+                                x0 = iBox.Left + ScaleX(gBox.LimitLines(Index, 0, iNode), gBox)
+                                Dim y As Double = LimitScale(gBox.LimitLines(Index, 1, iNode), gBox)
                                 y0 = iBox.Top + ScaleY(y, gBox)
-                                If iNodeCount < gBox.LimitNodeCount(Index) - 1 Then
-                                    X1 = iBox.Left + ScaleX(gBox.LimitLines(Index, 0, iNodeCount + 1), gBox)
-                                    y = LimitScale(gBox.LimitLines(Index, 1, iNodeCount + 1), gBox)
+                                If iNode < gBox.LimitNodeCount(Index) - 1 Then
+                                    X1 = iBox.Left + ScaleX(gBox.LimitLines(Index, 0, iNode + 1), gBox)
+                                    y = LimitScale(gBox.LimitLines(Index, 1, iNode + 1), gBox)
                                     Y1 = iBox.Top + ScaleY(y, gBox)
                                     ctlGraphics.DrawLine(MyPen, x0, y0, X1, Y1)
                                 End If
-                                If gBox.ActiveLine = Index And ActivePoint = iNodeCount Then
+                                If gBox.ActiveLine = Index And ActivePoint = iNode Then
                                     ' The active node is drawn as a 7x7 square around it, every
                                     ' other node as a 5x5 dot.
                                     ctlGraphics.DrawRectangle(MyPen, x0 - 3, y0 - 3, 7, 7)
@@ -325,7 +325,7 @@ Partial Public Class SMCAAView
                 And Not MyData.iDrawComplexMode = DrawModes.Smith) Then
             Dim MyPen As New System.Drawing.Pen(cLimitLines)
             Dim OldBrush As System.Drawing.SolidBrush = New System.Drawing.SolidBrush(cLimitLines)
-            Dim iNodeCount As Int16
+            Dim iNode As Int16
             Dim x0 As Single
             Dim y0 As Single
             Dim Index As Short
@@ -371,18 +371,18 @@ Partial Public Class SMCAAView
                         End If
                     End If
 
-                    For iNodeCount = 0 To gBox.LimitNodeCount(Index) - 1
+                    For iNode = 0 To gBox.LimitNodeCount(Index) - 1
                         Try
-                            x0 = iBox.Left + ScaleX(gBox.LimitLines(Index, 0, iNodeCount), gBox)
-                            Dim y As Double = LimitScale(gBox.LimitLines(Index, 1, iNodeCount), gBox)
+                            x0 = iBox.Left + ScaleX(gBox.LimitLines(Index, 0, iNode), gBox)
+                            Dim y As Double = LimitScale(gBox.LimitLines(Index, 1, iNode), gBox)
                             y0 = iBox.Top + ScaleY(y, gBox)
-                            If iNodeCount < gBox.LimitNodeCount(Index) - 1 Then
-                                X1 = iBox.Left + ScaleX(gBox.LimitLines(Index, 0, iNodeCount + 1), gBox)
-                                y = LimitScale(gBox.LimitLines(Index, 1, iNodeCount + 1), gBox)
+                            If iNode < gBox.LimitNodeCount(Index) - 1 Then
+                                X1 = iBox.Left + ScaleX(gBox.LimitLines(Index, 0, iNode + 1), gBox)
+                                y = LimitScale(gBox.LimitLines(Index, 1, iNode + 1), gBox)
                                 Y1 = iBox.Top + ScaleY(y, gBox)
                                 ctlGraphics.DrawLine(MyPen, x0, y0, X1, Y1)
                             End If
-                            If gBox.ActiveLine = Index And ActivePoint = iNodeCount Then
+                            If gBox.ActiveLine = Index And ActivePoint = iNode Then
                                 ctlGraphics.DrawRectangle(MyPen, x0 - 3, y0 - 3, 7, 7)
                             Else
                                 ' Draw a blob to mark the position
@@ -433,43 +433,43 @@ Partial Public Class SMCAAView
     ''' out unchanged apart from floating-point rounding. For ReturnLoss, 20 becomes 0.1 and returns
     ''' to 20. For VSWR, 2 becomes 1/3 and returns to 2. From 5.0 on it passes through untouched.
     ''' </summary>
-    Private Function LimitScale(ByVal xValue As Double, ByRef gBox As GraphBox) As Double
+    Private Function LimitScale(ByVal yValue As Double, ByRef gBox As GraphBox) As Double
         If AppVersion < 5.0 Then
 
             ' Conversion between limit scaling (amplituditional) and amplitude/log(amplitude)
 
             Select Case gBox.GraphType                          ' Scale down amplitudes based the raw graph type so the amplituditional scaling works 
                 Case DrawModes.CableLoss                        '   To convert amplituditional to amplitude: amplitude = 10^(amplituditional/-10)
-                    xValue = 10 ^ (xValue / -10)                '   To convert amplitude to amplituditional: amplituditional = -10 * log10(amplitude)
+                    yValue = 10 ^ (yValue / -10)                '   To convert amplitude to amplituditional: amplituditional = -10 * log10(amplitude)
                 Case DrawModes.DistRL
-                    xValue = 10 ^ (xValue / -20)                '   To convert amplituditional to amplitude: amplitude = 10^(amplituditional/-20)
+                    yValue = 10 ^ (yValue / -20)                '   To convert amplituditional to amplitude: amplitude = 10^(amplituditional/-20)
                 Case DrawModes.DistSWR
-                    xValue = (xValue - 1.0) / (xValue + 1.0)    '   To convert amplituditional to amplitude: amplitude = (amplituditional-1)/(amplituditional+1)
+                    yValue = (yValue - 1.0) / (yValue + 1.0)    '   To convert amplituditional to amplitude: amplitude = (amplituditional-1)/(amplituditional+1)
                 Case DrawModes.ReturnLoss
-                    xValue = 10 ^ (xValue / -20)                '   To convert amplituditional to amplitude: amplitude = 10^(amplituditional/-20)
+                    yValue = 10 ^ (yValue / -20)                '   To convert amplituditional to amplitude: amplitude = 10^(amplituditional/-20)
                 Case DrawModes.TwoPortGain
-                    xValue = 10 ^ (xValue / 20)                 '   To convert amplituditional to amplitude: amplitude = 10^(amplituditional/20)
+                    yValue = 10 ^ (yValue / 20)                 '   To convert amplituditional to amplitude: amplitude = 10^(amplituditional/20)
                 Case DrawModes.VSWR
-                    xValue = (xValue - 1.0) / (xValue + 1.0)    '   To convert amplituditional to amplitude: amplitude = (amplituditional-1)/(amplituditional+1)
+                    yValue = (yValue - 1.0) / (yValue + 1.0)    '   To convert amplituditional to amplitude: amplitude = (amplituditional-1)/(amplituditional+1)
             End Select
 
             Select Case gBox.GraphType                          ' Scale up amplitudes based the raw graph type so the amplitude scaling is restored
                 Case DrawModes.CableLoss                        '   To convert amplituditional to amplitude: amplitude = 10^(amplituditional/-10)
-                    xValue = -10 * System.Math.Log10(xValue)    '   To convert amplitude to amplituditional: amplituditional = -10 * log10(amplitude)
+                    yValue = -10 * System.Math.Log10(yValue)    '   To convert amplitude to amplituditional: amplituditional = -10 * log10(amplitude)
                 Case DrawModes.DistRL
-                    xValue = -20 * System.Math.Log10(xValue)    '   To convert amplituditional to amplitude: amplitude = 10^(amplituditional/-20)
+                    yValue = -20 * System.Math.Log10(yValue)    '   To convert amplituditional to amplitude: amplitude = 10^(amplituditional/-20)
                 Case DrawModes.DistSWR
-                    xValue = (1 + xValue) / (1 - xValue)        '   To convert amplituditional to amplitude: amplitude = (amplituditional-1)/(amplituditional+1)
+                    yValue = (1 + yValue) / (1 - yValue)        '   To convert amplituditional to amplitude: amplitude = (amplituditional-1)/(amplituditional+1)
                 Case DrawModes.ReturnLoss
-                    xValue = -20 * System.Math.Log10(xValue)    '   To convert amplituditional to amplitude: amplitude = 10^(amplituditional/-20)
+                    yValue = -20 * System.Math.Log10(yValue)    '   To convert amplituditional to amplitude: amplitude = 10^(amplituditional/-20)
                 Case DrawModes.TwoPortGain
-                    xValue = 20 * System.Math.Log10(xValue)     '   To convert amplituditional to amplitude: amplitude = 10^(amplituditional/20)
+                    yValue = 20 * System.Math.Log10(yValue)     '   To convert amplituditional to amplitude: amplitude = 10^(amplituditional/20)
                 Case DrawModes.VSWR
-                    xValue = (1 + xValue) / (1 - xValue)        '   To convert amplituditional to amplitude: amplitude = (amplituditional-1)/(amplituditional+1)
+                    yValue = (1 + yValue) / (1 - yValue)        '   To convert amplituditional to amplitude: amplitude = (amplituditional-1)/(amplituditional+1)
             End Select
-            Return xValue
+            Return yValue
         Else
-            Return xValue
+            Return yValue
         End If
     End Function
 

@@ -16,16 +16,16 @@ Partial Public Class SMCAAView
         Dim PenActive As New System.Drawing.Pen(Me.cActivePlotFrame, 2)
         Dim BackBrush As New System.Drawing.SolidBrush(Me.cBackground)
         Dim xl, xr, yt, yb As Single
-        Dim Th As GraphBox
+        Dim gBox As GraphBox
         Dim i As Short
         Dim size As Integer
-        Dim mr As MyBox
+        Dim plotArea As MyBox
         Dim PrintString As String
         Dim UnitString As String
         Dim RH As Single
         Dim GType As DrawModes
-        Dim bMyOverlay(4) As Boolean
-        Dim MO As Short
+        Dim showOverlay(4) As Boolean
+        Dim overlayIndex As Short
         Dim clipRegion As Region
         Dim DeltaValue As Double
         Dim MarkerValue As Double
@@ -47,15 +47,15 @@ Partial Public Class SMCAAView
             LoadYData(CInt(GType), MyData.S11Real, MyData.S11Img, GraphBoxes(WhichBox).YData, GraphBoxes(WhichBox).ZData, GraphBoxes(WhichBox), AppVersion)
         End If
 
-        Th = GraphBoxes(WhichBox)
-        mr = Th.Location
+        gBox = GraphBoxes(WhichBox)
+        plotArea = gBox.Location
         For i = 0 To UBound(GraphBoxes(WhichBox).YData)
             yt = CSng(GraphBoxes(WhichBox).YData(i))
-            yb = CSng(Th.YData(i))
+            yb = CSng(gBox.YData(i))
         Next i
 
         ' Boxes under 20 pixels in either direction are not drawn at all.
-        If mr.Height < 20 Or mr.Width < 20 Then GoTo 1 'Garbage in, garbage out. Just forget it.
+        If plotArea.Height < 20 Or plotArea.Width < 20 Then GoTo 1 'Garbage in, garbage out. Just forget it.
         If bTraceMath = True Then
             LoadOverlayData(CInt(GType), Overlays(0), False)
             ' 0 adds the overlay, 1 subtracts it from the trace, 2 subtracts the trace from it;
@@ -63,44 +63,44 @@ Partial Public Class SMCAAView
             ' it needs at least as many points as the trace.
             Select Case iTraceMathMode
                 Case 0
-                    For i = 0 To UBound(Th.YData)
-                        Th.YData(i) = Th.YData(i) + Overlays(0).YData(i)
+                    For i = 0 To UBound(gBox.YData)
+                        gBox.YData(i) = gBox.YData(i) + Overlays(0).YData(i)
                     Next i
                 Case 1
-                    For i = 0 To UBound(Th.YData)
-                        Th.YData(i) = Th.YData(i) - Overlays(0).YData(i)
+                    For i = 0 To UBound(gBox.YData)
+                        gBox.YData(i) = gBox.YData(i) - Overlays(0).YData(i)
                     Next i
                 Case 2
-                    For i = 0 To UBound(Th.YData)
-                        Th.YData(i) = Overlays(0).YData(i) - Th.YData(i)
+                    For i = 0 To UBound(gBox.YData)
+                        gBox.YData(i) = Overlays(0).YData(i) - gBox.YData(i)
                     Next i
             End Select
         Else
-            For MO = 0 To 4
-                bMyOverlay(MO) = Overlays(MO).bShowOverlay
-                If bMyOverlay(MO) = True Then 'Load the data
+            For overlayIndex = 0 To 4
+                showOverlay(overlayIndex) = Overlays(overlayIndex).bShowOverlay
+                If showOverlay(overlayIndex) = True Then 'Load the data
                     ' The flag takes the load result, so an overlay that fails to load is not
                     ' drawn later.
-                    bMyOverlay(MO) = LoadOverlayData(CInt(GType), Overlays(MO), Overlays(MO).LogMag)
+                    showOverlay(overlayIndex) = LoadOverlayData(CInt(GType), Overlays(overlayIndex), Overlays(overlayIndex).LogMag)
                 End If
-            Next MO
+            Next overlayIndex
         End If
 
         'Reserve room for the summary screen, marker frequencies
         If bShowMarkerTable = False Then
             ' The reserved height is halved when several boxes share the control.
-            size = DrawSummary(True, True, Th, False)
+            size = DrawSummary(True, True, gBox, False)
             If BoxCount > 1 Then
                 size = CInt(size / 2)
             End If
-            mr.Height -= size
-            Th.Location.Height -= size
+            plotArea.Height -= size
+            gBox.Location.Height -= size
             GraphBoxes(WhichBox).Location.Height -= size
             ' Only boxes after the first, or after the first two when there are four, also move
             ' their top by the reserved amount.
             If (WhichBox > 0 And BoxCount < 4) Or (WhichBox > 1 And BoxCount = 4) Then
-                mr.Top -= size
-                Th.Location.Top -= size
+                plotArea.Top -= size
+                gBox.Location.Top -= size
                 GraphBoxes(WhichBox).Location.Top -= size
             End If
         Else
@@ -108,81 +108,81 @@ Partial Public Class SMCAAView
             ' The marker table takes space only for a single box or from MarkerAppVersionCutoff
             ' on; otherwise size stays 0 and the box keeps its height.
             If BoxCount = 1 Or AppVersion >= MarkerAppVersionCutoff Then
-                size = DrawMarkerTable(Th)
+                size = DrawMarkerTable(gBox)
             End If
-            mr.Height += size
-            Th.Location.Height += size
+            plotArea.Height += size
+            gBox.Location.Height += size
             GraphBoxes(WhichBox).Location.Height += size
             If (WhichBox > 0 And BoxCount < 4) Or (WhichBox > 1 And BoxCount = 4) Then
-                mr.Top += size
-                Th.Location.Top += size
+                plotArea.Top += size
+                gBox.Location.Top += size
                 GraphBoxes(WhichBox).Location.Top += size
             End If
         End If
         'Clear the graticule area...
-        ctlGraphics.FillRectangle(BackBrush, mr.Left, mr.Top, mr.Width, mr.Height)
+        ctlGraphics.FillRectangle(BackBrush, plotArea.Left, plotArea.Top, plotArea.Width, plotArea.Height)
 
         If HaveData = False Then GoTo 1
         'Draw the axes labels...
-        DrawYLabels(Th)
-        If isDualOverlay = True Then DrawYDualLabels(DualOverlay, Th)
+        DrawYLabels(gBox)
+        If isDualOverlay = True Then DrawYDualLabels(DualOverlay, gBox)
         ' Copies the limits set by DrawYLabels back to the stored box.
-        GraphBoxes(WhichBox).MinX = Th.MinX
-        GraphBoxes(WhichBox).MaxX = Th.MaxX
-        GraphBoxes(WhichBox).MinY = Th.MinY
-        GraphBoxes(WhichBox).MaxY = Th.MaxY
-        GraphBoxes(WhichBox).StepY = Th.StepY
+        GraphBoxes(WhichBox).MinX = gBox.MinX
+        GraphBoxes(WhichBox).MaxX = gBox.MaxX
+        GraphBoxes(WhichBox).MinY = gBox.MinY
+        GraphBoxes(WhichBox).MaxY = gBox.MaxY
+        GraphBoxes(WhichBox).StepY = gBox.StepY
         If AppVersion >= 5 And (GraphBoxes(WhichBox).GraphType = DrawModes.DistRL Or GraphBoxes(WhichBox).GraphType = DrawModes.DistSWR) Then
             ' Override the X min max...
-            Th.MinX = Th.DefMinX
-            Th.MaxX = Th.DefMaxX
-            DrawXLabels(Th)
+            gBox.MinX = gBox.DefMinX
+            gBox.MaxX = gBox.DefMaxX
+            DrawXLabels(gBox)
         Else
-            DrawXLabels(Th)
+            DrawXLabels(gBox)
         End If
-        If String.IsNullOrEmpty(Me.sTitle) = True Or Me.sTitle = "- -" Then Me.sTitle = ModeString(Me.MyData.FieldMenuMode, Th.GraphType)
-        ctlGraphics.SetClip(New Rectangle(mr.Left, mr.Top, mr.Width, mr.Height))
+        If String.IsNullOrEmpty(Me.sTitle) = True Or Me.sTitle = "- -" Then Me.sTitle = ModeString(Me.MyData.FieldMenuMode, gBox.GraphType)
+        ctlGraphics.SetClip(New Rectangle(plotArea.Left, plotArea.Top, plotArea.Width, plotArea.Height))
 
         ' In trace math the first overlay was already folded into the trace, so no overlay is
         ' drawn on its own.
         If bTraceMath = False Then 'DO NOT DRAW ANY OVERLAYS IF IN TRACEMATH MODE.
-            For MO = 0 To 4
-                If bMyOverlay(MO) = True Then 'Draw me.Overlays(MO)
-                    cDataLine1.Color = Overlays(MO).cColor
+            For overlayIndex = 0 To 4
+                If showOverlay(overlayIndex) = True Then 'Draw me.Overlays(overlayIndex)
+                    cDataLine1.Color = Overlays(overlayIndex).cColor
                     Try
-                        If Overlays(MO).AppVersion < 5 Or _
+                        If Overlays(overlayIndex).AppVersion < 5 Or _
                             Not (GraphBoxes(WhichBox).GraphType = DrawModes.DistRL Or GraphBoxes(WhichBox).GraphType = DrawModes.DistSWR) Then
                             ' Each step joins point i to i+1, so the loop stops one short of the
                             ' last index; YData needs at least as many points as Freq.
-                            For i = 0 To UBound(Overlays(MO).Freq) - 1
-                                If i = 0 Or i = UBound(Overlays(MO).Freq) - 1 Then
-                                    xl = mr.Left + ScaleX(Overlays(MO).Freq(i), Th)
-                                    xr = mr.Left + ScaleX(Overlays(MO).Freq(i + 1), Th)
-                                    yt = mr.Top + ScaleY(CSng(Overlays(MO).YData(i)), Th)
-                                    yb = mr.Top + ScaleY(CSng(Overlays(MO).YData(i + 1)), Th)
+                            For i = 0 To UBound(Overlays(overlayIndex).Freq) - 1
+                                If i = 0 Or i = UBound(Overlays(overlayIndex).Freq) - 1 Then
+                                    xl = plotArea.Left + ScaleX(Overlays(overlayIndex).Freq(i), gBox)
+                                    xr = plotArea.Left + ScaleX(Overlays(overlayIndex).Freq(i + 1), gBox)
+                                    yt = plotArea.Top + ScaleY(CSng(Overlays(overlayIndex).YData(i)), gBox)
+                                    yb = plotArea.Top + ScaleY(CSng(Overlays(overlayIndex).YData(i + 1)), gBox)
                                     ctlGraphics.DrawLine(cDataLine1, xl, yt, xr, yb)
                                 Else
-                                    xl = mr.Left + ScaleX(Overlays(MO).Freq(i), Th)
-                                    xr = mr.Left + ScaleX(Overlays(MO).Freq(i + 1), Th)
-                                    yt = mr.Top + ScaleY(CSng(Overlays(MO).YData(i)), Th)
-                                    yb = mr.Top + ScaleY(CSng(Overlays(MO).YData(i + 1)), Th)
+                                    xl = plotArea.Left + ScaleX(Overlays(overlayIndex).Freq(i), gBox)
+                                    xr = plotArea.Left + ScaleX(Overlays(overlayIndex).Freq(i + 1), gBox)
+                                    yt = plotArea.Top + ScaleY(CSng(Overlays(overlayIndex).YData(i)), gBox)
+                                    yb = plotArea.Top + ScaleY(CSng(Overlays(overlayIndex).YData(i + 1)), gBox)
                                     ctlGraphics.DrawLine(cDataLine1, xl, yt, xr, yb)
                                 End If
                             Next i
                         Else
                             If AppVersion >= 5 Then
-                                Th.MaxX = Th.DefMaxX
-                                Th.MinX = Th.DefMinX
+                                gBox.MaxX = gBox.DefMaxX
+                                gBox.MinX = gBox.DefMinX
                             End If
 
                             ' A failing segment ends this overlay only; segments already drawn
                             ' stay on screen.
-                            For i = 0 To UBound(Overlays(MO).Distance) - 1
+                            For i = 0 To UBound(Overlays(overlayIndex).Distance) - 1
                                 Try
-                                    xl = mr.Left + ScaleX(Overlays(MO).Distance(i), Th)
-                                    xr = mr.Left + ScaleX(Overlays(MO).Distance(i + 1), Th)
-                                    yt = mr.Top + ScaleY(CSng(Overlays(MO).YData(i)), Th)
-                                    yb = mr.Top + ScaleY(CSng(Overlays(MO).YData(i + 1)), Th)
+                                    xl = plotArea.Left + ScaleX(Overlays(overlayIndex).Distance(i), gBox)
+                                    xr = plotArea.Left + ScaleX(Overlays(overlayIndex).Distance(i + 1), gBox)
+                                    yt = plotArea.Top + ScaleY(CSng(Overlays(overlayIndex).YData(i)), gBox)
+                                    yb = plotArea.Top + ScaleY(CSng(Overlays(overlayIndex).YData(i + 1)), gBox)
                                     ctlGraphics.DrawLine(cDataLine1, xl, yt, xr, yb)
                                 Catch ex As Exception
                                     Exit For
@@ -195,22 +195,22 @@ Partial Public Class SMCAAView
                     Catch
                     End Try
                 End If
-            Next MO
+            Next overlayIndex
         End If
 
         'Add a second string for the smoothing factor, if necessary.
         If bTraceSmoothing = True Then
-            DrawSmoothingText(mr)
+            DrawSmoothingText(plotArea)
             If bShowGhostTrace = True Then 'Draw self.Th.ZData to screen
                 cDataLine1.Color = Me.cGhostTrace
                 Try
                     ' The ghost trace plots ZData, filled by LoadYData, on the same axes as the
                     ' main trace.
                     For i = 0 To UBound(MyData.Freq) - 1
-                        xl = mr.Left + ScaleX(MyData.Freq(i), Th)
-                        yt = mr.Top + ScaleY(CSng(Th.ZData(i)), Th)
-                        xr = mr.Left + ScaleX(MyData.Freq(i + 1), Th)
-                        yb = mr.Top + ScaleY(CSng(Th.ZData(i + 1)), Th)
+                        xl = plotArea.Left + ScaleX(MyData.Freq(i), gBox)
+                        yt = plotArea.Top + ScaleY(CSng(gBox.ZData(i)), gBox)
+                        xr = plotArea.Left + ScaleX(MyData.Freq(i + 1), gBox)
+                        yb = plotArea.Top + ScaleY(CSng(gBox.ZData(i + 1)), gBox)
                         ctlGraphics.DrawLine(cDataLine1, xl, yt, xr, yb)
                     Next i
                 Catch
@@ -220,7 +220,7 @@ Partial Public Class SMCAAView
             Me.lblSmoothing.Visible = False
         End If
         If GType = DrawModes.GroupDelay Or GType = DrawModes.TwoPortGroupDelay Then
-            DrawApertureText(mr)
+            DrawApertureText(plotArea)
         Else
             Me.lblAperture.Visible = False
         End If
@@ -231,10 +231,10 @@ Partial Public Class SMCAAView
         If AppVersion < 5 Or Not (GraphBoxes(WhichBox).GraphType = DrawModes.DistRL Or GraphBoxes(WhichBox).GraphType = DrawModes.DistSWR) Then
             For i = 0 To UBound(MyData.Freq) - 1
                 Try
-                    xl = mr.Left + ScaleX(MyData.Freq(i), Th)
-                    yt = mr.Top + ScaleY(CSng(Th.YData(i)), Th)
-                    xr = mr.Left + ScaleX(MyData.Freq(i + 1), Th)
-                    yb = mr.Top + ScaleY(CSng(Th.YData(i + 1)), Th)
+                    xl = plotArea.Left + ScaleX(MyData.Freq(i), gBox)
+                    yt = plotArea.Top + ScaleY(CSng(gBox.YData(i)), gBox)
+                    xr = plotArea.Left + ScaleX(MyData.Freq(i + 1), gBox)
+                    yb = plotArea.Top + ScaleY(CSng(gBox.YData(i + 1)), gBox)
                     ctlGraphics.DrawLine(cDataLine1, xl, yt, xr, yb)
                 Catch ex As Exception
 
@@ -242,15 +242,15 @@ Partial Public Class SMCAAView
                 End Try
             Next i
         Else
-            Th.MaxX = Th.DefMaxX
-            Th.MinX = Th.DefMinX
+            gBox.MaxX = gBox.DefMaxX
+            gBox.MinX = gBox.DefMinX
 
             For i = 0 To UBound(MyData.Distance) - 1
                 Try
-                    xl = mr.Left + ScaleX(MyData.Distance(i), Th)
-                    yt = mr.Top + ScaleY(CSng(Th.YData(i)), Th)
-                    xr = mr.Left + ScaleX(MyData.Distance(i + 1), Th)
-                    yb = mr.Top + ScaleY(CSng(Th.YData(i + 1)), Th)
+                    xl = plotArea.Left + ScaleX(MyData.Distance(i), gBox)
+                    yt = plotArea.Top + ScaleY(CSng(gBox.YData(i)), gBox)
+                    xr = plotArea.Left + ScaleX(MyData.Distance(i + 1), gBox)
+                    yb = plotArea.Top + ScaleY(CSng(gBox.YData(i + 1)), gBox)
                     ctlGraphics.DrawLine(cDataLine1, xl, yt, xr, yb)
                 Catch ex As Exception
                     Exit For
@@ -260,11 +260,11 @@ Partial Public Class SMCAAView
         End If
         'Draw Limit Lines, Markers, Labels etc.
         Try
-            DrawLimitLines(Th)
+            DrawLimitLines(gBox)
         Catch
         End Try
         Try
-            DrawMarkers(Th)
+            DrawMarkers(gBox)
         Catch
         End Try
         ctlGraphics.Clip = clipRegion
@@ -274,14 +274,14 @@ Partial Public Class SMCAAView
         Dim myBrush As SolidBrush = New System.Drawing.SolidBrush(Me.cTextColor)
         ' The highlighted frame is drawn one pixel outside the plot area with a 2-pixel pen, and
         ' only when more than one box is shown.
-        If Th.isActiveMeasurement = True AndAlso BoxCount > 1 Then
-            ctlGraphics.DrawRectangle(PenActive, New Rectangle(mr.Left - 1, mr.Top - 1, mr.Width + 2, mr.Height + 2))
-            DrawGraphTitles(DrawModesString(GraphBoxes(WhichBox).GraphType) + " (ACTIVE)", Th)
+        If gBox.isActiveMeasurement = True AndAlso BoxCount > 1 Then
+            ctlGraphics.DrawRectangle(PenActive, New Rectangle(plotArea.Left - 1, plotArea.Top - 1, plotArea.Width + 2, plotArea.Height + 2))
+            DrawGraphTitles(DrawModesString(GraphBoxes(WhichBox).GraphType) + " (ACTIVE)", gBox)
         Else
-            ctlGraphics.DrawRectangle(PPen, New Rectangle(mr.Left, mr.Top, mr.Width, mr.Height))
-            DrawGraphTitles(DrawModesString(GraphBoxes(WhichBox).GraphType), Th)
+            ctlGraphics.DrawRectangle(PPen, New Rectangle(plotArea.Left, plotArea.Top, plotArea.Width, plotArea.Height))
+            DrawGraphTitles(DrawModesString(GraphBoxes(WhichBox).GraphType), gBox)
         End If
-        If bTraceMath = False Then DrawOverlayKey(mr)
+        If bTraceMath = False Then DrawOverlayKey(plotArea)
         ' When the marker table is shown under these conditions, the one-line marker readout is
         ' skipped.
         If bShowMarkerTable = True And (BoxCount = 1 Or AppVersion >= 5) Then GoTo forget 'we don't print any text...
@@ -298,27 +298,27 @@ Partial Public Class SMCAAView
                 ' Delta is the value at the marker minus the value at the delta marker, and the
                 ' offset is delta frequency minus marker frequency. Marker at -10 dB, 100 MHz and
                 ' delta marker at -15 dB, 150 MHz prints 5.00 dB at an offset of 50 MHz.
-                DeltaValue = GetYValue(Th, MyData.Markers(MyData.ActiveMarker).Freq, bSnaptoPoint)
-                DeltaValue -= GetYValue(Th, MyData.DeltaMarkers(MyData.ActiveMarker).Freq, bSnaptoPoint)
+                DeltaValue = GetYValue(gBox, MyData.Markers(MyData.ActiveMarker).Freq, bSnaptoPoint)
+                DeltaValue -= GetYValue(gBox, MyData.DeltaMarkers(MyData.ActiveMarker).Freq, bSnaptoPoint)
                 PrintString += Format(DeltaValue, "#0.00") + UnitString
                 PrintString += " @ " + ScaleFreq(CSng(MyData.DeltaMarkers(MyData.ActiveMarker).Freq - MyData.Markers(MyData.ActiveMarker).Freq), DrawModes.Imaginary, 3)
             Else
                 PrintString = "Marker " + Str(MyData.ActiveMarker + 1) + ": "
-                MarkerValue = GetYValue(Th, MyData.Markers(MyData.ActiveMarker).Freq, bSnaptoPoint)
+                MarkerValue = GetYValue(gBox, MyData.Markers(MyData.ActiveMarker).Freq, bSnaptoPoint)
                 PrintString += Format(MarkerValue, "#0.00") + UnitString
-                PrintString += " @ " + ScaleFreq(CSng(MyData.Markers(MyData.ActiveMarker).Freq), Th.GraphType, 3)
+                PrintString += " @ " + ScaleFreq(CSng(MyData.Markers(MyData.ActiveMarker).Freq), gBox.GraphType, 3)
             End If
             TextSize = ctlGraphics.MeasureString(PrintString, myfont)
             xl = TextSize.Width
             TextSize = ctlGraphics.MeasureString(PrintString, myfont)
             yt = TextSize.Height
             ' Fills behind the text so the trace does not show through the readout.
-            ctlGraphics.FillRectangle(BackBrush, CSng(mr.Left + 4), CSng(mr.Top + 4), xl, yt)
-            ctlGraphics.DrawString(PrintString, myfont, myBrush, CSng(mr.Left + 4), CSng(mr.Top + 4))
+            ctlGraphics.FillRectangle(BackBrush, CSng(plotArea.Left + 4), CSng(plotArea.Top + 4), xl, yt)
+            ctlGraphics.DrawString(PrintString, myfont, myBrush, CSng(plotArea.Left + 4), CSng(plotArea.Top + 4))
             myfont.Dispose()
             myBrush.Dispose()
-            MFreqTop = mr.Top + 4
-            MFreqLeft = mr.Left + 4
+            MFreqTop = plotArea.Top + 4
+            MFreqLeft = plotArea.Left + 4
             MFreqRH = CInt(yt)
             MFreqWidth = CInt(xl)
         End If

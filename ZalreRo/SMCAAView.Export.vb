@@ -492,13 +492,12 @@ Public Sub LoadLimitLinePreset()
     End Sub
 
     Private Sub menuCopyBitmap_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuCopyBitmap.Click
-        ' This local MyData hides the MyData field, so setting it to Nothing below leaves the
-        ' field as it is.
-        Dim MyData As New DataObject
-        Clipboard.SetDataObject(MyData)
+        ' Setting the local clipData to Nothing below leaves the MyData field as it is.
+        Dim clipData As New DataObject
+        Clipboard.SetDataObject(clipData)
 
         'add the image of desired format
-        MyData.SetData(DataFormats.Bitmap, False, ctlBitmap)
+        clipData.SetData(DataFormats.Bitmap, False, ctlBitmap)
 
         Application.DoEvents()
         Thread.Sleep(100)
@@ -507,11 +506,11 @@ Public Sub LoadLimitLinePreset()
             ' The second argument True asks for the data to stay on the clipboard after the
             ' application exits. The DoEvents and Sleep calls before it give the clipboard time,
             ' and a failure here is ignored.
-            Clipboard.SetDataObject(MyData, True)
+            Clipboard.SetDataObject(clipData, True)
         Catch ex As Exception
 
         End Try
-        MyData = Nothing
+        clipData = Nothing
     End Sub
 
     Private Sub menuPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuPrint.Click

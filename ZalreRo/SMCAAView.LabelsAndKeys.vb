@@ -310,38 +310,38 @@ Partial Public Class SMCAAView
         If ActiveControl Is txtMarkerEntry Then Return False
 
         If MyData.ActiveMarker > -1 Then
-            Dim unk As Integer
+            Dim pointIndex As Integer
             If MyData.bDeltaActive Then
-                unk = CInt(MyData.DeltaMarkers(MyData.ActiveMarker).Point)
+                pointIndex = CInt(MyData.DeltaMarkers(MyData.ActiveMarker).Point)
             Else
-                unk = CInt(MyData.Markers(MyData.ActiveMarker).Point)
+                pointIndex = CInt(MyData.Markers(MyData.ActiveMarker).Point)
             End If
             ' keyData carries modifier bits, so Shift, Ctrl or Alt combinations match no case and
             ' come back unhandled. Up is listed but changes nothing.
             Select Case keyData
                 Case Keys.Home
-                    unk = 0
+                    pointIndex = 0
                     HandledKey = True
                 Case Keys.End
-                    unk = UBound(MyData.Freq)
+                    pointIndex = UBound(MyData.Freq)
                     HandledKey = True
                 Case Keys.Right
-                    unk += 1
+                    pointIndex += 1
                     HandledKey = True
                 Case Keys.Left
-                    unk -= 1
+                    pointIndex -= 1
                     HandledKey = True
                 Case Keys.Next
-                    unk += 25
+                    pointIndex += 25
                     HandledKey = True
                 Case Keys.Prior
-                    unk -= 25
+                    pointIndex -= 25
                     HandledKey = True
                 Case Keys.Clear
                     '  bit flipping to toggle
                     '  we want to turn it on only if it is selected on the checklist
                     MyData.bDeltaActive = CBool((Not MyData.bDeltaActive) And (MyData.DeltaMarkers(MyData.ActiveMarker).State And 1))
-                    ' unk was read from the marker set that was active before the toggle, so the
+                    ' pointIndex was read from the marker set that was active before the toggle, so the
                     ' block below moves the newly selected marker to that same point.
                     HandledKey = True
                 Case Keys.Up
@@ -350,14 +350,14 @@ Partial Public Class SMCAAView
             If HandledKey Then
                 ' Steps past either end are clamped to the first or last point. MyData.Freq must
                 ' not be empty.
-                If unk < 0 Then unk = 0
-                If unk > MyData.Freq.Length - 1 Then unk = MyData.Freq.Length - 1
+                If pointIndex < 0 Then pointIndex = 0
+                If pointIndex > MyData.Freq.Length - 1 Then pointIndex = MyData.Freq.Length - 1
                 If MyData.bDeltaActive Then
-                    MyData.DeltaMarkers(MyData.ActiveMarker).Point = unk
-                    MyData.DeltaMarkers(MyData.ActiveMarker).Freq = MyData.Freq(unk)
+                    MyData.DeltaMarkers(MyData.ActiveMarker).Point = pointIndex
+                    MyData.DeltaMarkers(MyData.ActiveMarker).Freq = MyData.Freq(pointIndex)
                 Else
-                    MyData.Markers(MyData.ActiveMarker).Point = unk
-                    MyData.Markers(MyData.ActiveMarker).Freq = MyData.Freq(unk)
+                    MyData.Markers(MyData.ActiveMarker).Point = pointIndex
+                    MyData.Markers(MyData.ActiveMarker).Freq = MyData.Freq(pointIndex)
                 End If
                 SetUpControl()
             End If
@@ -425,23 +425,23 @@ Partial Public Class SMCAAView
 
         '       This section currently
         '   This makes an unhandled exception every once and a while
-        Dim km As Integer = e.X
-        Dim hm As Integer = e.Y
+        Dim mouseX As Integer = e.X
+        Dim mouseY As Integer = e.Y
         Dim iType As BoxTypes
         Dim ActiveBox As GraphBox
         Dim TheBox As MyBox
-        Dim mBox As BoxTypes
+        Dim hoverBoxType As BoxTypes
 
-        ActiveBox = WhichBox(km, hm, iType)
+        ActiveBox = WhichBox(mouseX, mouseY, iType)
         TheBox = ActiveBox.Location
 
         ' NOTE THE BOX TYPES SELECTED HERE ARE NOT THE CONNECT TYPES,
         'BOXTYPES - TABLE DATA, LINEAR, POLAR, SMITH ETC,  
         '      CONNECT TYPES - LEFT, RIGHT, INSIDE, OUTSIDE
         Dim NewBox As Boolean
-        NewBox = Not InSameBox(DistX0, DistY0, km, hm)
+        NewBox = Not InSameBox(DistX0, DistY0, mouseX, mouseY)
 
-        Dim d1 As Integer = BoxNumber(e.X, e.Y, mBox)
+        Dim hoverBoxNum As Integer = BoxNumber(e.X, e.Y, hoverBoxType)
 
         ' These resets change only the fields; the screen shows a new colour once DrawTitles runs
         ' below.
@@ -450,7 +450,7 @@ Partial Public Class SMCAAView
 
         ' Titles highlight only when BoxNumber reports type 0. Over any other box both return to
         ' cTextColor, redrawn only if one was highlighted.
-        If mBox = 0 Then
+        If hoverBoxType = 0 Then
 
 
             ' CREATE MOUSE OVER EFFECT FOR TITLES TO HIGHLIGHT THEM
@@ -523,7 +523,7 @@ Partial Public Class SMCAAView
         If e.Button = MouseButtons.Left Then
 
             ' handle release for when within a graphics box
-            If iType > 0 And InSameBox(DistX0, DistY0, km, hm) Then
+            If iType > 0 And InSameBox(DistX0, DistY0, mouseX, mouseY) Then
 
                 ' Make sure we stay inside the starting axes x bounds
                 Dim Freq As Single
@@ -540,16 +540,16 @@ Partial Public Class SMCAAView
                     End If
 
                 ElseIf AppVersion < MarkerAppVersionCutoff Then
-                    Freq = InverseX(km - TheBox.Left, ActiveBox)
+                    Freq = InverseX(mouseX - TheBox.Left, ActiveBox)
                 Else
                     ' Distance plots get their default x range back before the pointer is
                     ' converted, so the value is read on the unzoomed axis.
                     If ActiveBox.GraphType = DrawModes.DistRL Or ActiveBox.GraphType = DrawModes.DistSWR Then
                         ActiveBox.MinX = ActiveBox.DefMinX
                         ActiveBox.MaxX = ActiveBox.DefMaxX
-                        Freq = InverseX(km - TheBox.Left, ActiveBox)
+                        Freq = InverseX(mouseX - TheBox.Left, ActiveBox)
                     Else
-                        Freq = InverseX(km - TheBox.Left, ActiveBox)
+                        Freq = InverseX(mouseX - TheBox.Left, ActiveBox)
                     End If
 
                 End If
@@ -561,7 +561,7 @@ Partial Public Class SMCAAView
 
                 If MyData.ActiveMarker >= 0 And iType = BoxTypes.Linear Then
                     Dim YVal = GetYValue(ActiveBox, Freq, bSnaptoPoint)
-                    SetMarker2Freq(Freq, MyData.ActiveMarker, CInt(ActiveBox.GraphType), d1)
+                    SetMarker2Freq(Freq, MyData.ActiveMarker, CInt(ActiveBox.GraphType), hoverBoxNum)
                     SetUpControl()
 
                     Try
@@ -569,7 +569,7 @@ Partial Public Class SMCAAView
                     Catch ex As Exception
 
                     End Try
-                    ShowCoords(ScaleFreq(xVal, ActiveBox.GraphType, 5) & ", " & Format(YVal, "#0.000") & YUnits(ActiveBox.GraphType), TheBox, km, hm)
+                    ShowCoords(ScaleFreq(xVal, ActiveBox.GraphType, 5) & ", " & Format(YVal, "#0.000") & YUnits(ActiveBox.GraphType), TheBox, mouseX, mouseY)
                     bIHaveChanged = True
 
                     Exit Sub
@@ -578,13 +578,13 @@ Partial Public Class SMCAAView
                 ' Dragging a limit line
                 ' Note that iType = 0 is table data
                 If GraphBoxes(MyData.ActiveChannel).ActiveLine > -1 And GraphBoxes(MyData.ActiveChannel).ActiveNode > -1 And iType = BoxTypes.Linear Then
-                    Dim YVal = InverseY(hm - TheBox.Top, ActiveBox)
+                    Dim YVal = InverseY(mouseY - TheBox.Top, ActiveBox)
 
                     GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 0, GraphBoxes(MyData.ActiveChannel).ActiveNode) = Freq
                     GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 1, GraphBoxes(MyData.ActiveChannel).ActiveNode) = YVal
 
                     SetUpControl()
-                    ShowCoords(ScaleFreq(xVal, ActiveBox.GraphType, 5) & ", " & Format(YVal, "#0.000") & YUnits(ActiveBox.GraphType), TheBox, km, hm)
+                    ShowCoords(ScaleFreq(xVal, ActiveBox.GraphType, 5) & ", " & Format(YVal, "#0.000") & YUnits(ActiveBox.GraphType), TheBox, mouseX, mouseY)
                     bIHaveChanged = True
 
                     Exit Sub
@@ -594,23 +594,23 @@ Partial Public Class SMCAAView
                 If GraphBoxes(MyData.ActiveChannel).ActiveSmithLine > 0 And iType = BoxTypes.Smith Then
 
                     Dim dx As Single
-                    dx = CSng(TheBox.Width / 2 - (km - TheBox.Left))
+                    dx = CSng(TheBox.Width / 2 - (mouseX - TheBox.Left))
 
                     Dim dy As Single
-                    dy = CSng(TheBox.Height / 2 - (hm - TheBox.Top))
-                    Dim tt As Single
+                    dy = CSng(TheBox.Height / 2 - (mouseY - TheBox.Top))
+                    Dim smithRadius As Single
 
-                    tt = CSng(Math.Sqrt((dx ^ 2) + (dy ^ 2)) / SmithScale(TheBox))
-                    If tt > 1 Then tt = 1
+                    smithRadius = CSng(Math.Sqrt((dx ^ 2) + (dy ^ 2)) / SmithScale(TheBox))
+                    If smithRadius > 1 Then smithRadius = 1
 
                     If GraphBoxes(MyData.ActiveChannel).ActiveSmithLine = 1 Then
-                        GraphBoxes(MyData.ActiveChannel).SmithLimitLine1 = tt
+                        GraphBoxes(MyData.ActiveChannel).SmithLimitLine1 = smithRadius
                     Else
-                        GraphBoxes(MyData.ActiveChannel).SmithLimitLine2 = tt
+                        GraphBoxes(MyData.ActiveChannel).SmithLimitLine2 = smithRadius
                     End If
 
                     SetUpControl()
-                    ShowCoords(Format(tt, "#0.000"), TheBox, km, hm)
+                    ShowCoords(Format(smithRadius, "#0.000"), TheBox, mouseX, mouseY)
                     bIHaveChanged = True
 
                     Exit Sub
@@ -620,20 +620,20 @@ Partial Public Class SMCAAView
                 If iMouseMode = MouseModes.Zoom And iType = BoxTypes.Linear Then
 
                     CreateGraphics.DrawImage(ctlBitmap, 0, 0)
-                    ShowZoomLines(TheBox, km, hm)
+                    ShowZoomLines(TheBox, mouseX, mouseY)
                     Exit Sub
                 ElseIf iMouseMode = MouseModes.Zoom And iType = BoxTypes.Smith Then
 
                     CreateGraphics.DrawImage(ctlBitmap, 0, 0)
-                    ShowZoomLines(TheBox, km, hm)
+                    ShowZoomLines(TheBox, mouseX, mouseY)
                     Exit Sub
                 End If
 
                 ' Handle any position update
                 If iMouseMode = MouseModes.Position And iType = BoxTypes.Linear Then
-                    Dim YVal = InverseY(hm - TheBox.Top, ActiveBox)
+                    Dim YVal = InverseY(mouseY - TheBox.Top, ActiveBox)
 
-                    ShowCoords(ScaleFreq(xVal, ActiveBox.GraphType, 5) & ", " & Format(YVal, "#0.000") & YUnits(ActiveBox.GraphType), TheBox, km, hm)
+                    ShowCoords(ScaleFreq(xVal, ActiveBox.GraphType, 5) & ", " & Format(YVal, "#0.000") & YUnits(ActiveBox.GraphType), TheBox, mouseX, mouseY)
                     Exit Sub
 
                 ElseIf iMouseMode = MouseModes.Position And iType = BoxTypes.Smith Then
@@ -645,8 +645,8 @@ Partial Public Class SMCAAView
                     ' Default Smith Chart scaling is normalized for a unity radius.  If you want larger values
                     ' then map the box to a larger chart area.
 
-                    x = CSng((km - TheBox.Left - TheBox.Width / 2 - MyData.SmithCenterX) / sScale)
-                    y = CSng((TheBox.Top + TheBox.Height / 2 + MyData.SmithCenterY - hm) / sScale)
+                    x = CSng((mouseX - TheBox.Left - TheBox.Width / 2 - MyData.SmithCenterX) / sScale)
+                    y = CSng((TheBox.Top + TheBox.Height / 2 + MyData.SmithCenterY - mouseY) / sScale)
 
                     If x * x + y * y <= 1 Then
                         If MyData.bSmithCoords Then
@@ -658,9 +658,9 @@ Partial Public Class SMCAAView
                             ' 0.60, 0.80, and the centre gives 1.00, 0.00.
                             rhoX = CSng((x * x + y * y - 1) / (2 * x - x * x - y * y - 1))
                             rhoY = CSng(2 * y / ((x - 1) * (x - 1) + y * y))
-                            ShowCoords(Format(rhoX, "#0.00") & ", " & Format(rhoY, "#0.00"), TheBox, km, hm)
+                            ShowCoords(Format(rhoX, "#0.00") & ", " & Format(rhoY, "#0.00"), TheBox, mouseX, mouseY)
                         Else
-                            ShowCoords(Format(x, "#0.00") & ", " & Format(y, "#0.00"), TheBox, km, hm)
+                            ShowCoords(Format(x, "#0.00") & ", " & Format(y, "#0.00"), TheBox, mouseX, mouseY)
                         End If
                     Else
                         SetUpControl()
@@ -672,7 +672,7 @@ Partial Public Class SMCAAView
                 If iMouseMode = MouseModes.Distance And iType = BoxTypes.Linear Then
                     ' The distance readout appears only when the drag started inside this box.
                     If InBox(DistX0, DistY0, ActiveBox.Location) Then
-                        ShowDistance(ActiveBox, km, hm)
+                        ShowDistance(ActiveBox, mouseX, mouseY)
                     End If
                 Else
                     ' was about to label not labeled as about to do
@@ -685,17 +685,17 @@ Partial Public Class SMCAAView
         Else
             ' View if there is a marker near the mouse
 
-            If MouseOverNode(ActiveBox, km, hm) Then
+            If MouseOverNode(ActiveBox, mouseX, mouseY) Then
 
                 Me.Cursor = Cursors.Hand
                 NodeTip.Active = True
             ElseIf iType = BoxTypes.Smith Then
                 ' Check for Smith chart configuration lines
 
-                If MouseOverSmithNode(ActiveBox, km, hm) Then
+                If MouseOverSmithNode(ActiveBox, mouseX, mouseY) Then
                     Me.Cursor = Cursors.Hand
                     NodeTip.Active = True
-                ElseIf PickupMarker(ActiveBox, km, hm) Then
+                ElseIf PickupMarker(ActiveBox, mouseX, mouseY) Then
 
                     Me.Cursor = Cursors.Hand
                 Else
@@ -703,7 +703,7 @@ Partial Public Class SMCAAView
                     Me.Cursor = Cursors.Default
                     NodeTip.Active = False
                 End If
-            ElseIf PickupMarker(ActiveBox, km, hm) Then
+            ElseIf PickupMarker(ActiveBox, mouseX, mouseY) Then
 
                 Me.Cursor = Cursors.Hand
             Else

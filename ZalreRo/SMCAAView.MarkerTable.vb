@@ -306,7 +306,7 @@ Partial Public Class SMCAAView
     Dim MarkRowsLimiter As Double
     Dim PowerVal As Single
     Dim tVal As Double
-    Dim gtype As String
+    Dim unitSuffix As String
 
     'Get the minimum row height for the table
     TempSize = ctlGraphics.MeasureString("H", TextFont)
@@ -358,7 +358,7 @@ Partial Public Class SMCAAView
     'Figure out the field split
     RowField = CInt(TableWidth / 5)
 
-    gtype = YUnits(gBox.GraphType)
+    unitSuffix = YUnits(gBox.GraphType)
     If Not (AppVersion < MarkerAppVersionCutoff) Then
       If gBox.isActiveMeasurement = False Then
         ' Inactive boxes in newer files get only the offset. Nothing is drawn, and the MFreq
@@ -484,10 +484,10 @@ Partial Public Class SMCAAView
               PowerVal = GetYValue(gBox, MyData.Markers(Index).Freq, bSnaptoPoint)
               PowerVal = Math.Round(PowerVal, 3, MidpointRounding.ToEven)
               PowerVal = Math.Round(PowerVal, 2, MidpointRounding.ToEven)
-              sVal = PowerVal.ToString("#0.00") & gtype
+              sVal = PowerVal.ToString("#0.00") & unitSuffix
               ' VSWR is a ratio, so it gets no unit suffix.
               If gBox.GraphType <> DrawModes.VSWR Then
-                sVal = PowerVal.ToString("#0.00") & gtype
+                sVal = PowerVal.ToString("#0.00") & unitSuffix
               Else
                 sVal = PowerVal.ToString("#0.00")
               End If
@@ -524,10 +524,10 @@ Partial Public Class SMCAAView
         If bIsDeltaMarked Then
           ctlGraphics.FillRectangle(ForeBrush, BoxLeft + CInt(0.8 * RowField - ((RowHeight - 4) / 2)), FirstLine + 1, RowHeight - 4, CellHeight - 4)
           If Index = MyData.ActiveMarker And MyData.bDeltaActive Then CurrentFont = TextFontB
-          Dim gotSmithDirectionValue As Double
+          Dim referenceValue As Double
           ' The reference value is read at marker 0 without snapping, while the delta value
           ' below honours bSnaptoPoint. The stored delta Power is their difference.
-          gotSmithDirectionValue = GetYValue(gBox, MyData.Markers(0).Freq, False)
+          referenceValue = GetYValue(gBox, MyData.Markers(0).Freq, False)
 
           sVal = ScaleFreq(CSng(MyData.DeltaMarkers(Index).Freq - MyData.Markers(0).Freq), gBox.GraphType, 4)
           If (gBox.GraphType = DrawModes.DistRL) OrElse (gBox.GraphType = DrawModes.DistSWR) Then
@@ -550,9 +550,9 @@ Partial Public Class SMCAAView
               sVal = "(" & (delX - refX).ToString("#.0000") & ", " & (delY - refY).ToString("#0.00") & "i)"
             Else
               PowerVal = GetYValue(gBox, MyData.DeltaMarkers(Index).Freq, bSnaptoPoint)
-              PowerVal = CSng(PowerVal - gotSmithDirectionValue)
+              PowerVal = CSng(PowerVal - referenceValue)
               MyData.DeltaMarkers(Index).Power = PowerVal
-              sVal = Format(PowerVal, "#0.0000") & gtype
+              sVal = Format(PowerVal, "#0.0000") & unitSuffix
             End If
 
             If (gBox.GraphType = DrawModes.DistRL) OrElse (gBox.GraphType = DrawModes.DistSWR) Then

@@ -14,7 +14,7 @@ Partial Public Class SMCAAView
     Private Function Exports2p(ByVal Filename As String) As Boolean
 
         Dim tempMemo As String = ""
-        Dim RCCE As String
+        Dim measurementDate As String
         Dim S11R As Double
         Dim S11I As Double
         Dim S21R As Double
@@ -28,7 +28,7 @@ Partial Public Class SMCAAView
 
         'Exports to s2p
 
-        Dim iHold As Integer = Val(ExtractParameter(TraceData, "UI_DATA_POINTS", -1, 1, "")) - 1
+        Dim lastPointIndex As Integer = Val(ExtractParameter(TraceData, "UI_DATA_POINTS", -1, 1, "")) - 1
 
         Res = False
 
@@ -39,13 +39,13 @@ Partial Public Class SMCAAView
         strHeader &= "!Original file: " & NoPath(CurrentFile) & vbCrLf
 
         If UBound(Split(ExtractParameter(TraceData, "DATE", -1, 1, ""), "-")) > 5 Then
-            RCCE = raptorAdapter.MeasurementDate
-            strHeader &= "!Measurement date: " & RCCE & vbCrLf
+            measurementDate = raptorAdapter.MeasurementDate
+            strHeader &= "!Measurement date: " & measurementDate & vbCrLf
         End If
 
         ' Modern API: Get Date directly from adapter
-        RCCE = raptorAdapter.MeasurementDate
-        strHeader &= "!Measurement date: " & RCCE & vbCrLf
+        measurementDate = raptorAdapter.MeasurementDate
+        strHeader &= "!Measurement date: " & measurementDate & vbCrLf
 
         ' s2pMode 0 writes real/imaginary pairs and 1 writes magnitude/angle. Any other value
         ' writes dB/angle. FileEnding carries the same choice into the suggested file name.
@@ -72,17 +72,17 @@ Partial Public Class SMCAAView
             ' From AppVersion 5 on, the point count comes from the adapter's SweepResolution
             ' instead of UI_DATA_POINTS. The -1 turns the count into the loop's inclusive upper
             ' bound.
-            iHold = raptorAdapter.GetAppModeSetting(Of Integer)("SweepResolution") - 1
+            lastPointIndex = raptorAdapter.GetAppModeSetting(Of Integer)("SweepResolution") - 1
         End If
 
         Dim tracePoints() As Single = raptorAdapter.GetTracePoints(0)
         Dim freq() As Double = raptorAdapter.FrequencyPoints
 
-        For i = 0 To iHold Step 1
-            Dim testgrp As String() = System.Text.RegularExpressions.Regex.Split(RCCE.Trim, "[\s]*=[\s]*|[\s]*,[\s]*|[\s][\s]*")
+        For i = 0 To lastPointIndex Step 1
+            Dim testgrp As String() = System.Text.RegularExpressions.Regex.Split(measurementDate.Trim, "[\s]*=[\s]*|[\s]*,[\s]*|[\s][\s]*")
 
             ' Trace points are interleaved real/imaginary pairs, so point i sits at 2i and 2i+1.
-            ' The array must hold at least 2*(iHold+1) values.
+            ' The array must hold at least 2*(lastPointIndex+1) values.
             S11R = tracePoints(i * 2)
             S11I = tracePoints(i * 2 + 1)
 
@@ -238,15 +238,15 @@ Partial Public Class SMCAAView
             Exit Sub
         End If
         If GraphBoxes(MyData.ActiveChannel).ActiveNode >= 0 And GraphBoxes(MyData.ActiveChannel).ActiveLine >= 0 Then
-            Dim zz1 As Short
-            Dim zz2 As Short
-            zz2 = GraphBoxes(MyData.ActiveChannel).ActiveNode + 1
+            Dim nodeIndex As Short
+            Dim firstNodeAfterActive As Short
+            firstNodeAfterActive = GraphBoxes(MyData.ActiveChannel).ActiveNode + 1
             ' Shifts every node after the active one down one slot, then shrinks the count. For
             ' example, with count 4, deleting node 1 moves slots 2 and 3 to 1 and 2, leaving count
             ' 3.
-            For zz1 = zz2 To GraphBoxes(MyData.ActiveChannel).LimitNodeCount(GraphBoxes(MyData.ActiveChannel).ActiveLine) - 1
-                GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 0, zz1 - 1) = GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 0, zz1)
-                GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 1, zz1 - 1) = GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 1, zz1)
+            For nodeIndex = firstNodeAfterActive To GraphBoxes(MyData.ActiveChannel).LimitNodeCount(GraphBoxes(MyData.ActiveChannel).ActiveLine) - 1
+                GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 0, nodeIndex - 1) = GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 0, nodeIndex)
+                GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 1, nodeIndex - 1) = GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 1, nodeIndex)
             Next
             GraphBoxes(MyData.ActiveChannel).LimitNodeCount(GraphBoxes(MyData.ActiveChannel).ActiveLine) = GraphBoxes(MyData.ActiveChannel).LimitNodeCount(GraphBoxes(MyData.ActiveChannel).ActiveLine) - 1
             SetUpControl()
@@ -279,17 +279,17 @@ Partial Public Class SMCAAView
                     GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 1, 1) = GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 1, 0)
                 ElseIf GraphBoxes(MyData.ActiveChannel).ActiveNode < GraphBoxes(MyData.ActiveChannel).LimitNodeCount(GraphBoxes(MyData.ActiveChannel).ActiveLine) - 1 Then
                     GraphBoxes(MyData.ActiveChannel).LimitNodeCount(GraphBoxes(MyData.ActiveChannel).ActiveLine) = GraphBoxes(MyData.ActiveChannel).LimitNodeCount(GraphBoxes(MyData.ActiveChannel).ActiveLine) + 1
-                    Dim zz1 As Short
+                    Dim nodeIndex As Short
                     ' Shifts nodes above ActiveNode up one slot, working from the end so that none
-                    ' is overwritten. When the loop exits, zz1 equals ActiveNode + 1.
-                    For zz1 = GraphBoxes(MyData.ActiveChannel).LimitNodeCount(GraphBoxes(MyData.ActiveChannel).ActiveLine) - 1 To GraphBoxes(MyData.ActiveChannel).ActiveNode + 2 Step -1
-                        GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 0, zz1) = GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 0, zz1 - 1)
-                        GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 1, zz1) = GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 1, zz1 - 1)
+                    ' is overwritten. When the loop exits, nodeIndex equals ActiveNode + 1.
+                    For nodeIndex = GraphBoxes(MyData.ActiveChannel).LimitNodeCount(GraphBoxes(MyData.ActiveChannel).ActiveLine) - 1 To GraphBoxes(MyData.ActiveChannel).ActiveNode + 2 Step -1
+                        GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 0, nodeIndex) = GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 0, nodeIndex - 1)
+                        GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 1, nodeIndex) = GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 1, nodeIndex - 1)
                     Next
                     ' The new node is the midpoint of the active node and the old next node. For
                     ' example, frequencies 100 and 200 give 150.
-                    GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 0, zz1) = (GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 0, zz1 - 1) + GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 0, zz1)) / 2
-                    GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 1, zz1) = (GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 1, zz1 - 1) + GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 1, zz1)) / 2
+                    GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 0, nodeIndex) = (GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 0, nodeIndex - 1) + GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 0, nodeIndex)) / 2
+                    GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 1, nodeIndex) = (GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 1, nodeIndex - 1) + GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 1, nodeIndex)) / 2
                 End If
                 SetUpControl()
             End If
@@ -447,12 +447,12 @@ Partial Public Class SMCAAView
 
 #Region " Unsorted Events "
     Private Sub menuUndoZoom_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuUndoZoom.Click
-        Dim zz1 As Integer
+        Dim boxIndex As Integer
         ' Only the first of boxes 0 to 3 that contains the menu point and holds a graph is
         ' unzoomed.
-        For zz1 = 0 To 3
-            If (InBox(DistX0, DistY0, GraphBoxes(zz1).Location) And GraphBoxes(zz1).GraphType <> DrawModes.Unknown) Then
-                UndoZoom(zz1)
+        For boxIndex = 0 To 3
+            If (InBox(DistX0, DistY0, GraphBoxes(boxIndex).Location) And GraphBoxes(boxIndex).GraphType <> DrawModes.Unknown) Then
+                UndoZoom(boxIndex)
                 Exit For
             End If
         Next

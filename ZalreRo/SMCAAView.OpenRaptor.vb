@@ -21,9 +21,9 @@ Partial Public Class SMCAAView
         Dim rDistIncrement As Single
         Dim rDistStart As Single
         Dim sVar() As String
-        Dim loop1 As Integer
-        Dim loop2 As Integer
-        Dim loop3 As Integer
+        Dim traceIndex As Integer
+        Dim boxIndex As Integer
+        Dim pointIndex As Integer
 
         ' Only the file-open failure path below returns False. Later load errors still return
         ' True.
@@ -170,23 +170,23 @@ Partial Public Class SMCAAView
 
         DataObj.Span = rVal(raptorAdapter.Span) / 1000000
 
-        Dim ZeroSpan As Single ' frequency span between data points
+        Dim freqStep As Single ' frequency span between data points
         ' Values are divided by 1,000,000: 2,500,000,000 becomes 2500.
         Dim StartFreq As Single = raptorAdapter.StartFrequency / 1000000
         Dim StopFreq As Single = raptorAdapter.StopFrequency / 1000000
         ' Step between points. With 1000 to 2000 and index 550, each step is about 1.818.
-        ZeroSpan = (StopFreq - StartFreq) / numberDisplayPoints
+        freqStep = (StopFreq - StartFreq) / numberDisplayPoints
         DataObj.StartFreq = StartFreq
 
         ' The sweep counts as zero span only when start equals stop.
-        DataObj.ZeroSpan = (ZeroSpan = 0)
+        DataObj.ZeroSpan = (freqStep = 0)
 
         DataObj.Span = CSng(StopFreq - StartFreq)
 
         ReDim DataObj.Freq(numberDisplayPoints)
 
-        For loop3 = 0 To numberDisplayPoints
-            DataObj.Freq(loop3) = DataObj.StartFreq + ZeroSpan * loop3
+        For pointIndex = 0 To numberDisplayPoints
+            DataObj.Freq(pointIndex) = DataObj.StartFreq + freqStep * pointIndex
         Next
 
 
@@ -202,9 +202,9 @@ Partial Public Class SMCAAView
             DataObj.DistanceStep = rDistIncrement
             ReDim DataObj.Distance(numberDisplayPoints)
 
-            For loop3 = 0 To numberDisplayPoints
-                CurrentDistance = rDistStart + (rDistIncrement * loop3)
-                DataObj.Distance(loop3) = CurrentDistance
+            For pointIndex = 0 To numberDisplayPoints
+                CurrentDistance = rDistStart + (rDistIncrement * pointIndex)
+                DataObj.Distance(pointIndex) = CurrentDistance
             Next
         Catch ex As Exception
             System.Console.Write("Hi")
@@ -217,7 +217,7 @@ Partial Public Class SMCAAView
         If ApertureValue < 0.02 Then ApertureValue = 0.02
         If ApertureValue > 0.2 Then ApertureValue = 0.2
 
-        loop1 = 0
+        traceIndex = 0
 
         Try
             Dim Vers As Single
@@ -229,29 +229,29 @@ Partial Public Class SMCAAView
             ' Max and min start at opposite extremes, so the first point sets both.
             CableLossMax = -1.0E+09
             CableLossMin = 1.0E+09
-            ' Only trace 0 is read. Values come in pairs: index 2k is stored as real (Q) and 2k+1
-            ' as imaginary (I). The array must hold twice TraceDisplayPointCount values.
-            Dim iqVector As Single() = raptorAdapter.GetTracePoints(loop1)
+            ' Only trace 0 is read. Values come in pairs: index 2k is stored as real (realPart) and 2k+1
+            ' as imaginary (imagPart). The array must hold twice TraceDisplayPointCount values.
+            Dim iqVector As Single() = raptorAdapter.GetTracePoints(traceIndex)
             DataObj.S11Valid = True
             Dim ioffset As Integer = 0
             Dim LogLinCL As Double
-            For loop3 = 0 To raptorAdapter.TraceDisplayPointCount - 1
-                Dim Q As Single = iqVector(ioffset)
-                Dim I As Single = iqVector(ioffset + 1)
-                DataObj.S11Real(loop3) = Q
-                DataObj.S11Img(loop3) = I
+            For pointIndex = 0 To raptorAdapter.TraceDisplayPointCount - 1
+                Dim realPart As Single = iqVector(ioffset)
+                Dim imagPart As Single = iqVector(ioffset + 1)
+                DataObj.S11Real(pointIndex) = realPart
+                DataObj.S11Img(pointIndex) = imagPart
                 ' S21 and the rho magnitude use the values divided by 1,000,000. S11 keeps the raw
                 ' values.
-                DataObj.S21Real(loop3) = Q / 1000000.0
-                DataObj.S21Img(loop3) = I / 1000000.0
-                DataObj.Freq(loop3) = StartFreq + loop3 * ZeroSpan
+                DataObj.S21Real(pointIndex) = realPart / 1000000.0
+                DataObj.S21Img(pointIndex) = imagPart / 1000000.0
+                DataObj.Freq(pointIndex) = StartFreq + pointIndex * freqStep
 
                 Dim re As Single = iqVector(ioffset) / 1000000.0
                 Dim ri As Single = iqVector(ioffset + 1) / 1000000.0
-                DataObj.S11iRhoMag(loop3) = System.Math.Sqrt(re * re + ri * ri)
+                DataObj.S11iRhoMag(pointIndex) = System.Math.Sqrt(re * re + ri * ri)
                 ' Cable loss is -10·log10 of the raw magnitude: a magnitude of 1,000,000 gives
                 ' -60. Results below -120 are raised to -120.
-                LogLinCL = Sqrt(i ^ 2 + q ^ 2)
+                LogLinCL = Sqrt(imagPart ^ 2 + realPart ^ 2)
                 LogLinCL = -10 * Log10(LogLinCL)
                 If LogLinCL < -120 Then LogLinCL = -120
                 If LogLinCL > CableLossMax Then CableLossMax = LogLinCL
@@ -322,30 +322,30 @@ Partial Public Class SMCAAView
             GraphBoxes(3).GraphType = DrawModes.Unknown
 
         ElseIf raptorAdapter.Application = 2 Or raptorAdapter.Application = 3 Then
-            For loop2 = 0 To 3
-                GraphBoxes(loop2).GraphType = DrawModes.Unknown
+            For boxIndex = 0 To 3
+                GraphBoxes(boxIndex).GraphType = DrawModes.Unknown
             Next
             ' Each trace fills the graph box with the same index. The trace count must not exceed
             ' the number of boxes, and every graph type must be a key in raptorGraphToDrawModeMap.
-            For loop2 = 0 To raptorAdapter.TotalTraceCount - 1
-                Select Case raptorGraphToDrawModeMap(raptorAdapter.GetGraphType(loop2))
+            For boxIndex = 0 To raptorAdapter.TotalTraceCount - 1
+                Select Case raptorGraphToDrawModeMap(raptorAdapter.GetGraphType(boxIndex))
                     Case Else
-                        GraphBoxes(loop2).GraphType = raptorGraphToDrawModeMap(raptorAdapter.GetGraphType(loop2))
+                        GraphBoxes(boxIndex).GraphType = raptorGraphToDrawModeMap(raptorAdapter.GetGraphType(boxIndex))
                 End Select
-                RaptorGetGraphScale(GraphBoxes(loop2), True)
-            Next loop2
+                RaptorGetGraphScale(GraphBoxes(boxIndex), True)
+            Next boxIndex
         ElseIf raptorAdapter.Application = 1 Then
-            For loop2 = 0 To 3
-                GraphBoxes(loop2).GraphType = DrawModes.Unknown
+            For boxIndex = 0 To 3
+                GraphBoxes(boxIndex).GraphType = DrawModes.Unknown
             Next
-            For loop2 = 0 To raptorAdapter.TotalTraceCount - 1
-                Select Case raptorGraphToDrawModeMap(raptorAdapter.GetGraphType(loop2))
+            For boxIndex = 0 To raptorAdapter.TotalTraceCount - 1
+                Select Case raptorGraphToDrawModeMap(raptorAdapter.GetGraphType(boxIndex))
 
                     Case Else
-                        GraphBoxes(loop2).GraphType = raptorGraphToDrawModeMap(raptorAdapter.GetGraphType(loop2))
+                        GraphBoxes(boxIndex).GraphType = raptorGraphToDrawModeMap(raptorAdapter.GetGraphType(boxIndex))
                 End Select
-                RaptorGetGraphScale(GraphBoxes(loop2), True)
-            Next loop2
+                RaptorGetGraphScale(GraphBoxes(boxIndex), True)
+            Next boxIndex
         End If
 
         ' -1 means no marker is active.

@@ -21,10 +21,10 @@ Partial Public Class SMCAAView
         Dim TEMP As Single, TEMP2 As Single
         Dim SS11Sum As Double = 0
         Dim SS21Sum As Double = 0
-        Dim testVal As Integer
+        Dim lastPointIndex As Integer
 
 
-        Dim ChanNum As Integer = FreeFile()
+        Dim fileNumber As Integer = FreeFile()
         Dim ExtractSuccess As Boolean
 
         Dim j As Integer
@@ -67,27 +67,27 @@ Partial Public Class SMCAAView
             ' The parameter is a point count and the arrays need the highest index. For example,
             ' 501 points gives index 500. A missing value gives Val 0, so the index is -1 and the
             ' arrays are empty.
-            testVal = ClampPointIndex(Val(ExtractParameter(TraceData, "UI_DATA_POINTS")) - 1, pointLimit)
+            lastPointIndex = ClampPointIndex(Val(ExtractParameter(TraceData, "UI_DATA_POINTS")) - 1, pointLimit)
         Else
 
 
-            testVal = ClampPointIndex(Val(ExtractParameter(TraceData, "UI_DATA_POINTS")) - 1, pointLimit)
+            lastPointIndex = ClampPointIndex(Val(ExtractParameter(TraceData, "UI_DATA_POINTS")) - 1, pointLimit)
 
 
             ' From version 5 on, the larger of the two indexes sizes the arrays.
             Dim resValue As Integer = ClampPointIndex(Val(ExtractParameter(TraceData, "RESOLUTION")) - 1, pointLimit)
-            If resValue > testVal Then
-                testVal = resValue
+            If resValue > lastPointIndex Then
+                lastPointIndex = resValue
             End If
 
         End If
 
-        ReDim DataObj.S11Img(testVal)
-        ReDim DataObj.S11Real(testVal)
-        ReDim DataObj.Freq(testVal)
-        ReDim DataObj.S21Img(testVal)
-        ReDim DataObj.S21Real(testVal)
-        ReDim DataObj.S11iRhoMag(testVal)
+        ReDim DataObj.S11Img(lastPointIndex)
+        ReDim DataObj.S11Real(lastPointIndex)
+        ReDim DataObj.Freq(lastPointIndex)
+        ReDim DataObj.S21Img(lastPointIndex)
+        ReDim DataObj.S21Real(lastPointIndex)
+        ReDim DataObj.S11iRhoMag(lastPointIndex)
 
         DataObj.S11Valid = True
         DataObj.S21Valid = True
@@ -183,9 +183,9 @@ Partial Public Class SMCAAView
 
             End If
 
-            ' The step spreads the range over testVal intervals. For example, 1e6 to 3e6 with
+            ' The step spreads the range over lastPointIndex intervals. For example, 1e6 to 3e6 with
             ' index 500 gives 4000 per point.
-            pt = (TEMP2 - TEMP) / testVal
+            pt = (TEMP2 - TEMP) / lastPointIndex
 
             DataObj.StartFreq = TEMP
             MyData.Span = TEMP2 - TEMP
@@ -200,17 +200,17 @@ Partial Public Class SMCAAView
             TEMP2 = rVal(ExtractParameter(TraceData, "FREQ_STOP"))
 
 
-            pt = (TEMP2 - TEMP) / testVal
+            pt = (TEMP2 - TEMP) / lastPointIndex
 
 
             DataObj.StartFreq = TEMP
 
 
             DataObj.ZeroSpan = pt = 0
-            ReDim DataObj.Freq(testVal)
+            ReDim DataObj.Freq(lastPointIndex)
 
             Dim ii As Integer
-            For ii = 0 To testVal
+            For ii = 0 To lastPointIndex
                 DataObj.Freq(ii) = DataObj.StartFreq + pt * ii
             Next
 
@@ -229,16 +229,16 @@ Partial Public Class SMCAAView
                 TEMP2 = rVal(ExtractParameter(TraceData, "DIST_STOP"))
             End If
 
-            ct_segment = (TEMP2 - TEMP) / testVal
+            ct_segment = (TEMP2 - TEMP) / lastPointIndex
 
 
             DataObj.DistanceStart = TEMP
             DataObj.DistanceStep = ct_segment
 
-            ReDim DataObj.Distance(testVal)
+            ReDim DataObj.Distance(lastPointIndex)
 
             Dim iii As Integer
-            For iii = 0 To testVal
+            For iii = 0 To lastPointIndex
                 DataObj.Distance(iii) = TEMP + ct_segment * iii
             Next
         Catch ex As Exception
@@ -268,10 +268,10 @@ Partial Public Class SMCAAView
             ' maximum.
             CableLossMin = 1000000000
 
-            FileOpen(CInt(ChanNum), Filename, OpenMode.Input, OpenAccess.Default, OpenShare.Default)
+            FileOpen(CInt(fileNumber), Filename, OpenMode.Input, OpenAccess.Default, OpenShare.Default)
 
-            While EOF(CInt(ChanNum)) = False
-                s = LineInput(CInt(ChanNum))
+            While EOF(CInt(fileNumber)) = False
+                s = LineInput(CInt(fileNumber))
 
 
                 If ExtractSuccess = True Then
@@ -371,9 +371,9 @@ Partial Public Class SMCAAView
                                 End If
 
                                 j = j + 1
-                                ' Stops after testVal + 1 points so the arrays sized above are not
+                                ' Stops after lastPointIndex + 1 points so the arrays sized above are not
                                 ' overrun.
-                                If j > testVal Then Exit While
+                                If j > lastPointIndex Then Exit While
                             End If
                         End If
 
@@ -397,7 +397,7 @@ Partial Public Class SMCAAView
             MessageBox.Show("Error loading VNA file.  Invalid Format.")
 
         Finally
-            FileClose(ChanNum)
+            FileClose(fileNumber)
 
         End Try
 

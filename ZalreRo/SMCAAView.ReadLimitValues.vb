@@ -7,7 +7,7 @@ Partial Public Class SMCAAView
 #Region " Limit Line Functions "
 
     Private Sub ReadLimitValues()
-        Dim i As Double, Nd As Short, sN As String
+        Dim limitValue As Double, Nd As Short, sN As String
         Dim iVal As Integer
 
         ' AppVersion picks the stored format: below 4 is flat KEY=value text, 4 up to 5 uses "#
@@ -28,27 +28,27 @@ Partial Public Class SMCAAView
             GraphBoxes(MyData.ActiveChannel).LimitNodeCount(0) = Val(ExtractParameter(TraceData, "LIM_NUMPTS_UP-1", -1, 1, ""))
             If GraphBoxes(MyData.ActiveChannel).LimitNodeCount(0) > 40 Then GraphBoxes(MyData.ActiveChannel).LimitNodeCount(0) = 40
 
-            Dim Nd1 As Short = GraphBoxes(MyData.ActiveChannel).LimitNodeCount(0) - 1
-            For Nd = 0 To Nd1
+            Dim lastUpperNode As Short = GraphBoxes(MyData.ActiveChannel).LimitNodeCount(0) - 1
+            For Nd = 0 To lastUpperNode
                 ' Keys are numbered from 0 with no padding, e.g. LIM_FREQNC_UP0, LIM_FREQNC_UP1.
                 sN = Format(Nd, "")
-                i = rVal(ExtractParameter(TraceData, "LIM_FREQNC_UP" & sN, -1, 1, ""))
+                limitValue = rVal(ExtractParameter(TraceData, "LIM_FREQNC_UP" & sN, -1, 1, ""))
                 ' Large raw frequencies are scaled down by 1e9, e.g. +1.50000e+07 becomes 0.015.
-                If (i > 100000) Then i = i / 1000000000
+                If (limitValue > 100000) Then limitValue = limitValue / 1000000000
                 ' Tiny nonzero frequencies are scaled up by 1e6, e.g. 5e-9 becomes 0.005. Zero is
                 ' left as it is.
-                If (i <> 0 And i < 0.000001) Then i = i * 1000000
-                GraphBoxes(MyData.ActiveChannel).LimitLines(0, 0, Nd) = i
-                i = rVal(ExtractParameter(TraceData, "LIM_MAGNTD_UP" & sN, -1, 1, ""))
+                If (limitValue <> 0 And limitValue < 0.000001) Then limitValue = limitValue * 1000000
+                GraphBoxes(MyData.ActiveChannel).LimitLines(0, 0, Nd) = limitValue
+                limitValue = rVal(ExtractParameter(TraceData, "LIM_MAGNTD_UP" & sN, -1, 1, ""))
                 ' Magnitudes stored in thousandths are scaled down, e.g. 17470 becomes 17.47.
-                If (Math.Abs(i) > 1000) Then i = i / 1000
+                If (Math.Abs(limitValue) > 1000) Then limitValue = limitValue / 1000
                 ' A magnitude still beyond ±200 after scaling ends the line. The node count drops
                 ' to Nd, so this node and all later ones are discarded.
-                If (Math.Abs(i) > 200) Then
+                If (Math.Abs(limitValue) > 200) Then
                     GraphBoxes(MyData.ActiveChannel).LimitNodeCount(0) = Nd
                     Exit For
                 Else
-                    GraphBoxes(MyData.ActiveChannel).LimitLines(0, 1, Nd) = i
+                    GraphBoxes(MyData.ActiveChannel).LimitLines(0, 1, Nd) = limitValue
                 End If
             Next
 
@@ -56,19 +56,19 @@ Partial Public Class SMCAAView
             'LIM_FREQNC_LO0=+1.50000e+07LIM_MAGNTD_LO0=-6.00000e+01LIM_FREQNC_LO1=+6.00300e+07LIM_MAGNTD_LO1=-6.00000e+01LIM_ACTVLN_FREQ-1=+1.50000e+08
             GraphBoxes(MyData.ActiveChannel).LimitNodeCount(1) = Val(ExtractParameter(TraceData, "LIM_NUMPTS_LO-1", -1, 1, ""))
             If GraphBoxes(MyData.ActiveChannel).LimitNodeCount(1) > 40 Then GraphBoxes(MyData.ActiveChannel).LimitNodeCount(1) = 40
-            Dim Nd2 As Short = GraphBoxes(MyData.ActiveChannel).LimitNodeCount(1) - 1
-            For Nd = 0 To Nd2
+            Dim lastLowerNode As Short = GraphBoxes(MyData.ActiveChannel).LimitNodeCount(1) - 1
+            For Nd = 0 To lastLowerNode
                 sN = Format(Nd, "")
-                i = rVal(ExtractParameter(TraceData, "LIM_FREQNC_LO" & sN, -1, 1, ""))
-                If (i > 100000) Then i = i / 1000000000
-                GraphBoxes(MyData.ActiveChannel).LimitLines(1, 0, Nd) = i
-                i = rVal(ExtractParameter(TraceData, "LIM_MAGNTD_LO" & sN, -1, 1, ""))
-                If (Math.Abs(i) > 1000) Then i = i / 1000
-                If (Math.Abs(i) > 200) Then
+                limitValue = rVal(ExtractParameter(TraceData, "LIM_FREQNC_LO" & sN, -1, 1, ""))
+                If (limitValue > 100000) Then limitValue = limitValue / 1000000000
+                GraphBoxes(MyData.ActiveChannel).LimitLines(1, 0, Nd) = limitValue
+                limitValue = rVal(ExtractParameter(TraceData, "LIM_MAGNTD_LO" & sN, -1, 1, ""))
+                If (Math.Abs(limitValue) > 1000) Then limitValue = limitValue / 1000
+                If (Math.Abs(limitValue) > 200) Then
                     GraphBoxes(MyData.ActiveChannel).LimitNodeCount(1) = Nd
                     Exit For
                 Else
-                    GraphBoxes(MyData.ActiveChannel).LimitLines(1, 1, Nd) = i
+                    GraphBoxes(MyData.ActiveChannel).LimitLines(1, 1, Nd) = limitValue
                 End If
             Next
             ' Default limit levels depend on the drawing mode. They are fixed for phase and Smith
@@ -102,7 +102,7 @@ Partial Public Class SMCAAView
 
     Private Sub ReadLimitValuesNimble()
         Dim Nd As Short, iVal As Integer
-        Dim strUpperLimitString As String
+        Dim limitSection As String
         Dim fFrequncy, fMagnitude As Double
         Dim limitString As String
 
@@ -131,8 +131,8 @@ Partial Public Class SMCAAView
 
             Dim limitEndIndex As Integer = TraceData.IndexOf("# Lower Limit", limitStartindex + 1)
 
-            strUpperLimitString = TraceData.Substring(limitStartindex, limitEndIndex - limitStartindex)
-            iVal = Val(ExtractParameter(strUpperLimitString, "LIMIT_FLAG", -1, 1, ""))
+            limitSection = TraceData.Substring(limitStartindex, limitEndIndex - limitStartindex)
+            iVal = Val(ExtractParameter(limitSection, "LIMIT_FLAG", -1, 1, ""))
 
             GraphBoxes(MyData.ActiveChannel).bShowUpperLimit = (iVal And 4)
             If GraphBoxes(0).bShowUpperLimit = True Then
@@ -146,14 +146,14 @@ Partial Public Class SMCAAView
                 Dim lines() As String
                 ' The split pattern is CR+LF, so section text with bare LF line ends stays one
                 ' line and yields no nodes.
-                lines = System.Text.RegularExpressions.Regex.Split(strUpperLimitString, Environment.NewLine)
+                lines = System.Text.RegularExpressions.Regex.Split(limitSection, Environment.NewLine)
                 ' Points start at lines(2), and one more entry follows them. Example: header,
                 ' flag, 4 points and a trailing piece make 7 entries, which gives 4 nodes.
                 GraphBoxes(0).LimitNodeCount(0) = lines.Length - 3
 
                 If GraphBoxes(0).LimitNodeCount(0) > 40 Then GraphBoxes(0).LimitNodeCount(0) = 40
-                Dim Nd1 As Short = GraphBoxes(0).LimitNodeCount(0) - 1
-                For Nd = 0 To Nd1
+                Dim lastNode As Short = GraphBoxes(0).LimitNodeCount(0) - 1
+                For Nd = 0 To lastNode
                     ' Strips the "LIMIT_POINTn=" prefix. With a divisor of 1e9, "1500000000 17470"
                     ' gives 1.5 and 17.47.
                     Dim tmpStr As String = lines(2 + Nd).Replace("LIMIT_POINT" & CInt(Nd) & "=", "")
@@ -174,9 +174,9 @@ Partial Public Class SMCAAView
 
             limitEndIndex = TraceData.IndexOf("# Limit Done", limitStartindex + 1)
 
-            strUpperLimitString = TraceData.Substring(limitStartindex, limitEndIndex - limitStartindex)
+            limitSection = TraceData.Substring(limitStartindex, limitEndIndex - limitStartindex)
 
-            iVal = Val(ExtractParameter(strUpperLimitString, "LIMIT_FLAG", -1, 1, ""))
+            iVal = Val(ExtractParameter(limitSection, "LIMIT_FLAG", -1, 1, ""))
             GraphBoxes(MyData.ActiveChannel).bShowLowerLimit = (iVal And 4)
             If GraphBoxes(0).bShowLowerLimit = True Then
                 Dim frequencyFactor As Single = 1000000000
@@ -186,12 +186,12 @@ Partial Public Class SMCAAView
                 End If
 
                 Dim lines() As String
-                lines = System.Text.RegularExpressions.Regex.Split(strUpperLimitString, Environment.NewLine)
+                lines = System.Text.RegularExpressions.Regex.Split(limitSection, Environment.NewLine)
                 GraphBoxes(0).LimitNodeCount(1) = lines.Length - 3
 
                 If GraphBoxes(0).LimitNodeCount(1) > 40 Then GraphBoxes(0).LimitNodeCount(1) = 40
-                Dim Nd1 As Short = GraphBoxes(0).LimitNodeCount(1) - 1
-                For Nd = 0 To Nd1
+                Dim lastNode As Short = GraphBoxes(0).LimitNodeCount(1) - 1
+                For Nd = 0 To lastNode
                     Dim tmpStr As String = lines(2 + Nd).Replace("LIMIT_POINT" & CInt(Nd) & "=", "")
                     Dim splitNum() As String
                     splitNum = System.Text.RegularExpressions.Regex.Split(tmpStr, " ")
@@ -233,19 +233,19 @@ Partial Public Class SMCAAView
         GraphBoxes(3).bShowUpperLimit = False
         limitString = TraceData
 
-        Dim upperNodeCount, lowerNodeCount As List(Of Double)
-        upperNodeCount = Nothing
-        lowerNodeCount = Nothing
+        Dim lowerLimitPoints, upperLimitPoints As List(Of Double)
+        lowerLimitPoints = Nothing
+        upperLimitPoints = Nothing
         Dim doLowerGraph As Boolean = False
         ' Line mode decides which point lists are used. If the mode is neither Segments nor
         ' Single, both lists stay Nothing and the .Count calls below throw into the Catch.
         Dim limitsCopy As LimitLineControl = raptorAdapter.GetLimits(0)
         If (raptorAdapter.GetLimits(0).ActiveLineMode = LimitLineControl.LineMode.Segments) Then
-            upperNodeCount = raptorAdapter.GetLimits(0).LowerSegmentedLimitPoints
-            lowerNodeCount = raptorAdapter.GetLimits(0).UpperSegmentedLimitPoints
+            lowerLimitPoints = raptorAdapter.GetLimits(0).LowerSegmentedLimitPoints
+            upperLimitPoints = raptorAdapter.GetLimits(0).UpperSegmentedLimitPoints
         ElseIf (raptorAdapter.GetLimits(0).ActiveLineMode = LimitLineControl.LineMode.Single) Then
-            upperNodeCount = raptorAdapter.GetLimits(0).LowerSingleLimitPoints
-            lowerNodeCount = raptorAdapter.GetLimits(0).UpperSingleLimitPoints
+            lowerLimitPoints = raptorAdapter.GetLimits(0).LowerSingleLimitPoints
+            upperLimitPoints = raptorAdapter.GetLimits(0).UpperSingleLimitPoints
         End If
 
 
@@ -264,7 +264,7 @@ Partial Public Class SMCAAView
                 lines = System.Text.RegularExpressions.Regex.Split(limitString, Environment.NewLine)
                 ' The list holds flat frequency/magnitude pairs, so there are half as many nodes
                 ' as entries. For example, 6 values make 3 nodes.
-                GraphBoxes(0).LimitNodeCount(0) = lowerNodeCount.Count / 2
+                GraphBoxes(0).LimitNodeCount(0) = upperLimitPoints.Count / 2
 
                 If GraphBoxes(0).LimitNodeCount(0) > 40 Then GraphBoxes(0).LimitNodeCount(0) = 40
 
@@ -272,8 +272,8 @@ Partial Public Class SMCAAView
                 For Nd = 0 To CShort(GraphBoxes(0).LimitNodeCount(0) - 1)
 
                     ' Frequencies are divided by 1e6, e.g. 150000000 becomes 150.
-                    fFrequncy = lowerNodeCount(counter) / 1000000
-                    fMagnitude = lowerNodeCount(counter + 1)
+                    fFrequncy = upperLimitPoints(counter) / 1000000
+                    fMagnitude = upperLimitPoints(counter + 1)
 
 
                     GraphBoxes(0).LimitLines(0, 0, Nd) = fFrequncy
@@ -294,14 +294,14 @@ Partial Public Class SMCAAView
             If doLowerGraph Then
                 Dim lines() As String
                 lines = System.Text.RegularExpressions.Regex.Split(limitString, Environment.NewLine)
-                GraphBoxes(0).LimitNodeCount(1) = upperNodeCount.Count / 2
+                GraphBoxes(0).LimitNodeCount(1) = lowerLimitPoints.Count / 2
 
                 If GraphBoxes(0).LimitNodeCount(1) > 40 Then GraphBoxes(0).LimitNodeCount(1) = 40
                 Dim counter As Integer = 0
                 For Nd = 0 To CShort(GraphBoxes(0).LimitNodeCount(1) - 1)
 
-                    fFrequncy = upperNodeCount(counter) / 1000000
-                    fMagnitude = upperNodeCount(counter + 1)
+                    fFrequncy = lowerLimitPoints(counter) / 1000000
+                    fMagnitude = lowerLimitPoints(counter + 1)
 
 
                     GraphBoxes(0).LimitLines(1, 0, Nd) = fFrequncy
@@ -327,7 +327,7 @@ Partial Public Class SMCAAView
 
         Dim Nd As Short, iVal As Integer
         Dim LimType As Integer
-        Dim strUpperLimitString As String
+        Dim limitSection As String
         Dim fFrequncy, fMagnitude As Double
         Dim limitString As String
 
@@ -362,14 +362,14 @@ Partial Public Class SMCAAView
                 limitEndIndex = TraceData.IndexOf("# Limit Done")
             End If
 
-            strUpperLimitString = TraceData.Substring(limitStartindex, limitEndIndex - limitStartindex)
-            iVal = Val(ExtractParameter(strUpperLimitString, "LIMIT_FLAG", -1, 1, ""))
+            limitSection = TraceData.Substring(limitStartindex, limitEndIndex - limitStartindex)
+            iVal = Val(ExtractParameter(limitSection, "LIMIT_FLAG", -1, 1, ""))
             GraphBoxes(0).bShowUpperLimit = (iVal And 4) > 0
 
             If GraphBoxes(0).bShowUpperLimit = True Then
                 ' Only the low four bits of LIMIT_TYPE count. Types 0 to 8 divide frequency by
                 ' 1e9, and types 9 to 15 divide it by 1000.
-                LimType = CInt((Val(ExtractParameter(strUpperLimitString, "LIMIT_TYPE", -1, 1, ""))) And &HFL)
+                LimType = CInt((Val(ExtractParameter(limitSection, "LIMIT_TYPE", -1, 1, ""))) And &HFL)
                 Dim frequencyFactor As Single = 1000000000
 
                 Select Case LimType
@@ -380,14 +380,14 @@ Partial Public Class SMCAAView
                 End Select
 
                 Dim lines() As String
-                lines = System.Text.RegularExpressions.Regex.Split(strUpperLimitString, Environment.NewLine)
+                lines = System.Text.RegularExpressions.Regex.Split(limitSection, Environment.NewLine)
                 ' Points start at lines(3) here, one line later than the sectioned format. The
                 ' count is therefore the line count minus 4.
                 GraphBoxes(0).LimitNodeCount(0) = lines.Length - 4
 
                 If GraphBoxes(0).LimitNodeCount(0) > 40 Then GraphBoxes(0).LimitNodeCount(0) = 40
-                Dim Nd1 As Short = GraphBoxes(0).LimitNodeCount(0) - 1
-                For Nd = 0 To Nd1
+                Dim lastNode As Short = GraphBoxes(0).LimitNodeCount(0) - 1
+                For Nd = 0 To lastNode
                     Dim tmpStr As String = lines(3 + Nd).Replace("LIMIT_POINT" & CInt(Nd) & "=", "")
                     Dim splitNum() As String
                     ' Splits on any single whitespace character, so tabs separate values as well
@@ -414,12 +414,12 @@ Partial Public Class SMCAAView
                 limitEndIndex = TraceData.IndexOf("# Limit Done")
             End If
 
-            strUpperLimitString = TraceData.Substring(limitStartindex, limitEndIndex - limitStartindex)
-            iVal = Val(ExtractParameter(strUpperLimitString, "LIMIT_FLAG", -1, 1, ""))
+            limitSection = TraceData.Substring(limitStartindex, limitEndIndex - limitStartindex)
+            iVal = Val(ExtractParameter(limitSection, "LIMIT_FLAG", -1, 1, ""))
             GraphBoxes(0).bShowLowerLimit = (iVal And 4) > 0
 
             If GraphBoxes(0).bShowLowerLimit = True Then
-                LimType = CInt((Val(ExtractParameter(strUpperLimitString, "LIMIT_TYPE", -1, 1, ""))) And &HFL)
+                LimType = CInt((Val(ExtractParameter(limitSection, "LIMIT_TYPE", -1, 1, ""))) And &HFL)
                 Dim frequencyFactor As Single = 1000000000
                 Select Case LimType
                     Case Is < 9
@@ -429,12 +429,12 @@ Partial Public Class SMCAAView
                 End Select
 
                 Dim lines() As String
-                lines = System.Text.RegularExpressions.Regex.Split(strUpperLimitString, Environment.NewLine)
+                lines = System.Text.RegularExpressions.Regex.Split(limitSection, Environment.NewLine)
                 GraphBoxes(0).LimitNodeCount(1) = lines.Length - 4
 
                 If GraphBoxes(0).LimitNodeCount(1) > 40 Then GraphBoxes(0).LimitNodeCount(1) = 40
-                Dim Nd1 As Short = GraphBoxes(0).LimitNodeCount(1) - 1
-                For Nd = 0 To Nd1
+                Dim lastNode As Short = GraphBoxes(0).LimitNodeCount(1) - 1
+                For Nd = 0 To lastNode
                     Dim tmpStr As String = lines(3 + Nd).Replace("LIMIT_POINT" & CInt(Nd) & "=", "")
                     Dim splitNum() As String
                     splitNum = System.Text.RegularExpressions.Regex.Split(tmpStr, "\s")
@@ -459,12 +459,12 @@ Partial Public Class SMCAAView
             End If
 
 
-            strUpperLimitString = TraceData.Substring(limitStartindex, limitEndIndex - limitStartindex)
-            iVal = Val(ExtractParameter(strUpperLimitString, "LIMIT_FLAG", -1, 1, ""))
+            limitSection = TraceData.Substring(limitStartindex, limitEndIndex - limitStartindex)
+            iVal = Val(ExtractParameter(limitSection, "LIMIT_FLAG", -1, 1, ""))
             GraphBoxes(1).bShowUpperLimit = (iVal And 4) > 0
 
             If GraphBoxes(1).bShowUpperLimit = True Then
-                LimType = CInt((Val(ExtractParameter(strUpperLimitString, "LIMIT_TYPE", -1, 1, ""))) And &HFL)
+                LimType = CInt((Val(ExtractParameter(limitSection, "LIMIT_TYPE", -1, 1, ""))) And &HFL)
                 Dim frequencyFactor As Single = 1000000000
                 Select Case LimType
                     Case Is < 9
@@ -474,12 +474,12 @@ Partial Public Class SMCAAView
                 End Select
 
                 Dim lines() As String
-                lines = System.Text.RegularExpressions.Regex.Split(strUpperLimitString, Environment.NewLine)
+                lines = System.Text.RegularExpressions.Regex.Split(limitSection, Environment.NewLine)
                 GraphBoxes(1).LimitNodeCount(0) = lines.Length - 4
 
                 If GraphBoxes(1).LimitNodeCount(0) > 40 Then GraphBoxes(1).LimitNodeCount(0) = 40
-                Dim Nd1 As Short = GraphBoxes(1).LimitNodeCount(0) - 1
-                For Nd = 0 To Nd1
+                Dim lastNode As Short = GraphBoxes(1).LimitNodeCount(0) - 1
+                For Nd = 0 To lastNode
                     Dim tmpStr As String = lines(3 + Nd).Replace("LIMIT_POINT" & CInt(Nd) & "=", "")
                     Dim splitNum() As String
                     splitNum = System.Text.RegularExpressions.Regex.Split(tmpStr, "\s")
@@ -504,12 +504,12 @@ Partial Public Class SMCAAView
             End If
 
 
-            strUpperLimitString = TraceData.Substring(limitStartindex, limitEndIndex - limitStartindex)
-            iVal = Val(ExtractParameter(strUpperLimitString, "LIMIT_FLAG", -1, 1, ""))
+            limitSection = TraceData.Substring(limitStartindex, limitEndIndex - limitStartindex)
+            iVal = Val(ExtractParameter(limitSection, "LIMIT_FLAG", -1, 1, ""))
             GraphBoxes(1).bShowLowerLimit = (iVal And 4) > 0
 
             If GraphBoxes(1).bShowLowerLimit = True Then
-                LimType = CInt((Val(ExtractParameter(strUpperLimitString, "LIMIT_TYPE", -1, 1, ""))) And &HFL)
+                LimType = CInt((Val(ExtractParameter(limitSection, "LIMIT_TYPE", -1, 1, ""))) And &HFL)
                 Dim frequencyFactor As Single = 1000000000
                 Select Case LimType
                     Case Is < 9
@@ -519,12 +519,12 @@ Partial Public Class SMCAAView
                 End Select
 
                 Dim lines() As String
-                lines = System.Text.RegularExpressions.Regex.Split(strUpperLimitString, Environment.NewLine)
+                lines = System.Text.RegularExpressions.Regex.Split(limitSection, Environment.NewLine)
                 GraphBoxes(1).LimitNodeCount(1) = lines.Length - 4
 
                 If GraphBoxes(1).LimitNodeCount(1) > 40 Then GraphBoxes(1).LimitNodeCount(1) = 40
-                Dim Nd1 As Short = GraphBoxes(1).LimitNodeCount(1) - 1
-                For Nd = 0 To Nd1
+                Dim lastNode As Short = GraphBoxes(1).LimitNodeCount(1) - 1
+                For Nd = 0 To lastNode
                     Dim tmpStr As String = lines(3 + Nd).Replace("LIMIT_POINT" & CInt(Nd) & "=", "")
                     Dim splitNum() As String
                     splitNum = System.Text.RegularExpressions.Regex.Split(tmpStr, "\s")
@@ -616,8 +616,8 @@ Partial Public Class SMCAAView
 
         iCnt = GraphBoxes(MyData.ActiveChannel).LimitNodeCount(1) - 1
         If iCnt < 1 Then
-            Dim defaultTraceNumber = getDefaultLowerLimitValue(5)
-            Call ResetLimitLine(1, defaultTraceNumber)
+            Dim defaultLowerLimit = getDefaultLowerLimitValue(5)
+            Call ResetLimitLine(1, defaultLowerLimit)
 
         Else
             If OutOfRange(GraphBoxes(MyData.ActiveChannel).LimitLines(1, 0, 0), XMin, XMax) _
@@ -665,8 +665,8 @@ Partial Public Class SMCAAView
             GraphBoxes(MyData.ActiveChannel).ActiveNode = -1
             Dim Lc As Short, Nd As Short, x0 As Integer, y0 As Integer
             For Lc = 0 To 1
-                Dim Nd1 As Short = GraphBoxes(MyData.ActiveChannel).LimitNodeCount(Lc) - 1
-                For Nd = 0 To Nd1
+                Dim lastNode As Short = GraphBoxes(MyData.ActiveChannel).LimitNodeCount(Lc) - 1
+                For Nd = 0 To lastNode
                     x0 = ScaleX(GraphBoxes(MyData.ActiveChannel).LimitLines(Lc, 0, _
                         Nd), gBox)
                     y0 = ScaleY(GraphBoxes(MyData.ActiveChannel).LimitLines(Lc, 1, _

@@ -58,7 +58,7 @@ Partial Public Class SMCAAView
             Dim sNewPart As String = String.Empty
             Dim nl As String = System.Environment.NewLine
 
-            Dim j As Integer = 1
+            Dim unitScale As Integer = 1
             Dim iGraphID As Integer
 
             ' Both blocks 0 and 1 are always written. Outside dual display with channel 1
@@ -76,12 +76,12 @@ Partial Public Class SMCAAView
                     sNewPart &= "LIMIT_FLAG=4" & nl
                     sNewPart &= "LIMIT_TYPE=" & CType(GraphBoxes(iGraphID).GraphType, Integer) & nl  'should be mode #
                     If GraphBoxes(iGraphID).GraphType = DrawModes.DistRL Or GraphBoxes(iGraphID).GraphType = DrawModes.DistSWR Then 'distance is in km, else GHz
-                        j = 1000
+                        unitScale = 1000
                     Else
-                        j = 1000000000
+                        unitScale = 1000000000
                     End If
                     For k As Integer = 0 To GraphBoxes(iGraphID).LimitNodeCount(0) - 1
-                        sNewPart &= "LIMIT_POINT" & k & "=" & Format(GraphBoxes(iGraphID).LimitLines(0, 0, k) * j, "###########0") & " " & Format(GraphBoxes(iGraphID).LimitLines(0, 1, k) * 1000, "###0") & nl
+                        sNewPart &= "LIMIT_POINT" & k & "=" & Format(GraphBoxes(iGraphID).LimitLines(0, 0, k) * unitScale, "###########0") & " " & Format(GraphBoxes(iGraphID).LimitLines(0, 1, k) * 1000, "###0") & nl
                     Next
                 Else
                     ' A hidden line still gets a full block, with flag 0, the fixed type value 4
@@ -96,12 +96,12 @@ Partial Public Class SMCAAView
                     sNewPart &= "LIMIT_FLAG=4" & nl
                     sNewPart &= "LIMIT_TYPE=" & CType(GraphBoxes(iGraphID).GraphType, Integer) & nl  'should be mode #
                     If GraphBoxes(iGraphID).GraphType = DrawModes.DistRL Or GraphBoxes(iGraphID).GraphType = DrawModes.DistSWR Then 'distance is in km, else GHz
-                        j = 1000
+                        unitScale = 1000
                     Else
-                        j = 1000000000
+                        unitScale = 1000000000
                     End If
                     For k As Integer = 0 To GraphBoxes(iGraphID).LimitNodeCount(1) - 1
-                        sNewPart &= "LIMIT_POINT" & k & "=" & Format(GraphBoxes(iGraphID).LimitLines(1, 0, k) * j, "###########0") & " " & Format(GraphBoxes(iGraphID).LimitLines(1, 1, k) * 1000, "###0") & nl
+                        sNewPart &= "LIMIT_POINT" & k & "=" & Format(GraphBoxes(iGraphID).LimitLines(1, 0, k) * unitScale, "###########0") & " " & Format(GraphBoxes(iGraphID).LimitLines(1, 1, k) * 1000, "###0") & nl
                     Next
                 Else
                     sNewPart &= "LIMIT_FLAG=0" & nl
@@ -135,11 +135,11 @@ Partial Public Class SMCAAView
             Dim sNewPart As String = String.Empty
             Dim nl As String = System.Environment.NewLine
 
-            Dim j As Integer = 1
+            Dim unitScale As Integer = 1
             If Me.MyData.iDrawComplexMode = DrawModes.DistRL Or Me.MyData.iDrawComplexMode = DrawModes.DistSWR Then  'distance is in km, else GHz
-                j = 1000
+                unitScale = 1000
             Else
-                j = 1000000000
+                unitScale = 1000000000
             End If
 
             sNewPart &= "MKR_CHAN0" & nl
@@ -154,7 +154,7 @@ Partial Public Class SMCAAView
             ' six items.
             Do
                 sMarkerNumber = Format(iMarkerNo, "")
-                Amount = CType(MyData.MarkerList(0).Markers(i).Freq * j, Double)
+                Amount = CType(MyData.MarkerList(0).Markers(i).Freq * unitScale, Double)
                 sNewPart &= "MKR_REF_FREQM" & sMarkerNumber & "=" & Amount.ToString(nfi) & nl
                 sNewPart &= "MKR_REF_POINT" & sMarkerNumber & "=" & MyData.MarkerList(0).Markers(i).Point & nl
                 sNewPart &= "MKR_REF_MAGNT" & sMarkerNumber & "=" & MyData.MarkerList(0).Markers(i).Power & nl
@@ -168,7 +168,7 @@ Partial Public Class SMCAAView
                 sMarkerNumber = Format(iMarkerNo + 1, "")
                 ' The delta entry holds its offset from its own reference marker. For example, a
                 ' marker at 1.2 GHz and a delta at 1.5 GHz give 0.3 * 1e9 = 300000000.
-                Amount = CType((MyData.MarkerList(0).DeltaMarkers(i).Freq - MyData.MarkerList(0).Markers(i).Freq) * j, Double)
+                Amount = CType((MyData.MarkerList(0).DeltaMarkers(i).Freq - MyData.MarkerList(0).Markers(i).Freq) * unitScale, Double)
 
                 sNewPart &= "MKR_REF_FREQM" & sMarkerNumber & "=" & Amount.ToString(nfi) & nl
                 sNewPart &= "MKR_REF_POINT" & sMarkerNumber & "=" & MyData.MarkerList(0).DeltaMarkers(i).Point & nl
@@ -193,17 +193,17 @@ Partial Public Class SMCAAView
             If isDietPepsiDualDisplay = False AndAlso MyData.OriginalActiveChannel = 1 Then
                 iChan = 0
                 If Me.MyData.iDrawComplexMode = DrawModes.DistRL Or Me.MyData.iDrawComplexMode = DrawModes.DistSWR Then  'distance is in km, else GHz
-                    j = 1000
+                    unitScale = 1000
                 Else
-                    j = 1000000000
+                    unitScale = 1000000000
                 End If
 
             Else
                 iChan = 1
                 If Me.MyData.iDrawComplexModeCH2 = DrawModes.DistRL Or Me.MyData.iDrawComplexModeCH2 = DrawModes.DistSWR Then  'distance is in km, else GHz
-                    j = 1000
+                    unitScale = 1000
                 Else
-                    j = 1000000000
+                    unitScale = 1000000000
                 End If
             End If
 
@@ -212,7 +212,7 @@ Partial Public Class SMCAAView
             iMarkerNo = 0 'actual marker number
             Do
                 sMarkerNumber = Format(iMarkerNo, "")
-                Amount = CType(MyData.MarkerList(iChan).Markers(i).Freq * j, Double)
+                Amount = CType(MyData.MarkerList(iChan).Markers(i).Freq * unitScale, Double)
 
                 sNewPart &= "MKR_REF_FREQM" & sMarkerNumber & "=" & Amount.ToString(nfi) & nl
                 sNewPart &= "MKR_REF_POINT" & sMarkerNumber & "=" & MyData.MarkerList(iChan).Markers(i).Point & nl
@@ -224,7 +224,7 @@ Partial Public Class SMCAAView
                 sNewPart &= "MKR_VNA_REF_TO" & sMarkerNumber & "=0" & nl
 
                 sMarkerNumber = Format(iMarkerNo + 1, "")
-                Amount = CType((MyData.MarkerList(iChan).DeltaMarkers(i).Freq - MyData.MarkerList(iChan).Markers(i).Freq) * j, Double)
+                Amount = CType((MyData.MarkerList(iChan).DeltaMarkers(i).Freq - MyData.MarkerList(iChan).Markers(i).Freq) * unitScale, Double)
 
                 sNewPart &= "MKR_REF_FREQM" & sMarkerNumber & "=" & Amount.ToString(nfi) & nl
                 sNewPart &= "MKR_REF_POINT" & sMarkerNumber & "=" & MyData.MarkerList(iChan).DeltaMarkers(i).Point & nl

@@ -118,8 +118,8 @@ Partial Public Class SMCAAView
         PlotArea.Left = PlotSpacing
         PlotArea.Height = MyTarget.Height - PlotArea.Top - 6
         If iPreviewMode = drPrevType.drPrint Then PlotArea.Height -= (PrintTableRows * iTextHent)
-        Dim OverideMarkers As Boolean = False
-        Dim OverideDeltas As Boolean = False
+        Dim markerOn As Boolean = False
+        Dim deltaOn As Boolean = False
 
         If bShowMarkerData Then
             iRows = 0
@@ -127,13 +127,13 @@ Partial Public Class SMCAAView
             ' With marker 1 as the highest one on, iRows is 5 and iMarkerRows is 4.
             For i = 0 To MarkerUbound
                 If (AppVersion < MarkerAppVersionCutoff) Then
-                    OverideMarkers = (MyData.Markers(i).State And &H1) > 0
+                    markerOn = (MyData.Markers(i).State And &H1) > 0
                 Else
-                    OverideMarkers = MyData.MarkerList(MyData.ActiveChannel).State(i).IsOn
-                    OverideDeltas = MyData.MarkerList(MyData.ActiveChannel).DeltaState(i).IsOn
+                    markerOn = MyData.MarkerList(MyData.ActiveChannel).State(i).IsOn
+                    deltaOn = MyData.MarkerList(MyData.ActiveChannel).DeltaState(i).IsOn
                 End If
 
-                If OverideMarkers Or OverideDeltas Then
+                If markerOn Or deltaOn Then
                     iRows = i + 4
                 End If
             Next
@@ -398,10 +398,10 @@ Partial Public Class SMCAAView
         Dim CenterX, CenterY, NormFact As Single
         Dim PlotArea As MyBox
         Dim SaveClip As Region
-        Dim OverideMarker(4) As Boolean
-        Dim LegoGramOn, LegoGramDeltaOn As Boolean
+        Dim showOverlay(4) As Boolean
+        Dim markerOn, deltaOn As Boolean
         Dim textH0, iRows As Integer
-        Dim X2, Y2 As Double()
+        Dim overlayReal, overlayImag As Double()
         Dim SizeF As SizeF
 
         PlotArea = GraphBoxes(WhichBox).Location
@@ -457,23 +457,23 @@ Partial Public Class SMCAAView
 
         'Draw up to five overlays
         For J = 0 To 4
-            OverideMarker(J) = Overlays(J).bShowOverlay
+            showOverlay(J) = Overlays(J).bShowOverlay
             ' An overlay that is marked as shown but has no data is loaded now. If the load
             ' returns False, the overlay is skipped for this draw.
-            If OverideMarker(J) And Overlays(J).HaveData = False Then OverideMarker(J) = LoadOverlayData(MyData.iDrawComplexMode, Overlays(J), False)
-            If OverideMarker(J) Then
-                X2 = Overlays(J).S11Real
-                Y2 = Overlays(J).S11Img
+            If showOverlay(J) And Overlays(J).HaveData = False Then showOverlay(J) = LoadOverlayData(MyData.iDrawComplexMode, Overlays(J), False)
+            If showOverlay(J) Then
+                overlayReal = Overlays(J).S11Real
+                overlayImag = Overlays(J).S11Img
                 Pen2.Color = Overlays(J).cColor
                 ' Points are indexed up to the overlay's Freq bound, so S11Real and S11Img must be
                 ' at least that long. The X0 > 0 test stops a line from joining the previous
                 ' overlay or trace.
                 For X0 = 0 To UBound(Overlays(J).Freq)
-                    X1 = CSng(CenterX + NormFact * X2(X0))
+                    X1 = CSng(CenterX + NormFact * overlayReal(X0))
                     ' Screen Y grows downward, so the imaginary part is subtracted. With NormFact
                     ' 100, a reflection of 0.5 - 0.3j lands 50 pixels right of the centre and 30
                     ' pixels below it.
-                    Y1 = CSng(CenterY - NormFact * Y2(X0))
+                    Y1 = CSng(CenterY - NormFact * overlayImag(X0))
                     If X0 > 0 Then ctlGraphics.DrawLine(Pen2, OldX, OldY, X1, Y1) 'draw
                     OldX = X1
                     OldY = Y1 'update
@@ -521,29 +521,29 @@ Partial Public Class SMCAAView
         End If
 
         'Draw the Markers
-        LegoGramOn = False
-        LegoGramDeltaOn = False
+        markerOn = False
+        deltaOn = False
         ' Eight markers are drawn. Their on/off state follows the version rule, but their
         ' positions always come from Markers and DeltaMarkers.
         For N0 = 0 To 7
             If MyData.ActiveMarker = N0 Then Pen2.Color = cMarkerActiveColor Else Pen2.Color = cMarkerColor
             If AppVersion < MarkerAppVersionCutoff Then
-                LegoGramOn = (MyData.Markers(N0).State And &H1) > 0
+                markerOn = (MyData.Markers(N0).State And &H1) > 0
             Else
-                LegoGramOn = MyData.MarkerList(MyData.ActiveChannel).State(N0).IsOn
+                markerOn = MyData.MarkerList(MyData.ActiveChannel).State(N0).IsOn
             End If
-            If LegoGramOn Then
+            If markerOn Then
                 X1 = CSng(CenterX + NormFact * MyData.S11Real(CInt(MyData.Markers(N0).Point)))
                 Y1 = CSng(CenterY - NormFact * MyData.S11Img(CInt(MyData.Markers(N0).Point)))
                 Pen2.Width = 3
                 ctlGraphics.DrawEllipse(Pen2, X1 - 1, Y1 - 1, 3, 3) '1 = 3x3
             End If
             If AppVersion < MarkerAppVersionCutoff Then
-                LegoGramDeltaOn = (MyData.DeltaMarkers(N0).State And &H1) > 0
+                deltaOn = (MyData.DeltaMarkers(N0).State And &H1) > 0
             Else
-                LegoGramDeltaOn = MyData.MarkerList(MyData.ActiveChannel).DeltaState(N0).IsOn
+                deltaOn = MyData.MarkerList(MyData.ActiveChannel).DeltaState(N0).IsOn
             End If
-            If LegoGramDeltaOn Then
+            If deltaOn Then
                 X1 = CSng(CenterX + NormFact * MyData.S11Real(CInt(MyData.DeltaMarkers(N0).Point)))
                 Y1 = CSng(CenterY - NormFact * MyData.S11Img(CInt(MyData.DeltaMarkers(N0).Point)))
                 ' The same -1-for-True rule makes the width 2 only when the delta is active and

@@ -169,7 +169,7 @@ Partial Public Class SMCAAView
         Dim DataPoints As Integer
         Dim record As String
         Dim Comp() As String
-        Dim MyData(1) As Single
+        Dim pointPair(1) As Single
         Dim StartFreq As Single
         Dim StopFreq As Single
         Dim FreqIncrement As Single
@@ -188,17 +188,17 @@ Partial Public Class SMCAAView
                 If Dir(Path) = "" Then Exit Function
                 Overlay.Name = Path
             End If
-            Dim CalData As String = String.Empty
-            Dim CalDataFile As Integer = FreeFile()
-            FileOpen(CalDataFile, Overlay.Name, OpenMode.Binary)
-            CalData = Space(LOF(CalDataFile))
-            FileGet(CalDataFile, CalData)
+            Dim overlayText As String = String.Empty
+            Dim overlayFileNumber As Integer = FreeFile()
+            FileOpen(overlayFileNumber, Overlay.Name, OpenMode.Binary)
+            overlayText = Space(LOF(overlayFileNumber))
+            FileGet(overlayFileNumber, overlayText)
 
-            FileClose(CalDataFile)
-            If Overlay.AppVersion = 0 Then Overlay.AppVersion = GetVersion(CalData)
+            FileClose(overlayFileNumber)
+            If Overlay.AppVersion = 0 Then Overlay.AppVersion = GetVersion(overlayText)
             ' The point count is clamped to between -1 and the file length before the arrays are
             ' sized.
-            DataPoints = CInt(Math.Max(-1, Math.Min(Val(ExtractParameter(CalData, "UI_DATA_POINTS", -1, 1, "")) - 1, CalData.Length)))
+            DataPoints = CInt(Math.Max(-1, Math.Min(Val(ExtractParameter(overlayText, "UI_DATA_POINTS", -1, 1, "")) - 1, overlayText.Length)))
             ' A Raptor measurement file holds its points as real/imaginary pairs, read as OpenRaptorMeas
             ' reads them, on the overlay's own frequencies (MHz).
             Dim overlayAdapter As Raptor.RaptorDataAdapter = Nothing
@@ -256,18 +256,18 @@ Partial Public Class SMCAAView
                         ' Only rows with exactly five fields are used. The first four are S11 and
                         ' S21 real/imaginary pairs scaled by 1e-6, so 500000 becomes 0.5.
                         If UBound(Comp) = 4 Then
-                            MyData(0) = CSng(Val(Comp(0)) / 1000000)
-                            MyData(1) = CSng(Val(Comp(1)) / 1000000)
+                            pointPair(0) = CSng(Val(Comp(0)) / 1000000)
+                            pointPair(1) = CSng(Val(Comp(1)) / 1000000)
 
-                            Overlay.S11iRhoMag(FreqCounter) = CSng(MyData(0))
-                            Overlay.S11Real(FreqCounter) = CSng(MyData(0))
-                            Overlay.S11Img(FreqCounter) = CSng(MyData(1))
+                            Overlay.S11iRhoMag(FreqCounter) = CSng(pointPair(0))
+                            Overlay.S11Real(FreqCounter) = CSng(pointPair(0))
+                            Overlay.S11Img(FreqCounter) = CSng(pointPair(1))
 
-                            MyData(0) = CSng(Val(Comp(2)) / 1000000)
-                            MyData(1) = CSng((Val(Comp(3)) / 1000000))
+                            pointPair(0) = CSng(Val(Comp(2)) / 1000000)
+                            pointPair(1) = CSng((Val(Comp(3)) / 1000000))
 
-                            Overlay.S21Real(FreqCounter) = CSng(MyData(0))
-                            Overlay.S21Img(FreqCounter) = CSng(MyData(1))
+                            Overlay.S21Real(FreqCounter) = CSng(pointPair(0))
+                            Overlay.S21Img(FreqCounter) = CSng(pointPair(1))
 
                             Overlay.Freq(FreqCounter) = CSng(StartFreq + (FreqCounter * FreqIncrement))
                             FreqCounter = FreqCounter + 1

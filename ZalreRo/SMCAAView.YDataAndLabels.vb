@@ -78,46 +78,46 @@ Partial Public Class SMCAAView
                 Next i
             Case DrawModes.RealImp
                 For i = 0 To UBound(Real)
-                    Dim zz, Zreal As Double
-                    Dim Zimg As Double
-                    Dim z0sens As Integer
+                    Dim impedance, denominator As Double
+                    Dim numerator As Double
+                    Dim refImpedance As Integer
 
-                    ' With gamma = a + jb, Z = Z0(1 + gamma)/(1 - gamma). Zreal here holds |1 -
+                    ' With gamma = a + jb, Z = Z0(1 + gamma)/(1 - gamma). denominator here holds |1 -
                     ' gamma|^2, the shared denominator.
-                    Zreal = (1 - Real(i)) * (1 - Real(i)) + Img(i) * Img(i)
-                    ' Numerator of the resistance, 1 - |gamma|^2. So zz below is R, for example a
+                    denominator = (1 - Real(i)) * (1 - Real(i)) + Img(i) * Img(i)
+                    ' Numerator of the resistance, 1 - |gamma|^2. So impedance below is R, for example a
                     ' real gamma of 1/3 gives 2 * Z0. A gamma of exactly 1 divides by zero.
-                    Zimg = 1 - Real(i) * Real(i) - Img(i) * Img(i)
+                    numerator = 1 - Real(i) * Real(i) - Img(i) * Img(i)
                     ' raptorAdapter must be set in every mode that reads it, even when IsRaptor is
                     ' False.
-                    z0sens = raptorAdapter.ReferenceImpedance
-                    zz = Zimg * CSng(z0sens) / Zreal
+                    refImpedance = raptorAdapter.ReferenceImpedance
+                    impedance = numerator * CSng(refImpedance) / denominator
 
-                    YData(i) = zz
+                    YData(i) = impedance
                 Next i
             Case DrawModes.ImaginaryImp
                 For i = 0 To UBound(Real)
-                    Dim zz, Zreal As Double
-                    Dim z0sens As Integer
-                    Dim Zimg As Double
-                    Zreal = (1 - Real(i)) * (1 - Real(i)) + Img(i) * Img(i)
-                    ' Numerator of the reactance, 2b, so zz below is X = Z0 * 2b / |1 - gamma|^2.
-                    Zimg = 2 * Img(i)
-                    z0sens = raptorAdapter.ReferenceImpedance
-                    zz = Zimg * CSng(z0sens) / Zreal
+                    Dim impedance, denominator As Double
+                    Dim refImpedance As Integer
+                    Dim numerator As Double
+                    denominator = (1 - Real(i)) * (1 - Real(i)) + Img(i) * Img(i)
+                    ' Numerator of the reactance, 2b, so impedance below is X = Z0 * 2b / |1 - gamma|^2.
+                    numerator = 2 * Img(i)
+                    refImpedance = raptorAdapter.ReferenceImpedance
+                    impedance = numerator * CSng(refImpedance) / denominator
 
-                    YData(i) = zz
+                    YData(i) = impedance
 
                 Next i
             Case DrawModes.ZMagnitude
                 For i = 0 To UBound(Real)
-                    Dim z0sens As Integer
-                    z0sens = raptorAdapter.ReferenceImpedance
-                    Dim abcd As Complex
-                    abcd = ConvertToImpedance(New Complex(Real(i), Img(i)), z0sens)
-                    Dim zz As Double
-                    zz = Sqrt(abcd.Real * abcd.Real + abcd.Imaginary * abcd.Imaginary)
-                    YData(i) = zz
+                    Dim refImpedance As Integer
+                    refImpedance = raptorAdapter.ReferenceImpedance
+                    Dim zComplex As Complex
+                    zComplex = ConvertToImpedance(New Complex(Real(i), Img(i)), refImpedance)
+                    Dim impedance As Double
+                    impedance = Sqrt(zComplex.Real * zComplex.Real + zComplex.Imaginary * zComplex.Imaginary)
+                    YData(i) = impedance
 
                 Next
             ' SWR = (1 + |gamma|) / (1 - |gamma|), for example |gamma| = 0.5 gives 3.
@@ -684,8 +684,8 @@ Partial Public Class SMCAAView
         Dim x2, y2 As Single
         Dim i As Single
         Dim Label As String
-        Dim yheight As Integer
-        Dim xSmall As Short
+        Dim overlayIndex As Integer
+        Dim pointIndex As Short
         Dim FmtString As String
         Dim aBox As MyBox = gBox.Location
         DashPen.DashStyle = System.Drawing.Drawing2D.DashStyle.Dot
@@ -699,31 +699,31 @@ Partial Public Class SMCAAView
             ' 1.
             datamax = CSng(gBox.YData(0))
             datamin = datamax
-            For xSmall = 1 To UBound(gBox.YData)
-                s = CSng(gBox.YData(xSmall))
+            For pointIndex = 1 To UBound(gBox.YData)
+                s = CSng(gBox.YData(pointIndex))
                 ' The filter skips sentinels such as Integer.MaxValue and infinities. NaN also
                 ' fails both comparisons, so it is skipped too.
                 If s > -10000000 And s < 10000000 Then
                     If datamax < s Then datamax = s
                     If datamin > s Then datamin = s
                 End If
-            Next xSmall
+            Next pointIndex
             ' Overlays share the scale only when trace math is off.
             If Not bTraceMath Then
-                For yheight = 0 To 4
-                    If Overlays(yheight).bShowOverlay And Overlays(yheight).HaveData Then
-                        With Overlays(yheight)
-                            For xSmall = 1 To UBound(.YData)
-                                s = CSng(.YData(xSmall))
+                For overlayIndex = 0 To 4
+                    If Overlays(overlayIndex).bShowOverlay And Overlays(overlayIndex).HaveData Then
+                        With Overlays(overlayIndex)
+                            For pointIndex = 1 To UBound(.YData)
+                                s = CSng(.YData(pointIndex))
 
                                 If s > -10000000 And s < 10000000 Then
                                     If datamax < s Then datamax = s
                                     If datamin > s Then datamin = s
                                 End If
-                            Next xSmall
+                            Next pointIndex
                         End With
                     End If
-                Next yheight
+                Next overlayIndex
             End If
             ' Spans under 12 get 10% padding, for example 2..8 becomes 1.4..8.6. Wider spans round
             ' out to multiples of 5 plus two steps, for example -23.4..41 becomes -35..50. Flat
