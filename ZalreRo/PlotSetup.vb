@@ -41,7 +41,7 @@ Public Class PlotSetup
     ''' <summary>
     ''' There are five slots (0 to 4), which is the most overlays the list will accept.
     ''' </summary>
-    Friend Shared Overlays(4) As OverlayStructure
+    Friend Shared Overlays(OverlayUBound) As OverlayStructure
     Friend Shared bShowUpperLimt As Boolean = False
     Friend Shared bShowLowerLimt As Boolean = False
     Friend Shared UpperLimit As Single = 0
@@ -122,20 +122,20 @@ Public Class PlotSetup
         chk2GroupDelay.Visible = Captions(MenuMode, 18) > ""
         lbl2GroupDelay.Text = chk2GroupDelay.Text
 
-        chkVSWR.Checked = AnyBox(5)
-        chkRL.Checked = AnyBox(4)
-        chkSmith.Checked = AnyBox(1)
-        chkMilliRho.Checked = AnyBox(17)
-        chkPhase.Checked = AnyBox(7)
-        chkMag.Checked = AnyBox(8)
-        chkCL.Checked = AnyBox(6)
-        chkGroupDelay.Checked = AnyBox(10)
-        chkDTFRL.Checked = AnyBox(11)
-        chkDTFSWR.Checked = AnyBox(12)
-        chk2Gain.Checked = AnyBox(13)
-        chk2Phase.Checked = AnyBox(14)
-        chk2Mag.Checked = AnyBox(15)
-        chk2GroupDelay.Checked = AnyBox(18)
+        chkVSWR.Checked = AnyBox(DrawModes.VSWR)
+        chkRL.Checked = AnyBox(DrawModes.ReturnLoss)
+        chkSmith.Checked = AnyBox(DrawModes.Smith)
+        chkMilliRho.Checked = AnyBox(DrawModes.milliRho)
+        chkPhase.Checked = AnyBox(DrawModes.Phase)
+        chkMag.Checked = AnyBox(DrawModes.Rho)
+        chkCL.Checked = AnyBox(DrawModes.CableLoss)
+        chkGroupDelay.Checked = AnyBox(DrawModes.GroupDelay)
+        chkDTFRL.Checked = AnyBox(DrawModes.DistRL)
+        chkDTFSWR.Checked = AnyBox(DrawModes.DistSWR)
+        chk2Gain.Checked = AnyBox(DrawModes.TwoPortGain)
+        chk2Phase.Checked = AnyBox(DrawModes.TwoPortPhase)
+        chk2Mag.Checked = AnyBox(DrawModes.TwoPortRho)
+        chk2GroupDelay.Checked = AnyBox(DrawModes.TwoPortGroupDelay)
         ' The s2pMode codes are 0 for Real & Imaginary, 1 for Magnitude & Phase and 2 for dB &
         ' Phase. bttnOk writes the same codes.
         chkXports2pRI.Checked = (s2pMode = 0)
@@ -159,15 +159,15 @@ Public Class PlotSetup
         End Select
 
 
-        RadioMarkerTriangle.Checked = (iMarkerType = 1)
-        RadioMarkerLine.Checked = (iMarkerType = 0)
+        RadioMarkerTriangle.Checked = (iMarkerType = MarkerTypes.Triangle)
+        RadioMarkerLine.Checked = (iMarkerType = MarkerTypes.Line)
 
 
         RadioMeters.Checked = (DistUnits = DistanceUnits.Meters)
         RadioFeet.Checked = (DistUnits = DistanceUnits.Feet)
         RadioTime.Checked = (DistUnits = DistanceUnits.Time)
 
-        For I = 0 To 4
+        For I = 0 To OverlayUBound
             ' A blank name marks a free overlay slot.
             If (Overlays(I).Name.Trim > "") Then
                 listOverlays.Items.Add(Overlays(I).Name.Trim, Overlays(I).bShowOverlay)
@@ -271,82 +271,82 @@ Public Class PlotSetup
         ' Slots are filled in this fixed order, so the order of these tests decides where each
         ' graph is placed.
         If (chkVSWR.Checked = True) Then
-            gBox(J) = 5
+            gBox(J) = DrawModes.VSWR
             J += 1
         End If
 
         If (chkRL.Checked = True) Then
-            gBox(J) = 4
+            gBox(J) = DrawModes.ReturnLoss
             J += 1
         End If
 
         If (chkPhase.Checked = True) Then
-            gBox(J) = 7
+            gBox(J) = DrawModes.Phase
             J += 1
         End If
 
         If (chkMag.Checked = True) Then
-            gBox(J) = 8
+            gBox(J) = DrawModes.Rho
             J += 1
         End If
 
         ' J < 4 keeps these writes inside gBox(0) to gBox(3). The four tests above cannot pass
         ' index 3 because J starts at 0.
         If (chkSmith.Checked = True And J < 4) Then
-            gBox(J) = 1
+            gBox(J) = DrawModes.Smith
             J += 1
         End If
 
         If (chkMilliRho.Checked = True And J < 4) Then
-            gBox(J) = 17
+            gBox(J) = DrawModes.milliRho
             J += 1
         End If
 
         If (chkCL.Checked = True And J < 4) Then
-            gBox(J) = 6
+            gBox(J) = DrawModes.CableLoss
             J += 1
         End If
 
         If (chkGroupDelay.Checked = True And J < 4) Then
-            gBox(J) = 10
+            gBox(J) = DrawModes.GroupDelay
             J += 1
         End If
 
         If (chkDTFRL.Checked = True And J < 4) Then
-            gBox(J) = 11
+            gBox(J) = DrawModes.DistRL
             J += 1
         End If
 
 
         If (chkDTFSWR.Checked = True And J < 4) Then
-            gBox(J) = 12
+            gBox(J) = DrawModes.DistSWR
             J += 1
         End If
 
         If (chk2Phase.Checked = True And J < 4) Then
-            gBox(J) = 14
+            gBox(J) = DrawModes.TwoPortPhase
             J += 1
         End If
 
         If (chk2Mag.Checked = True) Then
-            gBox(J) = 15
+            gBox(J) = DrawModes.TwoPortRho
             J += 1
         End If
 
         If (chk2Gain.Checked = True And J < 4) Then
-            gBox(J) = 13
+            gBox(J) = DrawModes.TwoPortGain
             J += 1
         End If
 
         If (chk2GroupDelay.Checked = True And J < 4) Then
-            gBox(J) = 18
+            gBox(J) = DrawModes.TwoPortGroupDelay
             J += 1
         End If
 
         With adapter.Appendix
             ' There are five overlay slots, matching the five-item limit on the list. Slots past
             ' the end of the list are cleared, so a removed overlay does not stay behind.
-            For I = 0 To 4
+            For I = 0 To OverlayUBound
                 If (I < listOverlays.Items.Count) Then
                     Overlays(I).Name = CStr(listOverlays.Items.Item(I))
                     ' CheckedItems.Contains compares by value. If the same file name is listed
@@ -434,14 +434,14 @@ Public Class PlotSetup
 
         'Markers
         If RadioMarkerLine.Checked Then
-            iMarkerType = 0
+            iMarkerType = MarkerTypes.Line
         Else
-            iMarkerType = 1
+            iMarkerType = MarkerTypes.Triangle
         End If
         ' The marker type is also written to the registry under the current user, as 0 for line
         ' and 1 for triangle. The key is opened writable.
         Dim key As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\CYRIREX\CurrentApp", True)
-        key.SetValue("Marker Type", IIf(iMarkerType = 0, 0, 1))
+        key.SetValue("Marker Type", IIf(iMarkerType = MarkerTypes.Line, 0, 1))
         ' Flush, not Close: under Mono, closing this second writable handle marks the view's key deleted.
         key.Flush()
 
@@ -636,9 +636,9 @@ Public Class PlotSetup
 
         ' These tests use the numeric order of DrawModes. Modes below 11 count as S11 sweeps,
         ' modes above 10 as distance modes, and modes below 30 allow the two-port boxes.
-        S11Enabled = (S11Valid And (TraceMode < 11))
-        DTFEnabled = (S11Valid And (TraceMode > 10))
-        S21Enabled = (S21Valid And (TraceMode < 30))
+        S11Enabled = (S11Valid And (TraceMode < DrawModes.DistRL))
+        DTFEnabled = (S11Valid And (TraceMode > DrawModes.GroupDelay))
+        S21Enabled = (S21Valid And (TraceMode < DrawModes.PowerMonitor))
 
         If (AppVersion < 5) Then
             ' A box stays enabled while it is ticked or fewer than four boxes are ticked. Once

@@ -483,7 +483,7 @@ Partial Public Class SMCAAView
     Public Function GetPreview(ByVal Filename As String) As Image
         ' Must be set before LoadFromFile so the load renders onto ctlBitmap, where the warning
         ' text below is drawn.
-        iPreviewMode = 1 ' forces the load/refresh to go to a bitmap
+        iPreviewMode = drPrevType.drRealTime ' forces the load/refresh to go to a bitmap
 
         CurrentFile = Filename
 
@@ -510,7 +510,7 @@ Partial Public Class SMCAAView
             GetPreview = Me.ctlBitmap
 
             ' This is set back to 0 only on the successful load path.
-            iPreviewMode = 0 ' Reset the preview mode for normal on screen loads
+            iPreviewMode = drPrevType.drPreview ' Reset the preview mode for normal on screen loads
         Else
             ' Nothing is returned when the file fails to load, and no warning text is drawn.
             GetPreview = Nothing

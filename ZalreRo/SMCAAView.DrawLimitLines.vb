@@ -50,7 +50,7 @@ Partial Public Class SMCAAView
         iMarkerRows = 0
         For j = 0 To MarkerUbound
             If AppVersion < MarkerAppVersionCutoff Then
-                bMarkerOn = (MyData.Markers(j).State And 1) > 0
+                bMarkerOn = (MyData.Markers(j).State And MKR_FLAG_ON_OFF) > 0
             Else
                 bMarkerOn = MyData.MarkerList(MyData.ActiveChannel).State(j).IsOn
                 bDelta = MyData.MarkerList(MyData.ActiveChannel).DeltaState(j).IsOn
@@ -84,7 +84,7 @@ Partial Public Class SMCAAView
                 If iRow > -1 Then
                     If InBox(DistX0, DistY0, MyData.Markers(iRow).ChkBox) Then
                         If AppVersion < MarkerAppVersionCutoff Then
-                            MyData.Markers(iRow).State = MyData.Markers(iRow).State Xor 1
+                            MyData.Markers(iRow).State = MyData.Markers(iRow).State Xor MKR_FLAG_ON_OFF
                         Else
                             MyData.MarkerList(MyData.ActiveChannel).State(j).IsOn = Not MyData.MarkerList(MyData.ActiveChannel).State(j).IsOn
                         End If
@@ -98,7 +98,7 @@ Partial Public Class SMCAAView
                 If iRow > -1 Then
                     If InBox(DistX0, DistY0, MyData.Markers(iRow).ChkBox) Then
                         If AppVersion < MarkerAppVersionCutoff Then
-                            MyData.Markers(iRow).State = MyData.Markers(iRow).State Xor 1
+                            MyData.Markers(iRow).State = MyData.Markers(iRow).State Xor MKR_FLAG_ON_OFF
                         Else
                             MyData.MarkerList(MyData.ActiveChannel).State(iRow).IsOn = Not MyData.MarkerList(MyData.ActiveChannel).State(iRow).IsOn
                             ' Read the delta state before the toggle below clears it, so a marker
@@ -141,7 +141,7 @@ Partial Public Class SMCAAView
                     End If
                     If InBox(DistX0, DistY0, MyData.DeltaMarkers(iRow).ChkBox) Then
                         If AppVersion < MarkerAppVersionCutoff Then
-                            MyData.DeltaMarkers(iRow).State = MyData.DeltaMarkers(iRow).State Xor 1
+                            MyData.DeltaMarkers(iRow).State = MyData.DeltaMarkers(iRow).State Xor MKR_FLAG_ON_OFF
                         Else
                             MyData.MarkerList(MyData.ActiveChannel).DeltaState(iRow).IsOn = Not MyData.MarkerList(MyData.ActiveChannel).DeltaState(iRow).IsOn
                             If MyData.MarkerList(MyData.ActiveChannel).DeltaState(iRow).IsOn Then
@@ -185,7 +185,7 @@ Partial Public Class SMCAAView
                         MyData.bDeltaActive = True
                     End If
                     If AppVersion < MarkerAppVersionCutoff Then
-                        bMarkerOn = (MyData.Markers(iRow).State And 1) = 0
+                        bMarkerOn = (MyData.Markers(iRow).State And MKR_FLAG_ON_OFF) = 0
                     Else
                         bMarkerOn = MyData.MarkerList(MyData.ActiveChannel).State(iRow).IsOn
                     End If

@@ -24,7 +24,7 @@ Partial Public Class SMCAAView
         Dim UnitString As String
         Dim RH As Single
         Dim GType As DrawModes
-        Dim showOverlay(4) As Boolean
+        Dim showOverlay(OverlayUBound) As Boolean
         Dim overlayIndex As Short
         Dim clipRegion As Region
         Dim DeltaValue As Double
@@ -76,7 +76,7 @@ Partial Public Class SMCAAView
                     Next i
             End Select
         Else
-            For overlayIndex = 0 To 4
+            For overlayIndex = 0 To OverlayUBound
                 showOverlay(overlayIndex) = Overlays(overlayIndex).bShowOverlay
                 If showOverlay(overlayIndex) = True Then 'Load the data
                     ' The flag takes the load result, so an overlay that fails to load is not
@@ -146,7 +146,7 @@ Partial Public Class SMCAAView
         ' In trace math the first overlay was already folded into the trace, so no overlay is
         ' drawn on its own.
         If bTraceMath = False Then 'DO NOT DRAW ANY OVERLAYS IF IN TRACEMATH MODE.
-            For overlayIndex = 0 To 4
+            For overlayIndex = 0 To OverlayUBound
                 If showOverlay(overlayIndex) = True Then 'Draw me.Overlays(overlayIndex)
                     cDataLine1.Color = Overlays(overlayIndex).cColor
                     Try

@@ -219,7 +219,7 @@ Partial Public Class SMCAAView
         Get
             If MarkerNumber > 0 And MarkerNumber <= (MarkerUbound + 1) Then
                 ' Only bit 0 is tested; any state with bit 0 set reads as True.
-                SetDeltaMarkerState = (MyData.DeltaMarkers(MarkerNumber - 1).State And &H1)
+                SetDeltaMarkerState = (MyData.DeltaMarkers(MarkerNumber - 1).State And MKR_FLAG_ON_OFF)
             End If
         End Get
         Set(Value As Boolean)
@@ -227,7 +227,7 @@ Partial Public Class SMCAAView
                 If Value Then
                     ' Bit 0 is the on flag. Or sets it and And &HFFFE clears it, leaving the other
                     ' low bits as they were.
-                    MyData.DeltaMarkers(MarkerNumber - 1).State = (MyData.DeltaMarkers(MarkerNumber - 1).State Or &H1)
+                    MyData.DeltaMarkers(MarkerNumber - 1).State = (MyData.DeltaMarkers(MarkerNumber - 1).State Or MKR_FLAG_ON_OFF)
                 Else
                     MyData.DeltaMarkers(MarkerNumber - 1).State = (MyData.DeltaMarkers(MarkerNumber - 1).State And &HFFFE)
                 End If
@@ -339,7 +339,7 @@ Partial Public Class SMCAAView
                     ' Below the cutoff the on flag is bit 0 of Markers(i).State. From the cutoff
                     ' on it comes from MarkerList for the active channel. Frequencies always come
                     ' from Markers and DeltaMarkers.
-                    bMkrOn = (MyData.Markers(i).State And &H1) > 0
+                    bMkrOn = (MyData.Markers(i).State And MKR_FLAG_ON_OFF) > 0
                 Else
                     bMkrOn = MyData.MarkerList(MyData.ActiveChannel).State(i).IsOn
 
@@ -509,7 +509,7 @@ Partial Public Class SMCAAView
 
                 'Code Reads the Delta Marker State for All Marker States
                 If AppVersion < MarkerAppVersionCutoff Then
-                    bDeltaMkrOn = (MyData.DeltaMarkers(i).State And &H1) > 0
+                    bDeltaMkrOn = (MyData.DeltaMarkers(i).State And MKR_FLAG_ON_OFF) > 0
                 Else
                     bDeltaMkrOn = MyData.MarkerList(MyData.ActiveChannel).DeltaState(i).IsOn
                 End If

@@ -54,7 +54,7 @@ Partial Public Class SMCAAView
 		' PrintTableHeight.
 		Dim PanelHeight As Integer = CInt(PanelWidth * 3 / 2)
 		If PanelHeight > MyTarget.Height - 2 * TitleFont.Height Then PanelHeight = MyTarget.Height - 2 * TitleFont.Height
-		If iPreviewMode = 2 Then PanelHeight = PanelHeight - PrintTableHeight
+		If iPreviewMode = drPrevType.drPrint Then PanelHeight = PanelHeight - PrintTableHeight
 		
 		' The panel is laid out on a grid of 64 rows. For example, a 640-pixel panel gives
 		' 10-pixel rows.
@@ -304,7 +304,7 @@ Partial Public Class SMCAAView
 		
 		Dim PanelHeight As Integer = PanelWidth
 		If PanelHeight > MyTarget.Height - 2 * BigFont.Height Then PanelHeight = MyTarget.Height - 2 * BigFont.Height
-		If iPreviewMode = 2 Then PanelHeight = PanelHeight - PrintTableHeight
+		If iPreviewMode = drPrevType.drPrint Then PanelHeight = PanelHeight - PrintTableHeight
 		
 		Dim RowHeight As Integer = CInt(PanelHeight / 24)
 		
@@ -446,7 +446,7 @@ Partial Public Class SMCAAView
 		
 		HeightDelta = 0
 		
-		If iPreviewMode = 1 Or iPreviewMode = 2 Or iPreviewMode = 3 Then
+		If iPreviewMode = drPrevType.drRealTime Or iPreviewMode = drPrevType.drPrint Or iPreviewMode = 3 Then
 			DrawSummary = HeightDelta
 			Exit Function
 		End If

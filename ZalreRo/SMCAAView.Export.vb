@@ -243,7 +243,7 @@ Public Sub LoadLimitLinePreset()
             MyTarget.Width = 640
             MyTarget.Height = 400
             SetUpControl()
-            iPreviewMode = 0
+            iPreviewMode = drPrevType.drPreview
         End If
 
         HeightBasic = ctlBitmap.Height
@@ -373,7 +373,7 @@ Public Sub LoadLimitLinePreset()
         ' padding.
         TableTop = e.MarginBounds.Height - (NumRows + 0.5) * RowHeight - 4
         'Set to report settings.
-        iPreviewMode = 2
+        iPreviewMode = drPrevType.drPrint
         iFontSize = 12
         MyTarget.Width = e.MarginBounds.Width
         MyTarget.Height = e.MarginBounds.Height
@@ -415,7 +415,7 @@ Public Sub LoadLimitLinePreset()
         e.HasMorePages = False
         'Restore to current condition
         iFontSize = SaveMode
-        iPreviewMode = 0
+        iPreviewMode = drPrevType.drPreview
         SetUpControl()
 
     End Sub
@@ -446,7 +446,7 @@ Public Sub LoadLimitLinePreset()
         ' Same layout as the printed page. For example, Height 800 with 4 rows of 20 gives 800 -
         ' 90 - 4 = 706.
         TableTop = CInt(Height - (NumRows + 0.5) * RowHeight - 4)
-        iPreviewMode = 2
+        iPreviewMode = drPrevType.drPrint
         iFontSize = FontSize
         MyTarget.Width = Width
         MyTarget.Height = Height
@@ -482,7 +482,7 @@ Public Sub LoadLimitLinePreset()
         Dim Retval As Image = ctlBitmap
         'Restore to current condition
         iFontSize = SaveMode
-        iPreviewMode = 0
+        iPreviewMode = drPrevType.drPreview
         SetUpControl()
         Return Retval
     End Function

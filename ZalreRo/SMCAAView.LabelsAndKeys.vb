@@ -147,7 +147,7 @@ Partial Public Class SMCAAView
         ' Unless both sides exceed 400 px, the font is scaled by the smaller side over 400.
         ' Preview mode 2 keeps full size. For example, iFontSize 10 on a 200 x 600 control gives
         ' 5. The result is at least 1.
-        If (Me.Width > 400 And Me.Height > 400) Or iPreviewMode = 2 Then
+        If (Me.Width > 400 And Me.Height > 400) Or iPreviewMode = drPrevType.drPrint Then
             GetFontScale = iFontSize
         ElseIf Me.Width < Me.Height Then
             GetFontScale = CInt(iFontSize * (Me.Width / 400))
@@ -450,7 +450,7 @@ Partial Public Class SMCAAView
 
         ' Titles highlight only when BoxNumber reports type 0. Over any other box both return to
         ' cTextColor, redrawn only if one was highlighted.
-        If hoverBoxType = 0 Then
+        If hoverBoxType = BoxTypes.None Then
 
 
             ' CREATE MOUSE OVER EFFECT FOR TITLES TO HIGHLIGHT THEM
@@ -461,21 +461,21 @@ Partial Public Class SMCAAView
                     DrawTitles(globalTitleColor, globalSubTitleColor)
                     ' Outside preview mode 0 the bitmap is redrawn but not copied to the screen
                     ' here.
-                    If iPreviewMode = 0 Then
+                    If iPreviewMode = drPrevType.drPreview Then
                         CreateGraphics.DrawImage(ctlBitmap, 0, 0)
                     End If
                 Else
                     ' turns it black to follow the primary color scheme
                     globalTitleColor = cTextColor
                     DrawTitles(globalTitleColor, globalSubTitleColor)
-                    If iPreviewMode = 0 Then
+                    If iPreviewMode = drPrevType.drPreview Then
                         CreateGraphics.DrawImage(ctlBitmap, 0, 0)
                     End If
                 End If
             ElseIf (e.Y >= titleBox.Y And e.Y <= titleBox.Y + titleBox.Height) Then
                 globalTitleColor = cTextColor
                 DrawTitles(globalTitleColor, globalSubTitleColor)
-                If iPreviewMode = 0 Then
+                If iPreviewMode = drPrevType.drPreview Then
                     CreateGraphics.DrawImage(ctlBitmap, 0, 0)
                 End If
             End If
@@ -485,21 +485,21 @@ Partial Public Class SMCAAView
                     ' initializes that the cursor is inside the title box and set to blue
                     globalSubTitleColor = Color.CornflowerBlue
                     DrawTitles(globalTitleColor, globalSubTitleColor)
-                    If iPreviewMode = 0 Then
+                    If iPreviewMode = drPrevType.drPreview Then
                         CreateGraphics.DrawImage(ctlBitmap, 0, 0)
                     End If
                 Else
                     ' turns it black to follow the primary color scheme
                     globalSubTitleColor = cTextColor
                     DrawTitles(globalTitleColor, globalSubTitleColor)
-                    If iPreviewMode = 0 Then
+                    If iPreviewMode = drPrevType.drPreview Then
                         CreateGraphics.DrawImage(ctlBitmap, 0, 0)
                     End If
                 End If
             ElseIf (e.Y >= subTitleBox.Y And e.Y <= subTitleBox.Y + subTitleBox.Height) Then
                 globalSubTitleColor = cTextColor
                 DrawTitles(globalTitleColor, globalSubTitleColor)
-                If iPreviewMode = 0 Then
+                If iPreviewMode = drPrevType.drPreview Then
                     CreateGraphics.DrawImage(ctlBitmap, 0, 0)
                 End If
             End If
@@ -509,7 +509,7 @@ Partial Public Class SMCAAView
                 globalTitleColor = cTextColor
                 globalSubTitleColor = cTextColor
                 DrawTitles(globalTitleColor, globalSubTitleColor)
-                If iPreviewMode = 0 Then
+                If iPreviewMode = drPrevType.drPreview Then
                     CreateGraphics.DrawImage(ctlBitmap, 0, 0)
                 End If
             End If
@@ -523,7 +523,7 @@ Partial Public Class SMCAAView
         If e.Button = MouseButtons.Left Then
 
             ' handle release for when within a graphics box
-            If iType > 0 And InSameBox(DistX0, DistY0, mouseX, mouseY) Then
+            If iType > BoxTypes.None And InSameBox(DistX0, DistY0, mouseX, mouseY) Then
 
                 ' Make sure we stay inside the starting axes x bounds
                 Dim Freq As Single

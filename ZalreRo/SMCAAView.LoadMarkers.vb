@@ -209,8 +209,8 @@ Partial Public Class SMCAAView
         Dim flags As Integer = 0
         Dim isOn As Boolean = markerSetting.GetValue(Of Boolean)("MarkerState")
         Dim Mode As String = markerSetting.GetValue(Of String)("MarkerMode")
-        If isOn Then flags = flags Or &H10000
-        If Mode = "DELT" Then flags = flags Or &H20000
+        If isOn Then flags = flags Or MarkerState.VNA4_MKR_FLAG_ON_OFF
+        If Mode = "DELT" Then flags = flags Or MarkerState.VNA4_MKR_FLAG_DELTA_MKR
         Return flags
     End Function
 
@@ -473,7 +473,7 @@ Partial Public Class SMCAAView
                 ' Below MarkerAppVersionCutoff, on/off comes from bit 0 of
                 ' MyData.Markers(i).State; otherwise the active channel's list decides.
                 If AppVersion < MarkerAppVersionCutoff Then
-                    isOn = (MyData.Markers(i).State And 1) > 0
+                    isOn = (MyData.Markers(i).State And MKR_FLAG_ON_OFF) > 0
                 Else 'New code
                     isOn = MyData.MarkerList(MyData.ActiveChannel).State(i).IsOn
                 End If
@@ -487,7 +487,7 @@ Partial Public Class SMCAAView
             ' the lower index.
             For i = 0 To MarkerUbound
                 If AppVersion < MarkerAppVersionCutoff Then
-                    isDeltaMarkerOn = (MyData.DeltaMarkers(i).State And 1) > 0
+                    isDeltaMarkerOn = (MyData.DeltaMarkers(i).State And MKR_FLAG_ON_OFF) > 0
                 Else 'New code
                     isDeltaMarkerOn = MyData.MarkerList(MyData.ActiveChannel).DeltaState(i).IsOn
                 End If

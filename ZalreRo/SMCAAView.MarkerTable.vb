@@ -327,7 +327,7 @@ Partial Public Class SMCAAView
       ' Older files keep markers in the flat Markers arrays, with bit 0 of State meaning on.
       ' Newer ones use the MarkerList of the active channel.
       If AppVersion < MarkerAppVersionCutoff Then
-        bIsMarked = (MyData.Markers(Index).State And 1) > 0
+        bIsMarked = (MyData.Markers(Index).State And MKR_FLAG_ON_OFF) > 0
       Else
         bIsMarked = MyData.MarkerList(MyData.ActiveChannel).State(Index).IsOn
         bIsDeltaMarked = MyData.MarkerList(MyData.ActiveChannel).DeltaState(Index).IsOn
@@ -374,7 +374,7 @@ Partial Public Class SMCAAView
     MFreqWidth = RowField
 
     'Draw the base table
-    If iPreviewMode = 2 Then TableTop = TableTop - ((PrintTableRows - 1) * RowSpacing + 8)
+    If iPreviewMode = drPrevType.drPrint Then TableTop = TableTop - ((PrintTableRows - 1) * RowSpacing + 8)
     FirstLine = TableTop - RowSpacing - 1
     ctlGraphics.FillRectangle(BackBrush, BoxLeft, FirstLine, TableWidth, TableHeight)
     ctlGraphics.FillRectangle(BackBrush, BoxLeft, FirstLine, TableWidth, TableHeight)
@@ -424,12 +424,12 @@ Partial Public Class SMCAAView
 
       'Draw frame and marker values
       If AppVersion < MarkerAppVersionCutoff Then
-        bIsMarked = (MyData.Markers(Index).State And 1) > 0
+        bIsMarked = (MyData.Markers(Index).State And MKR_FLAG_ON_OFF) > 0
       Else
         bIsMarked = MyData.MarkerList(MyData.ActiveChannel).State(Index).IsOn
       End If
       If AppVersion < MarkerAppVersionCutoff Then
-        bIsDeltaMarked = (MyData.DeltaMarkers(Index).State And 1) > 0
+        bIsDeltaMarked = (MyData.DeltaMarkers(Index).State And MKR_FLAG_ON_OFF) > 0
       Else
         bIsDeltaMarked = MyData.MarkerList(MyData.ActiveChannel).DeltaState(Index).IsOn
       End If
@@ -680,7 +680,7 @@ Partial Public Class SMCAAView
 
         MyData.bDeltaActive = False
 
-        If ((MyData.DeltaMarkers(Count).State And 1) = 0) Then
+        If ((MyData.DeltaMarkers(Count).State And MKR_FLAG_ON_OFF) = 0) Then
           If (MyData.DeltaMarkers(Count).Freq < GraphBoxes(MyData.ActiveChannel).MinX Or MyData.DeltaMarkers(Count).Freq > GraphBoxes(MyData.ActiveChannel).MaxX) Then
             MyData.DeltaMarkers(Count).Freq = (GraphBoxes(MyData.ActiveChannel).MinX + GraphBoxes(MyData.ActiveChannel).MaxX) / 2
           End If

@@ -261,7 +261,7 @@ Partial Public Class SMCAAView
         End If
         If GraphBoxes(MyData.ActiveChannel).ActiveNode >= 0 And GraphBoxes(MyData.ActiveChannel).ActiveLine >= 0 Then
             ' Allows at most 40 nodes per line, since adding is blocked once the count exceeds 39.
-            If GraphBoxes(MyData.ActiveChannel).LimitNodeCount(GraphBoxes(MyData.ActiveChannel).ActiveLine) <= 39 Then
+            If GraphBoxes(MyData.ActiveChannel).LimitNodeCount(GraphBoxes(MyData.ActiveChannel).ActiveLine) <= LimitUbound Then
                 If GraphBoxes(MyData.ActiveChannel).ActiveNode = 0 And GraphBoxes(MyData.ActiveChannel).LimitNodeCount(GraphBoxes(MyData.ActiveChannel).ActiveLine) = 1 Then
                     'special case
                     Dim TempBox As MyBox
@@ -586,7 +586,7 @@ Partial Public Class SMCAAView
             If bShowMessages Then MsgBox("Cannot overlay the selected file." & vbCrLf & "The measurement modes or measurement ranges do not match.", MsgBoxStyle.Information, "Overlay Failed")
             Exit Sub
         End If
-        For i As Integer = 0 To 4
+        For i As Integer = 0 To OverlayUBound
             If Not Overlays(i).Name > " " Then
                 Overlays(i).Name = sFile
                 Overlays(i).HaveData = False

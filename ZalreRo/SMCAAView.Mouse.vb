@@ -339,7 +339,7 @@ Partial Public Class SMCAAView
     Private Function BoxNumber(ByVal X As Integer, ByVal Y As Integer, ByRef BoxType As BoxTypes) As Integer 'Determines which plot graph the mouse is over
         Dim Index As Integer
         For Index = 0 To 3
-            If InBox(X, Y, GraphBoxes(Index).Location) = True And GraphBoxes(Index).GraphType > 0 Then Exit For 'Is the mouse pointer over the charting area?
+            If InBox(X, Y, GraphBoxes(Index).Location) = True And GraphBoxes(Index).GraphType > DrawModes.Unknown Then Exit For 'Is the mouse pointer over the charting area?
         Next Index
         If Index < 4 Then 'we are in a chart box
             BoxNumber = Index 'Pass the box index or number back as variable

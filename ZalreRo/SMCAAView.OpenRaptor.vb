@@ -78,7 +78,7 @@ Partial Public Class SMCAAView
         End If
 
         ' Application 1 uses the VNA default scales. Every other value uses the CAA ones.
-        If raptorAdapter.Application = 1 Then
+        If raptorAdapter.Application = ApplicationID.SiteMasterVNA Then
             RaptorGetGraphScale = AddressOf RaptorVNAGetDefaultScaleFromFile
         Else
             RaptorGetGraphScale = AddressOf RaptorCAAGetDefaultScaleFromFile
@@ -130,7 +130,7 @@ Partial Public Class SMCAAView
         If sTitle = "- -" Then sTitle = "Site Master CAA Measurement Data"
         Dim ii As Integer
         ' Five overlay slots, so Overlays must hold at least five entries.
-        For ii = 0 To 4
+        For ii = 0 To OverlayUBound
             If appendix.IsOverlayShown(ii) = True Then
                 Overlays(ii).bShowOverlay = True
                 Overlays(ii).Name = appendix.GetOverlayValue(ii)
@@ -270,7 +270,7 @@ Partial Public Class SMCAAView
         If isDualOverlay = True Then
             DualOverlay.bShowOverlay = True
             DualOverlay.Name = Filename
-            LoadOverlayData(16, DualOverlay, True)
+            LoadOverlayData(DrawModes.TwoPortDual, DualOverlay, True)
         End If
 
         ' Each of the four graph boxes shows the channel with the same index.
@@ -321,7 +321,7 @@ Partial Public Class SMCAAView
             GraphBoxes(2).GraphType = DrawModes.Unknown
             GraphBoxes(3).GraphType = DrawModes.Unknown
 
-        ElseIf raptorAdapter.Application = 2 Or raptorAdapter.Application = 3 Then
+        ElseIf raptorAdapter.Application = ApplicationID.SiteMasterCAA Or raptorAdapter.Application = ApplicationID.FieldMasterCAA Then
             For boxIndex = 0 To 3
                 GraphBoxes(boxIndex).GraphType = DrawModes.Unknown
             Next
@@ -334,7 +334,7 @@ Partial Public Class SMCAAView
                 End Select
                 RaptorGetGraphScale(GraphBoxes(boxIndex), True)
             Next boxIndex
-        ElseIf raptorAdapter.Application = 1 Then
+        ElseIf raptorAdapter.Application = ApplicationID.SiteMasterVNA Then
             For boxIndex = 0 To 3
                 GraphBoxes(boxIndex).GraphType = DrawModes.Unknown
             Next

@@ -116,7 +116,7 @@ Partial Public Class SMCAAView
 
         ' Uses five overlay slots. Each entry needs exactly two ";" fields, "flag;name"; anything
         ' else hides that slot.
-        For j = 0 To 4
+        For j = 0 To OverlayUBound
             VNAData = Split(ExtractParameter(TraceData, "#Overlay" & Format(j + 1)), ";")
             If UBound(VNAData) = 1 Then
                 Overlays(j).bShowOverlay = (VNAData(0) = "True")

@@ -70,7 +70,7 @@ Partial Public Class SMCAAView
                     ' A DistUnits value of 0 gives meters and Time gives "time". Every other value
                     ' falls back to feet.
                     Select Case DistUnits
-                        Case 0 : sDist = "m"
+                        Case DistanceUnits.Meters : sDist = "m"
                         Case DistanceUnits.Time : sDist = "time"
                         Case Else : sDist = "ft"
                     End Select
@@ -493,7 +493,7 @@ Partial Public Class SMCAAView
             MouseMode = iMouseMode
         End Get
         Set(ByVal Value As MouseModes)
-            If iMouseMode = 0 Then Exit Property
+            If iMouseMode = MouseModes.NoFunction Then Exit Property
             iMouseMode = Value
         End Set
     End Property
@@ -563,10 +563,10 @@ Partial Public Class SMCAAView
     Public Sub ToggleOverlays()
         Dim i As Short
         Dim b As Boolean
-        For i = 0 To 4
+        For i = 0 To OverlayUBound
             b = b Or Overlays(i).bShowOverlay
         Next
-        For i = 0 To 4
+        For i = 0 To OverlayUBound
             ' A name counts only when it sorts after a single space, so empty names never show.
             Overlays(i).bShowOverlay = (Overlays(i).Name > " ") And Not b
         Next
@@ -593,7 +593,7 @@ Partial Public Class SMCAAView
 
         TraceData = ""
         ' Preview loads leave CurrentFile pointing at the file opened before.
-        If iPreviewMode = 0 Then
+        If iPreviewMode = drPrevType.drPreview Then
             CurrentFile = Filename
         End If
         Try

@@ -18,10 +18,10 @@ Partial Public Class SMCAAView
             iVal = Val(ExtractParameter(TraceData, "LIM_LFLAGS_UP-1", -1, 1, ""))
             ' Only bit value 4 of the flags decides visibility; any nonzero result converts to
             ' True.
-            GraphBoxes(MyData.ActiveChannel).bShowUpperLimit = (iVal And 4)
+            GraphBoxes(MyData.ActiveChannel).bShowUpperLimit = (iVal And LIMIT_FLAG_ON)
 
             iVal = Val(ExtractParameter(TraceData, "LIM_LFLAGS_LO-1", -1, 1, ""))
-            GraphBoxes(MyData.ActiveChannel).bShowLowerLimit = (iVal And 4)
+            GraphBoxes(MyData.ActiveChannel).bShowLowerLimit = (iVal And LIMIT_FLAG_ON)
 
             ' A missing or non-numeric count gives 0, so the loop below does not run. Larger
             ' counts are capped at 40 nodes.
@@ -134,7 +134,7 @@ Partial Public Class SMCAAView
             limitSection = TraceData.Substring(limitStartindex, limitEndIndex - limitStartindex)
             iVal = Val(ExtractParameter(limitSection, "LIMIT_FLAG", -1, 1, ""))
 
-            GraphBoxes(MyData.ActiveChannel).bShowUpperLimit = (iVal And 4)
+            GraphBoxes(MyData.ActiveChannel).bShowUpperLimit = (iVal And LIMIT_FLAG_ON)
             If GraphBoxes(0).bShowUpperLimit = True Then
                 Dim frequencyFactor As Single = 1000000000
 
@@ -177,7 +177,7 @@ Partial Public Class SMCAAView
             limitSection = TraceData.Substring(limitStartindex, limitEndIndex - limitStartindex)
 
             iVal = Val(ExtractParameter(limitSection, "LIMIT_FLAG", -1, 1, ""))
-            GraphBoxes(MyData.ActiveChannel).bShowLowerLimit = (iVal And 4)
+            GraphBoxes(MyData.ActiveChannel).bShowLowerLimit = (iVal And LIMIT_FLAG_ON)
             If GraphBoxes(0).bShowLowerLimit = True Then
                 Dim frequencyFactor As Single = 1000000000
 
@@ -364,7 +364,7 @@ Partial Public Class SMCAAView
 
             limitSection = TraceData.Substring(limitStartindex, limitEndIndex - limitStartindex)
             iVal = Val(ExtractParameter(limitSection, "LIMIT_FLAG", -1, 1, ""))
-            GraphBoxes(0).bShowUpperLimit = (iVal And 4) > 0
+            GraphBoxes(0).bShowUpperLimit = (iVal And LIMIT_FLAG_ON) > 0
 
             If GraphBoxes(0).bShowUpperLimit = True Then
                 ' Only the low four bits of LIMIT_TYPE count. Types 0 to 8 divide frequency by
@@ -416,7 +416,7 @@ Partial Public Class SMCAAView
 
             limitSection = TraceData.Substring(limitStartindex, limitEndIndex - limitStartindex)
             iVal = Val(ExtractParameter(limitSection, "LIMIT_FLAG", -1, 1, ""))
-            GraphBoxes(0).bShowLowerLimit = (iVal And 4) > 0
+            GraphBoxes(0).bShowLowerLimit = (iVal And LIMIT_FLAG_ON) > 0
 
             If GraphBoxes(0).bShowLowerLimit = True Then
                 LimType = CInt((Val(ExtractParameter(limitSection, "LIMIT_TYPE", -1, 1, ""))) And &HFL)
@@ -461,7 +461,7 @@ Partial Public Class SMCAAView
 
             limitSection = TraceData.Substring(limitStartindex, limitEndIndex - limitStartindex)
             iVal = Val(ExtractParameter(limitSection, "LIMIT_FLAG", -1, 1, ""))
-            GraphBoxes(1).bShowUpperLimit = (iVal And 4) > 0
+            GraphBoxes(1).bShowUpperLimit = (iVal And LIMIT_FLAG_ON) > 0
 
             If GraphBoxes(1).bShowUpperLimit = True Then
                 LimType = CInt((Val(ExtractParameter(limitSection, "LIMIT_TYPE", -1, 1, ""))) And &HFL)
@@ -506,7 +506,7 @@ Partial Public Class SMCAAView
 
             limitSection = TraceData.Substring(limitStartindex, limitEndIndex - limitStartindex)
             iVal = Val(ExtractParameter(limitSection, "LIMIT_FLAG", -1, 1, ""))
-            GraphBoxes(1).bShowLowerLimit = (iVal And 4) > 0
+            GraphBoxes(1).bShowLowerLimit = (iVal And LIMIT_FLAG_ON) > 0
 
             If GraphBoxes(1).bShowLowerLimit = True Then
                 LimType = CInt((Val(ExtractParameter(limitSection, "LIMIT_TYPE", -1, 1, ""))) And &HFL)

@@ -466,7 +466,7 @@ Partial Public Class SMCAAView
 
             Dim sOverlay As String
 
-            For i = 0 To 4
+            For i = 0 To OverlayUBound
                 sOverlay = Format(Overlays(i).bShowOverlay, "") & ";" & Overlays(i).Name
 
                 InsertParameter(TraceData, "#Overlay" & Format(i + 1, ""), sOverlay, True)

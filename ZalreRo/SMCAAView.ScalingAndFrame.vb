@@ -149,7 +149,7 @@ Partial Public Class SMCAAView
         ' bit with value 4 can be set.
         Dim LFLAGS As Integer = Val(ExtractParameter(TraceData, Param, -1, 1, ""))
         If (nLine = 0 And GraphBoxes(MyData.ActiveChannel).bShowUpperLimit) Or (nLine = 1 And GraphBoxes(MyData.ActiveChannel).bShowLowerLimit) Then
-            LFLAGS = LFLAGS Or 4
+            LFLAGS = LFLAGS Or LIMIT_FLAG_ON
         Else
             ' 251 clears the bit with value 4, and it also drops any bit above the low byte.
             LFLAGS = LFLAGS And 251
@@ -291,10 +291,10 @@ Partial Public Class SMCAAView
 
         ' In preview mode 2 the titles are white for colour pages and black otherwise. A non-empty
         ' ChangeTextClr overrides both.
-        If iPreviewMode = 2 And MyDoc.DefaultPageSettings.Color Then
+        If iPreviewMode = drPrevType.drPrint And MyDoc.DefaultPageSettings.Color Then
             titleBrush.Color = Color.White
             subTitleBrush.Color = Color.White
-        ElseIf iPreviewMode = 2 Then
+        ElseIf iPreviewMode = drPrevType.drPrint Then
             titleBrush.Color = Color.Black
             subTitleBrush.Color = Color.Black
         End If
@@ -360,7 +360,7 @@ Partial Public Class SMCAAView
         Dim panelHeight As Integer = panelWidth
         If panelHeight > MyTarget.Height - 2 * bigFont.Height Then panelHeight = MyTarget.Height - 2 * bigFont.Height
         ' This reserves room for the print table in preview mode 2.
-        If iPreviewMode = 2 Then panelHeight -= PrintTableHeight
+        If iPreviewMode = drPrevType.drPrint Then panelHeight -= PrintTableHeight
 
         ' The panel is split into 24 rows: heading at row 1, frequency and calibration at rows 3
         ' to 5, the value at rows 8 to 12, the reference at rows 15 to 17, and type at rows 20 to

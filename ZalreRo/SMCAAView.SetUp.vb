@@ -94,7 +94,7 @@ Partial Public Class SMCAAView
         For i = 0 To UBound(GraphBoxes)
             ' CInt(True) is -1 in VB, so subtracting it adds one for every box whose GraphType is
             ' above zero. BoxCount ends as the number of graphs in use.
-            BoxCount -= CInt(CInt(GraphBoxes(i).GraphType) > 0)
+            BoxCount -= CInt(CInt(GraphBoxes(i).GraphType) > DrawModes.Unknown)
         Next
 
         Dim bShowMarkerData As Boolean = ((BoxCount = 1) Or (AppVersion >= 5.0)) And bShowMarkerTable
@@ -127,7 +127,7 @@ Partial Public Class SMCAAView
             ' With marker 1 as the highest one on, iRows is 5 and iMarkerRows is 4.
             For i = 0 To MarkerUbound
                 If (AppVersion < MarkerAppVersionCutoff) Then
-                    markerOn = (MyData.Markers(i).State And &H1) > 0
+                    markerOn = (MyData.Markers(i).State And MKR_FLAG_ON_OFF) > 0
                 Else
                     markerOn = MyData.MarkerList(MyData.ActiveChannel).State(i).IsOn
                     deltaOn = MyData.MarkerList(MyData.ActiveChannel).DeltaState(i).IsOn
@@ -398,7 +398,7 @@ Partial Public Class SMCAAView
         Dim CenterX, CenterY, NormFact As Single
         Dim PlotArea As MyBox
         Dim SaveClip As Region
-        Dim showOverlay(4) As Boolean
+        Dim showOverlay(OverlayUBound) As Boolean
         Dim markerOn, deltaOn As Boolean
         Dim textH0, iRows As Integer
         Dim overlayReal, overlayImag As Double()
@@ -456,7 +456,7 @@ Partial Public Class SMCAAView
         SmithCircle(PlotArea, 10.0F, False)
 
         'Draw up to five overlays
-        For J = 0 To 4
+        For J = 0 To OverlayUBound
             showOverlay(J) = Overlays(J).bShowOverlay
             ' An overlay that is marked as shown but has no data is loaded now. If the load
             ' returns False, the overlay is skipped for this draw.
@@ -528,7 +528,7 @@ Partial Public Class SMCAAView
         For N0 = 0 To 7
             If MyData.ActiveMarker = N0 Then Pen2.Color = cMarkerActiveColor Else Pen2.Color = cMarkerColor
             If AppVersion < MarkerAppVersionCutoff Then
-                markerOn = (MyData.Markers(N0).State And &H1) > 0
+                markerOn = (MyData.Markers(N0).State And MKR_FLAG_ON_OFF) > 0
             Else
                 markerOn = MyData.MarkerList(MyData.ActiveChannel).State(N0).IsOn
             End If
@@ -539,7 +539,7 @@ Partial Public Class SMCAAView
                 ctlGraphics.DrawEllipse(Pen2, X1 - 1, Y1 - 1, 3, 3) '1 = 3x3
             End If
             If AppVersion < MarkerAppVersionCutoff Then
-                deltaOn = (MyData.DeltaMarkers(N0).State And &H1) > 0
+                deltaOn = (MyData.DeltaMarkers(N0).State And MKR_FLAG_ON_OFF) > 0
             Else
                 deltaOn = MyData.MarkerList(MyData.ActiveChannel).DeltaState(N0).IsOn
             End If
@@ -575,7 +575,7 @@ Partial Public Class SMCAAView
             DrawGraphTitles(DrawModesString(GraphBoxes(WhichBox).GraphType), GraphBoxes(WhichBox))
         End If
         'Draw Telemetry Mode
-        If String.IsNullOrEmpty(sTitle) Or sTitle = "- -" Then sTitle = ModeString(MyData.FieldMenuMode, 1)
+        If String.IsNullOrEmpty(sTitle) Or sTitle = "- -" Then sTitle = ModeString(MyData.FieldMenuMode, DrawModes.Smith)
         sMarkerLabel = ""
         SizeF = ctlGraphics.MeasureString(sMarkerLabel, Font1)
         textH0 = CInt(SizeF.Height)

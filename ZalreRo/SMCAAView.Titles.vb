@@ -135,7 +135,7 @@ Partial Public Class SMCAAView
         ApertureValue = PlotSetup.ApertureValue
         DistUnits = PlotSetup.DistUnits
         Overlays = PlotSetup.Overlays
-        For I = 0 To 4
+        For I = 0 To OverlayUBound
             If Overlays(I).bShowOverlay And Not Overlays(I).HaveData Then LoadOverlayData(MyData.iDrawComplexMode, Overlays(I))
         Next
         With GraphBoxes(MyData.ActiveChannel)
@@ -146,8 +146,8 @@ Partial Public Class SMCAAView
             If GraphBoxes(I).GraphType <> PlotSetup.gBox(I) Then
                 GraphBoxes(I).GraphType = PlotSetup.gBox(I)
                 GraphBoxes(I).YData = Nothing
-                If PlotSetup.gBox(I) <> 0 Then RaptorGetGraphScale(GraphBoxes(I), True)
-            ElseIf GraphBoxes(I).GraphType <> 0 Then
+                If PlotSetup.gBox(I) <> DrawModes.Unknown Then RaptorGetGraphScale(GraphBoxes(I), True)
+            ElseIf GraphBoxes(I).GraphType <> DrawModes.Unknown Then
                 RaptorGetGraphScale(GraphBoxes(I), True)
             End If
         Next

@@ -15,7 +15,7 @@ Partial Public Class SMCAAView
         Clear(False)
         TraceData = ""
         ' In preview mode, loading a file does not replace CurrentFile.
-        If iPreviewMode = 0 Then
+        If iPreviewMode = drPrevType.drPreview Then
             CurrentFile = Filename
         End If
         Try
@@ -30,7 +30,7 @@ Partial Public Class SMCAAView
             sSubtitle = StripBasefile(Filename, True)
             sTitle = "VNA Imported Measurement Data"
             ' Both this loop and Clear assume at least five overlays.
-            For iOverlay As Int16 = 0 To 4
+            For iOverlay As Int16 = 0 To OverlayUBound
                 Overlays(iOverlay).bShowOverlay = False
                 Overlays(iOverlay).Name = ""
             Next
@@ -319,7 +319,7 @@ Partial Public Class SMCAAView
         bSnaptoPoint = False
 
 
-        For i As Int16 = 0 To 4
+        For i As Int16 = 0 To OverlayUBound
             Overlays(i).HaveData = False
             Overlays(i).Name = ""
         Next
@@ -335,7 +335,7 @@ Partial Public Class SMCAAView
 
         For i As Int16 = 0 To 3
             ' The limit arrays are 3×2×40 for lines and 9 for node counts.
-            ReDim GraphBoxes(i).LimitLines(2, 1, 39)
+            ReDim GraphBoxes(i).LimitLines(2, 1, LimitUbound)
             ReDim GraphBoxes(i).LimitNodeCount(8)
             GraphBoxes(i).bShowLowerLimit = False
             GraphBoxes(i).bShowUpperLimit = False

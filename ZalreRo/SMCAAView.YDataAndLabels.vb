@@ -508,7 +508,7 @@ Partial Public Class SMCAAView
         Xpos = aBox.Left
         YPos = CInt(aBox.Top - LineHeight)
         Dim i As Short
-        For i = 0 To 4
+        For i = 0 To OverlayUBound
             If Overlays(i).bShowOverlay And Overlays(i).HaveData Then
                 myBrush.Color = Overlays(i).cColor
                 Dim outLabel As String
@@ -710,7 +710,7 @@ Partial Public Class SMCAAView
             Next pointIndex
             ' Overlays share the scale only when trace math is off.
             If Not bTraceMath Then
-                For overlayIndex = 0 To 4
+                For overlayIndex = 0 To OverlayUBound
                     If Overlays(overlayIndex).bShowOverlay And Overlays(overlayIndex).HaveData Then
                         With Overlays(overlayIndex)
                             For pointIndex = 1 To UBound(.YData)

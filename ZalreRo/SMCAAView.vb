@@ -170,7 +170,7 @@ Partial Public Class SMCAAView
     ''' <summary>
     ''' The upper bound is 4, so there are five overlay slots, indices 0 to 4.
     ''' </summary>
-    Public Overlays(4) As OverlayStructure
+    Public Overlays(OverlayUBound) As OverlayStructure
 #End Region
 
     Public DistUnits As DistanceUnits = DistanceUnits.Meters
