@@ -39,12 +39,12 @@ Partial Public Class SMCAAView
         ' from version 5 on, every type reads S11.
         If AppVersion < 5 Then
             If Is2Port(GType) And MyData.S21Valid Then
-                LoadYData(CInt(GType), MyData.S21Real, MyData.S21Img, GraphBoxes(WhichBox).YData, GraphBoxes(WhichBox).ZData, GraphBoxes(WhichBox), AppVersion)
+                LoadYData(GType, MyData.S21Real, MyData.S21Img, GraphBoxes(WhichBox).YData, GraphBoxes(WhichBox).ZData, GraphBoxes(WhichBox), AppVersion)
             Else
-                LoadYData(CInt(GType), MyData.S11Real, MyData.S11Img, GraphBoxes(WhichBox).YData, GraphBoxes(WhichBox).ZData, GraphBoxes(WhichBox), AppVersion)
+                LoadYData(GType, MyData.S11Real, MyData.S11Img, GraphBoxes(WhichBox).YData, GraphBoxes(WhichBox).ZData, GraphBoxes(WhichBox), AppVersion)
             End If
         Else
-            LoadYData(CInt(GType), MyData.S11Real, MyData.S11Img, GraphBoxes(WhichBox).YData, GraphBoxes(WhichBox).ZData, GraphBoxes(WhichBox), AppVersion)
+            LoadYData(GType, MyData.S11Real, MyData.S11Img, GraphBoxes(WhichBox).YData, GraphBoxes(WhichBox).ZData, GraphBoxes(WhichBox), AppVersion)
         End If
 
         gBox = GraphBoxes(WhichBox)
@@ -57,7 +57,7 @@ Partial Public Class SMCAAView
         ' Boxes under 20 pixels in either direction are not drawn at all.
         If plotArea.Height < 20 Or plotArea.Width < 20 Then GoTo 1 'Garbage in, garbage out. Just forget it.
         If bTraceMath = True Then
-            LoadOverlayData(CInt(GType), Overlays(0), False)
+            LoadOverlayData(GType, Overlays(0), False)
             ' 0 adds the overlay, 1 subtracts it from the trace, 2 subtracts the trace from it;
             ' any other mode leaves the trace unchanged. The overlay is read at the same index, so
             ' it needs at least as many points as the trace.
@@ -81,7 +81,7 @@ Partial Public Class SMCAAView
                 If showOverlay(overlayIndex) = True Then 'Load the data
                     ' The flag takes the load result, so an overlay that fails to load is not
                     ' drawn later.
-                    showOverlay(overlayIndex) = LoadOverlayData(CInt(GType), Overlays(overlayIndex), Overlays(overlayIndex).LogMag)
+                    showOverlay(overlayIndex) = LoadOverlayData(GType, Overlays(overlayIndex), Overlays(overlayIndex).LogMag)
                 End If
             Next overlayIndex
         End If
@@ -362,10 +362,8 @@ err_rho:
     ''' function returns 0.
     ''' </summary>
     Private Function RhoFromReturnLoss(ByVal returnLoss As Double) As Double
-        Dim rho As Double
         On Error GoTo Err_RH
-        rho = 10 ^ (returnLoss / 20)
-        Return rho
+        Return 10 ^ (returnLoss / 20)
         Resume
 Err_RH:
     End Function

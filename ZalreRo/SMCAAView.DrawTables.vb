@@ -474,7 +474,7 @@ Partial Public Class SMCAAView
 		
 		Dim Clen As Integer
 		
-		Clen = CInt(ctlBitmap.Width)
+		Clen = ctlBitmap.Width
 		
 		' Worked example: 5 lines give UBound 4, and Int(4 / 2 + 1.5) = 3, so the height is 3 text
 		' heights plus 6.

@@ -488,7 +488,7 @@ Public Sub LoadLimitLinePreset()
     End Function
 
     Private Sub menuCopy2Clip_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuCopy2Clip.Click
-        System.Windows.Forms.Clipboard.SetDataObject(CType(TraceData.ToString, Object))
+        System.Windows.Forms.Clipboard.SetDataObject(TraceData.ToString)
     End Sub
 
     Private Sub menuCopyBitmap_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuCopyBitmap.Click

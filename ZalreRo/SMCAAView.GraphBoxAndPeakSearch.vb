@@ -459,8 +459,7 @@ Partial Public Class SMCAAView
     End Sub
 
     Private Sub menuSaveDataFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuSaveDataFile.Click
-        Dim fileName = CurrentFileName
-        SaveFile(fileName)
+        SaveFile(CurrentFileName)
     End Sub
 
     Private Sub ReadMarkerLimitColors()

@@ -561,7 +561,7 @@ Partial Public Class SMCAAView
 
                 If MyData.ActiveMarker >= 0 And iType = BoxTypes.Linear Then
                     Dim YVal = GetYValue(ActiveBox, Freq, bSnaptoPoint)
-                    SetMarker2Freq(Freq, MyData.ActiveMarker, CInt(ActiveBox.GraphType), hoverBoxNum)
+                    SetMarker2Freq(Freq, MyData.ActiveMarker, ActiveBox.GraphType, hoverBoxNum)
                     SetUpControl()
 
                     Try

@@ -159,7 +159,7 @@ Partial Public Class SMCAAView
 
 
         DistUnits = CType(Val(ExtractParameter(TraceData, "DIST_UNITS")), DistanceUnits)
-        MyData.DistUnits = CType(DistUnits, DistanceUnits)
+        MyData.DistUnits = DistUnits
 
         DataObj.Span = CSng(rVal(ExtractParameter(TraceData, "SPAN")))
 
@@ -268,10 +268,10 @@ Partial Public Class SMCAAView
             ' maximum.
             CableLossMin = 1000000000
 
-            FileOpen(CInt(fileNumber), Filename, OpenMode.Input, OpenAccess.Default, OpenShare.Default)
+            FileOpen(fileNumber, Filename, OpenMode.Input, OpenAccess.Default, OpenShare.Default)
 
-            While EOF(CInt(fileNumber)) = False
-                s = LineInput(CInt(fileNumber))
+            While EOF(fileNumber) = False
+                s = LineInput(fileNumber)
 
 
                 If ExtractSuccess = True Then
@@ -287,7 +287,7 @@ Partial Public Class SMCAAView
                     End If
 
                     If InStr(s, "#") > 0 Then
-                        s = Strings.Left(s, CInt(InStr(s, "#") - 1))
+                        s = Strings.Left(s, InStr(s, "#") - 1)
                     End If
 
 
@@ -491,9 +491,9 @@ Partial Public Class SMCAAView
         If GraphBoxes(BoxCount).GraphType <> mode Then
             GraphBoxes(BoxCount).GraphType = mode
             If (mode <> DrawModes.DistRL) And (mode <> DrawModes.DistSWR) Then
-                LoadYData(CInt(GraphBoxes(BoxCount).GraphType), MyData.S11Real, MyData.S11Img, GraphBoxes(BoxCount).YData, GraphBoxes(BoxCount).ZData, GraphBoxes(BoxCount), AppVersion)
+                LoadYData(GraphBoxes(BoxCount).GraphType, MyData.S11Real, MyData.S11Img, GraphBoxes(BoxCount).YData, GraphBoxes(BoxCount).ZData, GraphBoxes(BoxCount), AppVersion)
             Else
-                LoadYData(CInt(GraphBoxes(BoxCount).GraphType), MyData.S11iRhoMag, MyData.S11Img, GraphBoxes(BoxCount).YData, GraphBoxes(BoxCount).ZData, GraphBoxes(BoxCount), AppVersion)
+                LoadYData(GraphBoxes(BoxCount).GraphType, MyData.S11iRhoMag, MyData.S11Img, GraphBoxes(BoxCount).YData, GraphBoxes(BoxCount).ZData, GraphBoxes(BoxCount), AppVersion)
             End If
 
             GetDefaultScaleFromFile(GraphBoxes(BoxCount), True)
@@ -515,9 +515,9 @@ Partial Public Class SMCAAView
         If GraphBoxes(BoxCount).GraphType <> mode Then
             GraphBoxes(BoxCount).GraphType = mode
             If (mode <> DrawModes.DistRL) And (mode <> DrawModes.DistSWR) Then
-                LoadYData(CInt(GraphBoxes(BoxCount).GraphType), MyData.S11Real, MyData.S11Img, GraphBoxes(BoxCount).YData, GraphBoxes(BoxCount).ZData, GraphBoxes(BoxCount), AppVersion)
+                LoadYData(GraphBoxes(BoxCount).GraphType, MyData.S11Real, MyData.S11Img, GraphBoxes(BoxCount).YData, GraphBoxes(BoxCount).ZData, GraphBoxes(BoxCount), AppVersion)
             Else
-                LoadYData(CInt(GraphBoxes(BoxCount).GraphType), MyData.S11iRhoMag, MyData.S11Img, GraphBoxes(BoxCount).YData, GraphBoxes(BoxCount).ZData, GraphBoxes(BoxCount), AppVersion)
+                LoadYData(GraphBoxes(BoxCount).GraphType, MyData.S11iRhoMag, MyData.S11Img, GraphBoxes(BoxCount).YData, GraphBoxes(BoxCount).ZData, GraphBoxes(BoxCount), AppVersion)
             End If
 
             RaptorGetGraphScale(GraphBoxes(0), True)

@@ -281,10 +281,7 @@ Partial Public Class SMCAAView
     End Function
 
     Function TraceInfo() As String
-        Dim ReturnInfo As String
-        ReturnInfo = RaptorTraceInfo()
-
-        Return ReturnInfo
+        Return RaptorTraceInfo()
     End Function
 
     Overloads Function HaveIChanged() As Boolean

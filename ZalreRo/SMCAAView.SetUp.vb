@@ -94,7 +94,7 @@ Partial Public Class SMCAAView
         For i = 0 To UBound(GraphBoxes)
             ' CInt(True) is -1 in VB, so subtracting it adds one for every box whose GraphType is
             ' above zero. BoxCount ends as the number of graphs in use.
-            BoxCount -= CInt(CInt(GraphBoxes(i).GraphType) > DrawModes.Unknown)
+            BoxCount -= CInt(GraphBoxes(i).GraphType > DrawModes.Unknown)
         Next
 
         Dim bShowMarkerData As Boolean = ((BoxCount = 1) Or (AppVersion >= 5.0)) And bShowMarkerTable
