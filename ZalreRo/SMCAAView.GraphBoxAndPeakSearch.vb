@@ -143,7 +143,7 @@ Partial Public Class SMCAAView
                     ' displayed units before being added. The time-to-distance factor then scales
                     ' the whole sum.
                     deltaValue = ConvertBackTextEntryScaleFreq(CDbl(txtMarkerEntry.Text), MyData.iDrawComplexMode, lblUnits.Text, 3)
-                    markerEntryKeypress = False 'VA-879
+                    markerEntryKeypress = False
                     sng = MyData.Markers(0).Freq + deltaValue
                     sng = sng * factor
                 Else
@@ -436,7 +436,7 @@ Partial Public Class SMCAAView
         TurnMarkerOn(iMarker)
         ' A between-marker search also switches on both bounding markers.
         If boolBtwnMarkers Then
-            'If the user has selected GB New Peak Searches, changed for JIRA-183
+            'If the user has selected GB New Peak Searches
             TurnMarkerOn(iMarkerA)
             TurnMarkerOn(iMarkerB)
         End If

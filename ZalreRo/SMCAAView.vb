@@ -35,7 +35,7 @@ Partial Public Class SMCAAView
     Dim bSmoothingScroll As Boolean = False
     Dim bWeightAverage As Boolean = False
 
-    Dim bExportMag2 As Boolean = True                                 'F01 Support for common file format for internal use.
+    Dim bExportMag2 As Boolean = True                                 'Support for common file format for internal use.
 
     Friend WithEvents menuEditTowerName As System.Windows.Forms.MenuItem
     Friend WithEvents menuSaveDataFile As System.Windows.Forms.MenuItem
@@ -118,7 +118,7 @@ Partial Public Class SMCAAView
     Public cMarkerActiveColor As Color = Color.FromArgb(255, 0, 0)
 
     Public MFreqLeft As Integer = 0
-    Public MDeltaLeft As Integer = 0                    'SPH012
+    Public MDeltaLeft As Integer = 0
     Public MFreqTop As Integer = 0
     Public MFreqRH As Integer = 0
     Public MFreqWidth As Integer = 0
@@ -175,7 +175,7 @@ Partial Public Class SMCAAView
 
     Public DistUnits As DistanceUnits = DistanceUnits.Meters
 
-    Public Exports2pRI As Boolean = True        'F03 Introduce Convert Flag for future use.
+    Public Exports2pRI As Boolean = True        'Introduce Convert Flag for future use.
 
     Dim bShowMessages As Boolean = True
     Public IsSPHVnaMode As Boolean = False
