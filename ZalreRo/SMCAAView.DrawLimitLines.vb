@@ -14,7 +14,7 @@ Partial Public Class SMCAAView
         Dim i As Integer
         Dim j As Integer
         Dim iRow As Short
-        Dim bMarkerOn As Boolean
+        Dim bUpper As Boolean
         Dim bDelta As Boolean
         Dim tFont As System.Drawing.Font
         Dim tWidth As Int32
@@ -45,18 +45,18 @@ Partial Public Class SMCAAView
 
         ' Row pitch is text height plus 6 pixels, e.g. 14 + 6 = 20.
         i = ctlGraphics.MeasureString("Hy", tFont).Height + 6
-        bMarkerOn = False
+        bUpper = False
         bDelta = False
         iMarkerRows = 0
         For j = 0 To MarkerUbound
             If AppVersion < MarkerAppVersionCutoff Then
-                bMarkerOn = (MyData.Markers(j).State And MKR_FLAG_ON_OFF) > 0
+                bUpper = (MyData.Markers(j).State And MKR_FLAG_ON_OFF) > 0
             Else
-                bMarkerOn = MyData.MarkerList(MyData.ActiveChannel).State(j).IsOn
+                bUpper = MyData.MarkerList(MyData.ActiveChannel).State(j).IsOn
                 bDelta = MyData.MarkerList(MyData.ActiveChannel).DeltaState(j).IsOn
             End If
             ' Older versions leave bDelta False, so only the main marker state counts there.
-            If bMarkerOn Or bDelta Then iMarkerRows = j + 1
+            If bUpper Or bDelta Then iMarkerRows = j + 1
         Next j
         ' Rows run up to the highest marker that is on, plus one more, capped at 8. With markers 0
         ' and 2 on this gives 4 rows, and with 20-pixel rows the table top is Height - 85.
@@ -185,11 +185,11 @@ Partial Public Class SMCAAView
                         MyData.bDeltaActive = True
                     End If
                     If AppVersion < MarkerAppVersionCutoff Then
-                        bMarkerOn = (MyData.Markers(iRow).State And MKR_FLAG_ON_OFF) = 0
+                        bUpper = (MyData.Markers(iRow).State And MKR_FLAG_ON_OFF) = 0
                     Else
-                        bMarkerOn = MyData.MarkerList(MyData.ActiveChannel).State(iRow).IsOn
+                        bUpper = MyData.MarkerList(MyData.ActiveChannel).State(iRow).IsOn
                     End If
-                    If bMarkerOn Then
+                    If bUpper Then
                         If AppVersion < MarkerAppVersionCutoff Then
                             ' Older versions keep the on flag in bit 0; the &HFFFE mask clears
                             ' only that bit of the delta state.
