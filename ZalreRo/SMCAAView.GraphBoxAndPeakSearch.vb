@@ -648,4 +648,4 @@ Partial Public Class SMCAAView
 
 #End Region
 
-End Class 'End Class NORROLIOView
+End Class 'End Class SMCAAView
