@@ -253,13 +253,13 @@ Partial Public Class IXREMEXView
         Dim XMul As Double
         Dim XAdd As Double
         If XZero Then
-            XMul = GraphBox.Width / MaxX
+            XMul = (GraphBox.Width - 2) / MaxX
             XAdd = 0
         Else
-            XMul = GraphBox.Width / (MaxX - MinX)
+            XMul = (GraphBox.Width - 2) / (MaxX - MinX)
             XAdd = -MinX * XMul
         End If
-        InverseX = (XValue - XAdd) / XMul
+        InverseX = (XValue - XAdd - 1) / XMul
     End Function
     ''' <summary>
     ''' Pixel 0 is MaxY, at the top. Values are clamped to a widened range so off-scale points stay
@@ -569,6 +569,7 @@ Partial Public Class IXREMEXView
         Next
         PlotPenFrame.Dispose()
         PlotPenGrid.Dispose()
+        PlotPenNumbers.Dispose()
     End Sub
     Private Sub DrawTitles(titleTextColor As Color, subTitleTextColor As Color)
         Dim liFontScale As Single
@@ -611,6 +612,8 @@ Partial Public Class IXREMEXView
         ctlGraphics.DrawString(sViewMode, viewFont, viewBrush, xPos, yPos)
         subtitleFont.Dispose()
         titleBrush.Dispose()
+        subtitleBrush.Dispose()
+        viewBrush.Dispose()
         titleFont.Dispose()
         viewFont.Dispose()
     End Sub
