@@ -121,6 +121,9 @@ Partial Public Class IXREMEXView
 
         ' A zero step would keep the For loops below from ever advancing.
         If ySpace = 0 Then
+            MyPen.Dispose()
+            tFont.Dispose()
+            MyBrush.Dispose()
             Exit Sub
         End If
 
@@ -172,7 +175,12 @@ Partial Public Class IXREMEXView
             ' Half the range, so -100 to 0 puts labels at -100, -50 and 0.
             ySpace = Math.Round((MaxY - MinY) / 2, 12)
 
-            If ySpace = 0 Then Exit Sub
+            If ySpace = 0 Then
+                MyPen.Dispose()
+                tFont.Dispose()
+                MyBrush.Dispose()
+                Exit Sub
+            End If
             If ySpace < 1 Then
                 sFormat = "0.000"
             Else
@@ -393,6 +401,7 @@ Partial Public Class IXREMEXView
         MyBrush.Dispose()
         tFont.Dispose()
         TextBrush.Dispose()
+        MyPen.Dispose()
 
     End Sub
 
@@ -596,7 +605,7 @@ Partial Public Class IXREMEXView
 
             If retVal Then
                 Point = Markers(ActiveMarker).Point
-                If Point >= 0 Or Point <= UBound(MyY) Then
+                If Point >= 0 And Point <= UBound(MyY) Then
                     If bMarker1asReference Then
                         Markers(0).Power = MyY(Markers(0).Point) - Markers(0).Power
                         Markers(1).Power = MyY(Markers(1).Point) - Markers(0).Power
@@ -736,7 +745,9 @@ Partial Public Class IXREMEXView
             Call DrawMarkerTable()
         End If
         ' Copies the whole back bitmap onto the control surface.
-        Me.CreateGraphics.DrawImage(ctlBitmap, 0, 0)
+        Using g As Graphics = Me.CreateGraphics
+            g.DrawImage(ctlBitmap, 0, 0)
+        End Using
         PanelEntry.Visible = False
     End Sub
 
