@@ -133,7 +133,7 @@ Partial Public Class IXREMEXView
 
                     ' Repainting the cached bitmap erases the previous rubber-band rectangle
                     ' before the new one is drawn.
-                    Me.CreateGraphics.DrawImage(ctlBitmap, 0, 0)
+                    RedrawBitmap()
                     ShowZoomLines(GraphBox, iX, iY)
 
                 ElseIf iMouseMode = MouseModes.Position Then
@@ -183,12 +183,14 @@ Partial Public Class IXREMEXView
                     Dim SubY0 As Single
 
                     ' show hand cursor over title
-                    W = ctlGraphics.MeasureString(sTitle, New System.Drawing.Font("Arial", CSng(1.4 * GetFontScale()))).Width
-                    ' The title is centered. For example, a target width of 600 and a text
-                    ' width of 200 give a hot zone from x 200 to 400, and y runs from 2 to the
-                    ' text height plus 2.
-                    l = (MyTarget.Width - W) / 2
-                    H = ctlGraphics.MeasureString(sTitle, New System.Drawing.Font("Arial", CSng(1.4 * GetFontScale()))).Height
+                    Using titleFont As New System.Drawing.Font("Arial", CSng(1.4 * GetFontScale()))
+                        W = ctlGraphics.MeasureString(sTitle, titleFont).Width
+                        ' The title is centered. For example, a target width of 600 and a text
+                        ' width of 200 give a hot zone from x 200 to 400, and y runs from 2 to the
+                        ' text height plus 2.
+                        l = (MyTarget.Width - W) / 2
+                        H = ctlGraphics.MeasureString(sTitle, titleFont).Height
+                    End Using
                     H = H + 2
                     ' The subtitle hot zone starts below the title band, at 2 + SubY0.
                     SubY0 = H
@@ -200,14 +202,14 @@ Partial Public Class IXREMEXView
 
                             ' The bitmap is copied to the screen only when iPreviewMode is 0.
                             If iPreviewMode = 0 Then
-                                Me.CreateGraphics.DrawImage(ctlBitmap, 0, 0) 'erase previous box
+                                RedrawBitmap() 'erase previous box
                             End If
                         Else
                             globalTitleColor = Me.cTextColor
                             DrawTitles(globalTitleColor, globalSubTitleColor)
 
                             If iPreviewMode = 0 Then
-                                Me.CreateGraphics.DrawImage(ctlBitmap, 0, 0) 'erase previous box
+                                RedrawBitmap() 'erase previous box
                             End If
                         End If
                     Else
@@ -215,16 +217,18 @@ Partial Public Class IXREMEXView
                         DrawTitles(globalTitleColor, globalSubTitleColor)
 
                         If iPreviewMode = 0 Then
-                            Me.CreateGraphics.DrawImage(ctlBitmap, 0, 0) 'erase previous box
+                            RedrawBitmap() 'erase previous box
                         End If
                     End If
 
                     Dim Fw As Single
                     Dim Fl As Single
                     Dim Fh As Single
-                    Fw = ctlGraphics.MeasureString(sSubtitle, New System.Drawing.Font("Arial", CSng(1.2 * GetFontScale()))).Width
-                    Fl = (MyTarget.Width - Fw) / 2
-                    Fh = ctlGraphics.MeasureString(sSubtitle, New System.Drawing.Font("Arial", CSng(1.2 * GetFontScale()))).Height
+                    Using subFont As New System.Drawing.Font("Arial", CSng(1.2 * GetFontScale()))
+                        Fw = ctlGraphics.MeasureString(sSubtitle, subFont).Width
+                        Fl = (MyTarget.Width - Fw) / 2
+                        Fh = ctlGraphics.MeasureString(sSubtitle, subFont).Height
+                    End Using
                     ' Subtitle padding is 4 pixels, while the title uses 2.
                     Fh = Fh + 4
 
@@ -234,14 +238,14 @@ Partial Public Class IXREMEXView
                             DrawTitles(globalTitleColor, globalSubTitleColor)
 
                             If iPreviewMode = 0 Then
-                                Me.CreateGraphics.DrawImage(ctlBitmap, 0, 0) ' erase previous box
+                                RedrawBitmap() ' erase previous box
                             End If
                         Else
                             globalSubTitleColor = Me.cTextColor
                             DrawTitles(globalTitleColor, globalSubTitleColor)
 
                             If iPreviewMode = 0 Then
-                                Me.CreateGraphics.DrawImage(ctlBitmap, 0, 0) ' erase previous box
+                                RedrawBitmap() ' erase previous box
                             End If
                         End If
                     Else
@@ -249,7 +253,7 @@ Partial Public Class IXREMEXView
                         DrawTitles(globalTitleColor, globalSubTitleColor)
 
                         If iPreviewMode = 0 Then
-                            Me.CreateGraphics.DrawImage(ctlBitmap, 0, 0) ' erase previous box
+                            RedrawBitmap() ' erase previous box
                         End If
                     End If
 
@@ -313,6 +317,7 @@ Partial Public Class IXREMEXView
 
                 ' get reference point
                 refMarker = Markers(marker).ref - 1
+                If refMarker < 0 Then refMarker = 0 ' handle error condition of no ref point
 
                 refFreq = Markers(refMarker).Freq
                 refPower = Markers(refMarker).Power
@@ -388,8 +393,9 @@ Partial Public Class IXREMEXView
 
             If PickupLimitLine() Then
 
-                Dim p As New Pen(cLimitLines)
-                Me.CreateGraphics.DrawRectangle(p, e.X - 3, e.Y - 3, 7, 7)
+                Using p As New Pen(cLimitLines), g As System.Drawing.Graphics = Me.CreateGraphics
+                    g.DrawRectangle(p, e.X - 3, e.Y - 3, 7, 7)
+                End Using
 
                 ' Add-node and rightward edits are disabled on the last node of the line, and
                 ' leftward edits on the first node.
@@ -556,7 +562,7 @@ Partial Public Class IXREMEXView
             SetUpControl()
 
         Else
-            Me.CreateGraphics.DrawImage(ctlBitmap, 0, 0) 'erase previous box
+            RedrawBitmap() 'erase previous box
 
         End If
     End Sub
@@ -681,9 +687,10 @@ Partial Public Class IXREMEXView
         Dim TheFont As New System.Drawing.Font("Arial", fontS)
         Dim TheColor As New System.Drawing.SolidBrush(cTextColor)
         Dim theBG As New System.Drawing.SolidBrush(cBackground)
+        Dim g As System.Drawing.Graphics = Me.CreateGraphics
 
-        w = CInt(Me.CreateGraphics.MeasureString(Coords, TheFont).Width)
-        h = CInt(Me.CreateGraphics.MeasureString(Coords, TheFont).Height)
+        w = CInt(g.MeasureString(Coords, TheFont).Width)
+        h = CInt(g.MeasureString(Coords, TheFont).Height)
 
         ' The label sits 4 pixels right of and above the pointer.
         l = X + 4
@@ -697,14 +704,15 @@ Partial Public Class IXREMEXView
         If t < TheBox.Top Then t = t + 2 * h
 
         ' Redrawing the bitmap first removes the previous label and overlay lines.
-        Me.CreateGraphics.DrawImage(ctlBitmap, 0, 0)
-        Me.CreateGraphics.FillRectangle(theBG, l, t, w, h)
+        g.DrawImage(ctlBitmap, 0, 0)
+        g.FillRectangle(theBG, l, t, w, h)
 
-        Me.CreateGraphics.DrawString(Coords, TheFont, TheColor, l, t)
+        g.DrawString(Coords, TheFont, TheColor, l, t)
 
         TheFont.Dispose()
         TheColor.Dispose()
         theBG.Dispose()
+        g.Dispose()
 
     End Sub
 
@@ -747,15 +755,17 @@ Partial Public Class IXREMEXView
 
         ShowCoords(Coords, TheBox, X, Y)
 
-        If Math.Abs(X - DistX0) > Math.Abs(Y - DistY0) Then
-            Me.CreateGraphics.DrawLine(TheColor, DistX0, TheBox.Top, DistX0, TheBox.Top + TheBox.Height)
-            Me.CreateGraphics.DrawLine(TheColor, X, TheBox.Top, X, TheBox.Top + TheBox.Height)
-            Me.CreateGraphics.DrawLine(TheColor, DistX0, DistY0, X, DistY0)
-        Else
-            Me.CreateGraphics.DrawLine(TheColor, TheBox.Left, DistY0, TheBox.Left + TheBox.Width, DistY0)
-            Me.CreateGraphics.DrawLine(TheColor, TheBox.Left, Y, TheBox.Left + TheBox.Width, Y)
-            Me.CreateGraphics.DrawLine(TheColor, DistX0, DistY0, DistX0, Y)
-        End If
+        Using g As System.Drawing.Graphics = Me.CreateGraphics
+            If Math.Abs(X - DistX0) > Math.Abs(Y - DistY0) Then
+                g.DrawLine(TheColor, DistX0, TheBox.Top, DistX0, TheBox.Top + TheBox.Height)
+                g.DrawLine(TheColor, X, TheBox.Top, X, TheBox.Top + TheBox.Height)
+                g.DrawLine(TheColor, DistX0, DistY0, X, DistY0)
+            Else
+                g.DrawLine(TheColor, TheBox.Left, DistY0, TheBox.Left + TheBox.Width, DistY0)
+                g.DrawLine(TheColor, TheBox.Left, Y, TheBox.Left + TheBox.Width, Y)
+                g.DrawLine(TheColor, DistX0, DistY0, DistX0, Y)
+            End If
+        End Using
 
         TheColor.Dispose()
 
@@ -786,12 +796,20 @@ Partial Public Class IXREMEXView
             End If
 
             TheColor.DashStyle = Drawing2D.DashStyle.DashDotDot
-            Me.CreateGraphics.DrawRectangle(TheColor, x1, y1, x2 - x1, y2 - y1)
+            Using g As System.Drawing.Graphics = Me.CreateGraphics
+                g.DrawRectangle(TheColor, x1, y1, x2 - x1, y2 - y1)
+            End Using
 
             TheColor.Dispose()
 
         End If
 
+    End Sub
+
+    Private Sub RedrawBitmap()
+        Using g As System.Drawing.Graphics = Me.CreateGraphics
+            g.DrawImage(ctlBitmap, 0, 0)
+        End Using
     End Sub
 
 #End Region
