@@ -205,6 +205,7 @@ Partial Public Class IXREMEXView
             SetUpControl()
             bIHaveChanged = True
         End If
+        frm.Dispose()
     End Sub
     ''' <summary>
     ''' Covers markers 0 to 11. A Point below 0 marks an unused marker. Only FIX markers store a
@@ -352,7 +353,7 @@ Partial Public Class IXREMEXView
         ' Shift all of the node data up one and add the node in half way from the origonal node
         Dim iTmp As Short
         Dim newX As Single
-        If (ActiveNode >= 0 And ActiveLine >= 0) And (LimitNodeCount(ActiveLine) <= 320) Then
+        If ActiveNode >= 0 AndAlso ActiveLine >= 0 AndAlso LimitNodeCount(ActiveLine) <= 320 Then
             ' With a single node there is no neighbour to average with. The second node is placed
             ' 10 pixels to the right on screen, no further than the graph width, and copies the
             ' first node's amplitude.
@@ -389,7 +390,7 @@ Partial Public Class IXREMEXView
 
     Private Sub menuHorzRight_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuHorzRight.Click
         ' Shift the active node Hoizontally right.
-        If ActiveNode < LimitNodeCount(ActiveLine) - 1 And ActiveLine >= 0 Then
+        If ActiveLine >= 0 AndAlso ActiveNode >= 0 AndAlso ActiveNode < LimitNodeCount(ActiveLine) - 1 Then
             LimitLines(ActiveLine, 1, ActiveNode) = LimitLines(ActiveLine, 1, ActiveNode + 1)
             SetUpControl()
         End If
@@ -406,7 +407,7 @@ Partial Public Class IXREMEXView
 
     Private Sub menuVertRight_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuVertRight.Click
         ' Shift the active node vertically right.
-        If ActiveNode < LimitNodeCount(ActiveLine) - 1 And ActiveLine >= 0 Then
+        If ActiveLine >= 0 AndAlso ActiveNode >= 0 AndAlso ActiveNode < LimitNodeCount(ActiveLine) - 1 Then
             LimitLines(ActiveLine, 0, ActiveNode) = LimitLines(ActiveLine, 0, ActiveNode + 1)
             SetUpControl()
         End If
@@ -430,6 +431,7 @@ Partial Public Class IXREMEXView
             LimitLines(ActiveLine, 1, ActiveNode) = frmNodeEdit.EditNodePower
             SetUpControl()
         End If
+        nodeEdit.Dispose()
     End Sub
 
     ''' <summary>
@@ -462,6 +464,7 @@ Partial Public Class IXREMEXView
         ' start TraceEditor
         If CurrentFileName = "[Untitled]" Then
             menuSaveFile_Click(sender, New System.EventArgs)
+            If CurrentFileName = "[Untitled]" Then Exit Sub
         Else
             SaveFile(CurrentFileName)
         End If
