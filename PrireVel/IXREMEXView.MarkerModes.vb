@@ -296,7 +296,7 @@ Partial Public Class IXREMEXView
     ''' table row is kept in step with the marker array.
     ''' </summary>
     Public Sub EnablePositionMarker(ByVal index As Integer)
-        Markers(index).State = Markers(editMarkerNum).State Or MarkerStates.Enable Or MarkerStates.Reference
+        Markers(index).State = MarkerStates.Enable Or MarkerStates.Reference
         Markers(index).Freq = 0.0
         Markers(index).Power = ampTransform.Transform(Markers(index).Power)
 
@@ -474,9 +474,9 @@ Partial Public Class IXREMEXView
         Markers(editMarkerNum - 1).ref = newVal
         markerTableModel(editMarkerNum - 1).XValue = Markers(editMarkerNum - 1).Freq - Markers(newVal - 1).Freq
 
-        ' Noise units are compared as a ratio, for example 2e-9 / 1e-9 gives 2. Log units are
+        ' Linear noise units are compared as a ratio, for example 2e-9 / 1e-9 gives 2. Log units are
         ' subtracted, for example -20 - (-30) gives 10.
-        If ((iUnits = NoiseUnits.dBs_per_Hz) Or (iUnits = NoiseUnits.Linear_V_per_rtHz) Or (iUnits = NoiseUnits.Linear_A_per_rtHz)) Then     ' This is Noise units, do ratio delta (divide)
+        If ((iUnits = NoiseUnits.Linear_V_per_rtHz) Or (iUnits = NoiseUnits.Linear_A_per_rtHz)) Then     ' This is linear Noise units, do ratio delta (divide)
             markerTableModel(editMarkerNum - 1).YValue = Markers(editMarkerNum - 1).Power / Markers(newVal - 1).Power
         Else    ' Normal log scale, subtract for delta
             markerTableModel(editMarkerNum - 1).YValue = Markers(editMarkerNum - 1).Power - Markers(newVal - 1).Power
@@ -854,7 +854,7 @@ Partial Public Class IXREMEXView
         Dim X1, Y1, X2, Y2 As Single
 
         ' Get Limit line data
-        Dim LimPen As Pen = New Pen(cLimitLines)
+        Dim LimPen As Pen = Pens.LightBlue
         Dim MaskData As SemMask = semMask
 
         ' The mask is drawn only in SEM_MASK measurement mode.
