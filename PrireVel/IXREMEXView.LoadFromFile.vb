@@ -182,8 +182,8 @@ Partial Public Class IXREMEXView
             Else
                 limitextension = False
 
-                ' No checksum test runs here. The CheckSumFailed value left by an earlier load
-                ' is used as it stands.
+                ' The checksum is tested for this file before the flag is used.
+                CheckSumFailed = Not (TestCheckSum(TraceData))
                 If CheckSumFailed Then
                     If (iPreviewMode = 0) And bShowMessages Then
                         MsgBox("Checksum is not valid.  File cannot be loaded." & vbCrLf & Filename, MsgBoxStyle.Critical Or CType(&H40000, MsgBoxStyle), "File Open Error")
@@ -221,6 +221,7 @@ Partial Public Class IXREMEXView
         Dim StartF, EndF As Double
 
         iIndex = 0
+        Overlay.Name = ResolveOverlayName(Overlay.Name)
         overlayModel = RaptorDataModel.CreateInstance(Overlay.Name)
 
         ' This is the last index, so the arrays below get DisplayPointCount entries.
@@ -268,6 +269,17 @@ Partial Public Class IXREMEXView
         ' The stored setting is divided by 1,000,000, so 5,000 becomes 0.005.
         ZeroSpanSweepTime = ixremexModel.GetSpectrumSetting("SweepTime").value / 1000000
     End Sub
+
+    Private Function ResolveOverlayName(Name As String) As String
+        If Name <> "" AndAlso Dir(Name) = "" Then
+            Dim iLoc As Short = InStrRev(CurrentFileName, "\")
+            Dim Temp As String = Strings.Left(CurrentFileName, iLoc) + Name
+            If Dir(Temp) <> "" Then
+                Return Temp
+            End If
+        End If
+        Return Name
+    End Function
 #End Region
 
 End Class
