@@ -30,7 +30,7 @@ Partial Public Class IXREMEXView
                 ' Only a match at the start of a line counts: the character before it must be a
                 ' control character such as CR or LF. So "XREF_LEVEL=" is not taken for
                 ' "REF_LEVEL=".
-                If Mid(sData, InstrPos - 1, 1) < " " Then Exit While
+                If InstrPos = 1 OrElse Mid(sData, InstrPos - 1, 1) < " " Then Exit While
                 InstrPos = InStr(InstrPos + 1, sData, MyParam & "=", CompareMethod.Text)
 
             End While
@@ -87,7 +87,7 @@ Partial Public Class IXREMEXView
 
             While StartPos > 0
                 ' Same start-of-line rule as in ExtractParameterTrace2.
-                If Mid(TraceData, StartPos - 1, 1) < " " Then
+                If StartPos = 1 OrElse Mid(TraceData, StartPos - 1, 1) < " " Then
                     Exit While
                 End If
                 StartPos = InStr(StartPos + 1, TraceData, sPName & "=", CompareMethod.Text)
@@ -138,7 +138,7 @@ Partial Public Class IXREMEXView
             sSectionText = sSectionName & vbCrLf & sSectionText
         End If
         iPos = InStr(1, TraceData, sSectionName, CompareMethod.Text)
-        If (iPos > 1) Then
+        If (iPos > 0) Then
             LTrace = Strings.Left(TraceData, iPos - 1)
             ' The section is taken to end at the next '#' after its header, so section text must
             ' not contain '#'. If no '#' follows, everything after the header is dropped.
@@ -511,8 +511,9 @@ Partial Public Class IXREMEXView
             ' (UBound 8), Int(5.5) = 5 rows, so 5 * 14 + 6 = 76 px at a 14 px line height.
             iTLen = ((Int(UBound(strArr) / 2 + 1.5)) * (ctlGraphics.MeasureString("Hy", Ftc).Height)) + 6
 
-            memoryImageHeight = System.Drawing.Graphics.FromImage(New Bitmap(ctlBitmap.Width, _
-                                   ctlBitmap.Height + iTLen)).MeasureString("Hy", Ftc).Height
+            Using measureBitmap As New Bitmap(ctlBitmap.Width, ctlBitmap.Height + iTLen), measureGraphics As Graphics = System.Drawing.Graphics.FromImage(measureBitmap)
+                memoryImageHeight = measureGraphics.MeasureString("Hy", Ftc).Height
+            End Using
 
             ' Each value longer than 22 characters adds room for wrapping: a 44-character value at
             ' 14 px adds 14 * 2 + 15 = 43 px.
@@ -667,14 +668,14 @@ Partial Public Class IXREMEXView
                 ' Exactly twelve markers are written, numbered 1 to 12, so Markers must hold at
                 ' least twelve entries. A shorter array ends in the error message below.
                 Do While markerIndex <= 11
-                    Dim frequency As Double = Markers(markerIndex).Freq.ToString(nfi)
+                    Dim frequency As Double = Double.Parse(Markers(markerIndex).Freq.ToString(nfi), nfi)
                     preset.AddMarkerElement((markerIndex + 1).ToString(), frequency, Markers(markerIndex).Point,
                                         Markers(markerIndex).Power, Markers(markerIndex).State, CInt(Markers(markerIndex).Ref))
-                    frequency = Markers(markerIndex).Freq.ToString(nfi)
+                    frequency = Double.Parse(Markers(markerIndex).Freq.ToString(nfi), nfi)
                     markerIndex += 1
                 Loop
+                currentFolderRegKey.SetValue("Folder", Path.GetDirectoryName(SaveFileDialog.FileName))
             End If
-            currentFolderRegKey.SetValue("Folder", Path.GetDirectoryName(SaveFileDialog.FileName))
         Catch ex As Exception
             MessageBox.Show("An error occurred while generating the Preset file.")
         End Try
