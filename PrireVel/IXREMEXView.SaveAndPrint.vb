@@ -211,6 +211,7 @@ Partial Public Class IXREMEXView
                         MessageBox.Show("File opened in read - only mode. Please use the Save As option from the File menu to save the measurement.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
                         Return False
                     End If
+                    Throw
                 End Try
                 Print(1, TraceData)
                 FileClose(1)
