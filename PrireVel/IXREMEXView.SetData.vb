@@ -113,7 +113,7 @@ Partial Public Class IXREMEXView
     ''' <remarks></remarks>
     Public Sub SetData(ByVal X() As Double, ByVal Y() As Double, Optional ByVal Datalen As Integer = -1)
 
-        Dim I As Short
+        Dim I As Integer
         Dim Ver As Single
 
         ' Datalen is the last index to use, not a count. -1 or anything past the end of X means
@@ -423,9 +423,11 @@ Partial Public Class IXREMEXView
 
             ' The title is taken as centred across the target width, running from y 2 down to its
             ' measured height plus 2, in a font 1.4 times the base scale.
-            X = ctlGraphics.MeasureString(sTitle, New Font("Arial", 1.4 * GetFontScale)).Width
-            HalfWidth = (MyTarget.Width - X) / 2
-            Y = ctlGraphics.MeasureString(sTitle, New Font("Arial", 1.4 * GetFontScale)).Height + 2
+            Using TitleFont As New Font("Arial", 1.4 * GetFontScale)
+                X = ctlGraphics.MeasureString(sTitle, TitleFont).Width
+                HalfWidth = (MyTarget.Width - X) / 2
+                Y = ctlGraphics.MeasureString(sTitle, TitleFont).Height + 2
+            End Using
             If e.X >= HalfWidth And
                 e.X <= HalfWidth + X And
                 e.Y >= 2 And
@@ -435,9 +437,11 @@ Partial Public Class IXREMEXView
                 TitleChange()
             End If
 
-            X2 = ctlGraphics.MeasureString(sSubtitle, New Font("Arial", 1.2 * GetFontScale)).Width
-            HalfWidth2 = (MyTarget.Width - X) / 2
-            Y2 = ctlGraphics.MeasureString(sSubtitle, New Font("Arial", 1.2 * GetFontScale)).Height + 4
+            Using SubtitleFont As New Font("Arial", 1.2 * GetFontScale)
+                X2 = ctlGraphics.MeasureString(sSubtitle, SubtitleFont).Width
+                HalfWidth2 = (MyTarget.Width - X2) / 2
+                Y2 = ctlGraphics.MeasureString(sSubtitle, SubtitleFont).Height + 4
+            End Using
             ' The subtitle band starts 2 pixels below the title band ends, so a click matches at
             ' most one of them.
             If e.X >= HalfWidth2 And
