@@ -243,7 +243,7 @@ Public Class MS276xADataModel
         Return New Model6xA.RendalorTower
     End Function
     Public Overrides Sub EnableMarker(ByVal markerId As Integer, ByVal enable As Boolean)
-        Me(markerId, "MarkerState").value = "0"
+        Me(markerId, "MarkerState").value = If(enable, "1", "0")
     End Sub
 
     Public Overrides Function CreateLimit() As Object
