@@ -25,6 +25,7 @@ Public Class MarkerTable
     Private _scrollOffset As Integer = 0
     Private _brushBackground As New SolidBrush(Color.FromArgb(154, 255, 245))
     Private _scrollbarBrush As New SolidBrush(Color.FromArgb(64, 0, 0, 0))
+    Private _rowLinePen As New Pen(Color.FromArgb(80, 0, 0, 0))
     Private _borderColor As Color = Color.FromArgb(124, 225, 215)
     Dim headerFont As New Font("Arial", 9, FontStyle.Bold)
     Dim dataFont As New Font("Arial", 9, FontStyle.Regular)
@@ -140,15 +141,15 @@ Public Class MarkerTable
 
         'Create the offscreen buffer for rendering
         If Not (_width = 0 Or _height = 0) Then
-            If _gBackBuffer IsNot Nothing Then
-                _gBackBuffer.Dispose()
-                _gBackBuffer = Nothing
-            Else
-                _gBackBuffer = New Bitmap(_width, _height)
-                _gOffscreenRenderer = Graphics.FromImage(_gBackBuffer)
-            End If
             'adjust the height to fit an integral number of rows, plus the margins
             _height = _rowHeight * rowCount + _margin * 2
+            If _gBackBuffer IsNot Nothing Then
+                _gOffscreenRenderer.Dispose()
+                _gBackBuffer.Dispose()
+                _gBackBuffer = Nothing
+            End If
+            _gBackBuffer = New Bitmap(_width, _height)
+            _gOffscreenRenderer = Graphics.FromImage(_gBackBuffer)
         End If
     End Sub
 
@@ -266,7 +267,7 @@ Public Class MarkerTable
         ElseIf _scrollOffset + disp + _clipHeight > _height Then
             'The scroll offset has gone beyond the end of the total data table height,
             'so set it to the bottom position
-            _scrollOffset = _height - _clipHeight
+            _scrollOffset = Math.Max(0, _height - _clipHeight)
             RaiseEvent Scrolling(Me, New EventArgs)
         Else
             _scrollOffset += disp
@@ -506,6 +507,8 @@ Public Class MarkerTable
                     If GetUnitNumber(sUnits) = 4 Or GetUnitNumber(sUnits) = 5 Or
                         GetUnitNumber(sUnits) = 7 Then
                         sDeltaUnits = "X"
+                    Else
+                        sDeltaUnits = "dB"
                     End If
 
 
@@ -536,7 +539,7 @@ Public Class MarkerTable
             End If
 
             'Add an underline
-            g.DrawLine(New Pen(Color.FromArgb(80, 0, 0, 0)),
+            g.DrawLine(_rowLinePen,
                        0, i * _rowHeight, _width, i * _rowHeight)
 
         Next
@@ -641,10 +644,10 @@ Public Class MarkerTable
 
     Private Function GetSelectedRow(e As MouseEventArgs) As Integer
         Dim xPos = e.X - _x
-        Dim yPos = e.Y + _scrollOffset - _y - _headerHeight - 5
+        Dim yPos = e.Y + _scrollOffset - _y - _headerHeight
 
         'ypos is now 0-based, translate to a row number (where _rowheight is the row height + 1)
-        Return yPos / _rowHeight + 1  'Match the DataSource selection index
+        Return CInt(Math.Floor(yPos / _rowHeight)) + 1  'Match the DataSource selection index
     End Function
 
     Public Sub HandleMouseUp(e As MouseEventArgs)
@@ -652,10 +655,10 @@ Public Class MarkerTable
         vDragDelta = Math.Abs(_mouseDragStartY - e.Y)
 
         Dim xPos = e.X - _x
-        Dim yPos = e.Y + _scrollOffset - _y - _headerHeight - 5
+        Dim yPos = e.Y + _scrollOffset - _y - _headerHeight
 
         'ypos is now 0-based, translate to a row number (where _rowheight is the row height + 1)
-        Dim rowNum As Integer = yPos / _rowHeight + 1  'Match the DataSource selection index
+        Dim rowNum As Integer = CInt(Math.Floor(yPos / _rowHeight)) + 1  'Match the DataSource selection index
 
         ' Moving less than 2 pixels counts as a click and changes the selection. A drag only
         ' scrolls.
@@ -664,7 +667,7 @@ Public Class MarkerTable
 
             'If the selected row index is a valid (non-header row), then raise the
             'row selection
-            If selectedRowIndex >= 0 And selectedRowIndex <= 11 Then
+            If selectedRowIndex >= 0 And selectedRowIndex <= 11 And selectedRowIndex < DataSource.Count Then
                 RaiseEvent SelectRow(Me,
                     New RowSelectionEventArgs(rowNum, DataSource(selectedRowIndex).MarkerMode))
             End If
