@@ -224,10 +224,10 @@ Public Class SemMask
                 maskSegments = New List(Of SemMaskSegment)
                 maskSegments.Add(New SemMaskSegment(centerFreq - centerChannelBw / 2 - 10.5E6, centerFreq - centerChannelBw / 2 - 5.5E6, refChannelPow - 54.5, refChannelPow - 54.5))
                 maskSegments.Add(New SemMaskSegment(centerFreq - centerChannelBw / 2 - 5.5E6, centerFreq - centerChannelBw / 2 - 1.5E6, refChannelPow - 50.5, refChannelPow - 50.5))
-                maskSegments.Add(New SemMaskSegment(centerFreq - centerChannelBw / 2 - 1.5E6, centerFreq - centerChannelBw / 2 - 215000, refChannelPow - 63, refChannelPow - 51.5))
+                maskSegments.Add(New SemMaskSegment(centerFreq - centerChannelBw / 2 - 1.5E6, centerFreq - centerChannelBw / 2 - 215000, refChannelPow - 63.5, refChannelPow - 51.5))
                 maskSegments.Add(New SemMaskSegment(centerFreq - centerChannelBw / 2 - 215000, centerFreq - centerChannelBw / 2 - 15000, refChannelPow - 51.5, refChannelPow - 51.5))
                 maskSegments.Add(New SemMaskSegment(centerFreq + centerChannelBw / 2 + 15000, centerFreq + centerChannelBw / 2 + 215000, refChannelPow - 51.5, refChannelPow - 51.5))
-                maskSegments.Add(New SemMaskSegment(centerFreq + centerChannelBw / 2 + 215000, centerFreq + centerChannelBw / 2 + 1.5E6, refChannelPow - 51.5, refChannelPow - 63))
+                maskSegments.Add(New SemMaskSegment(centerFreq + centerChannelBw / 2 + 215000, centerFreq + centerChannelBw / 2 + 1.5E6, refChannelPow - 51.5, refChannelPow - 63.5))
                 maskSegments.Add(New SemMaskSegment(centerFreq + centerChannelBw / 2 + 1.5E6, centerFreq + centerChannelBw / 2 + 5.5E6, refChannelPow - 50.5, refChannelPow - 50.5))
                 maskSegments.Add(New SemMaskSegment(centerFreq + centerChannelBw / 2 + 5.5E6, centerFreq + centerChannelBw / 2 + 10.5E6, refChannelPow - 54.5, refChannelPow - 54.5))
                 displayName = "WCDMA KR 31 <= P < 39 dBm"
@@ -321,7 +321,7 @@ Public Class SemMask
         fields = fields.Replace("\n", Environment.NewLine)
         ' Any '#' starts a comment that runs to the end of its line, even a '#' inside a JSON
         ' string value.
-        fields = System.Text.RegularExpressions.Regex.Replace(fields, "#.*?$", "", System.Text.RegularExpressions.RegexOptions.Multiline)
+        fields = System.Text.RegularExpressions.Regex.Replace(fields, "#[^\r\n]*", "", System.Text.RegularExpressions.RegexOptions.Multiline)
         ' Drops lines that are empty or whitespace-only after the comment strip.
         fields = Text.RegularExpressions.Regex.Replace(fields, "^\s*$\r?\n", "", Text.RegularExpressions.RegexOptions.Multiline)
         Dim serializer = New Web.Script.Serialization.JavaScriptSerializer()
