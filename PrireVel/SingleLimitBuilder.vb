@@ -104,10 +104,10 @@ Public Class SingleLimitBuilder
 
                 Format(vLim_Cntr, "")
 
-                ' Only indices with remainder 0 or 1 mod 4 take a node, e.g. 0, 1, 4, 5. The
+                ' Each index takes the next node while nodes remain. The
                 ' others get "nan" in the frequency array only, and the amplitude arrays keep what
                 ' they held.
-                If vLim_Cntr Mod 4 = 0 Or vLim_Cntr Mod 4 = 1 Then
+                If hLim_Cntr < limitNodeCount(k) Then
                     'create the Upper Horizontal lines
                     If hLim_Cntr < limitNodeCount(k) Then
 
