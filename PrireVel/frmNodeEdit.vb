@@ -36,9 +36,12 @@ Public Class frmNodeEdit
         ElseIf e.KeyChar.Equals(KEY_ESC) Then
             Me.Close()
         ElseIf e.KeyChar.Equals(KEY_RTN) Then
-            ' Enter in either box commits both fields. The frequency is stored as typed, with no
-            ' conversion from the offset shown in relative mode.
-            EditNodeFrequency = Val(txtFrequency.Text)
+            ' Enter in either box commits both fields, as OK does.
+            If RelativeStatus = -1 Then
+                EditNodeFrequency = CenterFreqVal - Val(txtFrequency.Text)
+            Else
+                EditNodeFrequency = Val(txtFrequency.Text)
+            End If
             EditNodePower = Val(txtPower.Text)
             Me.Close()
         End If
@@ -53,14 +56,22 @@ Public Class frmNodeEdit
         ElseIf e.KeyChar.Equals(KEY_ESC) Then
             Me.Close()
         ElseIf e.KeyChar.Equals(KEY_RTN) Then
-            EditNodeFrequency = Val(txtFrequency.Text)
+            If RelativeStatus = -1 Then
+                EditNodeFrequency = CenterFreqVal - Val(txtFrequency.Text)
+            Else
+                EditNodeFrequency = Val(txtFrequency.Text)
+            End If
             EditNodePower = Val(txtPower.Text)
             Me.Close()
         End If
     End Sub
 
     Private Sub bttnOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bttnOk.Click
-        EditNodeFrequency = Val(txtFrequency.Text)
+        If RelativeStatus = -1 Then
+            EditNodeFrequency = CenterFreqVal - Val(txtFrequency.Text)
+        Else
+            EditNodeFrequency = Val(txtFrequency.Text)
+        End If
         EditNodePower = Val(txtPower.Text)
         Me.Close()
     End Sub
