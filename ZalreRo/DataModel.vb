@@ -31,6 +31,7 @@ Public Class DataModel
 
             Dim dataModel As New DataModel(theData)
             dataModel.ReadSystemSettings()
+            dataModel.ReadApplicationModeSettings()
 
             Return dataModel
         End Using
