@@ -140,12 +140,11 @@ Partial Public Class SMCAAView
                 Dim deltaValue As Double
                 If MyData.bDeltaActive Then
                     ' In delta mode the text is an offset from marker 0, converted from the
-                    ' displayed units before being added. The time-to-distance factor then scales
-                    ' the whole sum.
+                    ' displayed units before being added. The time-to-distance factor scales
+                    ' only the offset.
                     deltaValue = ConvertBackTextEntryScaleFreq(CDbl(txtMarkerEntry.Text), MyData.iDrawComplexMode, lblUnits.Text, 3)
                     markerEntryKeypress = False
-                    sng = MyData.Markers(0).Freq + deltaValue
-                    sng = sng * factor
+                    sng = MyData.Markers(0).Freq + deltaValue * factor
                 Else
                     ' CSng keeps only single precision, and SetMarker2Freq takes a Single in both
                     ' branches.
@@ -171,8 +170,9 @@ Partial Public Class SMCAAView
                     ' In delta mode "-" flips the sign of the value already typed instead of being
                     ' inserted. In an empty box, or after a lone "-", it is typed as usual.
                     ' Outside delta mode "-" is rejected.
-                    If String.IsNullOrEmpty(txtMarkerEntry.Text) = False AndAlso txtMarkerEntry.Text.Trim().Equals("-") = False Then
-                        txtMarkerEntry.Text = -CSng(txtMarkerEntry.Text)
+                    Dim flipValue As Single
+                    If String.IsNullOrEmpty(txtMarkerEntry.Text) = False AndAlso txtMarkerEntry.Text.Trim().Equals("-") = False AndAlso Single.TryParse(txtMarkerEntry.Text, flipValue) Then
+                        txtMarkerEntry.Text = -flipValue
                         txtMarkerEntry.SelectionStart = txtMarkerEntry.Text.Length
                         e.Handled = True
                     End If
