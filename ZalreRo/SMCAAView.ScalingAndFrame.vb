@@ -191,9 +191,9 @@ Partial Public Class SMCAAView
         Return XValue * f + g + 1
     End Function
     Private Function InverseX(ByVal XValue As Single, ByRef gBox As GraphBox) As Single
-        Dim f As Single = (gBox.Location.Width / (gBox.MaxX - gBox.MinX))
+        Dim f As Single = ((gBox.Location.Width - 2) / (gBox.MaxX - gBox.MinX))
         Dim g As Single = -gBox.MinX * f
-        Return (XValue - g) / f
+        Return (XValue - 1 - g) / f
     End Function
     Private Function ScaleY(ByVal YValue As Single, ByRef gBox As GraphBox) As Single
         ' On VSWR graphs, out-of-range values are pulled one pixel's worth of data inside the
@@ -312,7 +312,7 @@ Partial Public Class SMCAAView
         ' The subtitle starts directly below the measured title height.
         Dim Y As Integer = CInt(ctlGraphics.MeasureString(sTitle, titleFont).Height + 2)
         ctlGraphics.DrawString(sSubtitle, subTitleFont, subTitleBrush, X, Y)
-        subTitleBox = New Rectangle(X, Y + 1, Convert.ToInt32(ctlGraphics.MeasureString(sSubtitle, titleFont).Width), Convert.ToInt32(ctlGraphics.MeasureString(sSubtitle, titleFont).Height))
+        subTitleBox = New Rectangle(X, Y + 1, Convert.ToInt32(ctlGraphics.MeasureString(sSubtitle, subTitleFont).Width), Convert.ToInt32(ctlGraphics.MeasureString(sSubtitle, subTitleFont).Height))
 
         ' The view mode text is right-aligned 4 pixels from the edge and is always drawn white.
         X = CInt(MyTarget.Width - ctlGraphics.MeasureString(sViewMode, smallFont).Width - 4)
