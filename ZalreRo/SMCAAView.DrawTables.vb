@@ -37,7 +37,8 @@ Partial Public Class SMCAAView
 		Dim CableCount As Integer = 5
 		Dim ExtendedTable As Boolean = False
 		
-		If ExtractParameter(TraceData, "VVM_PHASE_6", -1, 1, "").Length >= 0 Then
+		Dim phase6 As String = ExtractParameter(TraceData, "VVM_PHASE_6", -1, 1, "")
+		If phase6.Length > 0 AndAlso phase6 <> "- -" Then
 			ExtendedTable = True
 			TableScale = 1
 			CableCount = 12
@@ -423,6 +424,15 @@ Partial Public Class SMCAAView
 		sText = "Zero: " & OnOff(-CShort(ZeroOn))
 		OffsetX = CInt(Area.Width - ctlGraphics.MeasureString(sText, MidFont).Width)
 		ctlGraphics.DrawString(sText, MidFont, TextBrush, Area.Left + OffsetX, Area.Top + OffsetY)
+		
+		BigFont.Dispose()
+		MidFont.Dispose()
+		SmallFont.Dispose()
+		TextBrush.Dispose()
+		FillBrush.Dispose()
+		FramePen.Dispose()
+		BorderPen.Dispose()
+		TickPen.Dispose()
 	End Sub
 	
 	
