@@ -76,7 +76,10 @@ Partial Public Class SMCAAView
                     Dim NewPen As New Pen(cLimitLines)
                     ' Marks the picked node with a 7 by 7 square centred on the click, drawn
                     ' straight on screen.
-                    CreateGraphics.DrawRectangle(NewPen, e.X - 3, e.Y - 3, 7, 7)
+                    Using g As Graphics = CreateGraphics()
+                        g.DrawRectangle(NewPen, e.X - 3, e.Y - 3, 7, 7)
+                    End Using
+                    NewPen.Dispose()
                     ' Nodes run from 0 to LimitNodeCount - 1. Adding a node or moving right needs
                     ' a node after this one; moving left needs one before it.
                     menuAddNode.Enabled = GraphBoxes(MyData.ActiveChannel).ActiveNode < GraphBoxes(MyData.ActiveChannel).LimitNodeCount(GraphBoxes(MyData.ActiveChannel).ActiveLine) - 1
@@ -260,7 +263,9 @@ Partial Public Class SMCAAView
                     SetUpControl()
                     Exit Sub
                 End If
-                CreateGraphics.DrawImage(ctlBitmap, 0, 0) 'Redraw the control
+                Using g As Graphics = CreateGraphics()
+                    g.DrawImage(ctlBitmap, 0, 0) 'Redraw the control
+                End Using
             End If
         End With
     End Sub
@@ -364,14 +369,16 @@ Partial Public Class SMCAAView
         Dim NewBrush0 As New SolidBrush(cTextColor)
         Dim NewBrush1 As New SolidBrush(cBackground)
         Dim Width, Height As Integer
-        Width = CreateGraphics.MeasureString(Coords, NewFont).Width
-        Height = CreateGraphics.MeasureString(Coords, NewFont).Height
-        Y -= (Height + 4) : X += 4
-        If X + Width > TheBox.Left + TheBox.Width Then X = TheBox.Left + TheBox.Width - Width - 8
-        If Y < TheBox.Top Then Y += 2 * Height
-        CreateGraphics.DrawImage(ctlBitmap, 0, 0) 'Redraw the control
-        CreateGraphics.FillRectangle(NewBrush1, X, Y, Width, Height)
-        CreateGraphics.DrawString(Coords, NewFont, NewBrush0, X, Y)
+        Using g As Graphics = CreateGraphics()
+            Width = g.MeasureString(Coords, NewFont).Width
+            Height = g.MeasureString(Coords, NewFont).Height
+            Y -= (Height + 4) : X += 4
+            If X + Width > TheBox.Left + TheBox.Width Then X = TheBox.Left + TheBox.Width - Width - 8
+            If Y < TheBox.Top Then Y += 2 * Height
+            g.DrawImage(ctlBitmap, 0, 0) 'Redraw the control
+            g.FillRectangle(NewBrush1, X, Y, Width, Height)
+            g.DrawString(Coords, NewFont, NewBrush0, X, Y)
+        End Using
         NewFont.Dispose() : NewBrush0.Dispose() : NewBrush1.Dispose()
     End Sub
 
@@ -395,17 +402,21 @@ Partial Public Class SMCAAView
             ShowCoords(Coord, TheBox, X, Y)
 
             'draw small vertical lines at old & new pt
-            CreateGraphics.DrawLine(NewPen, DistX0, TheBox.Top, DistX0, TheBox.Top + TheBox.Height)
-            CreateGraphics.DrawLine(NewPen, X, TheBox.Top, X, TheBox.Top + TheBox.Height)
-            CreateGraphics.DrawLine(NewPen, DistX0, DistY0, X, DistY0)
+            Using g As Graphics = CreateGraphics()
+                g.DrawLine(NewPen, DistX0, TheBox.Top, DistX0, TheBox.Top + TheBox.Height)
+                g.DrawLine(NewPen, X, TheBox.Top, X, TheBox.Top + TheBox.Height)
+                g.DrawLine(NewPen, DistX0, DistY0, X, DistY0)
+            End Using
         Else
             Coord = Format(Math.Abs((DistY0 - Y) * (gBox.MaxY - gBox.MinY) / TheBox.Height), "#0.000") & YUnits(gBox.GraphType)
             ShowCoords(Coord, TheBox, X, Y)
 
             'draw small horizontal lines at old & new point
-            CreateGraphics.DrawLine(NewPen, TheBox.Left, DistY0, TheBox.Left + TheBox.Width, DistY0)
-            CreateGraphics.DrawLine(NewPen, TheBox.Left, Y, TheBox.Left + TheBox.Width, Y)
-            CreateGraphics.DrawLine(NewPen, DistX0, DistY0, DistX0, Y)
+            Using g As Graphics = CreateGraphics()
+                g.DrawLine(NewPen, TheBox.Left, DistY0, TheBox.Left + TheBox.Width, DistY0)
+                g.DrawLine(NewPen, TheBox.Left, Y, TheBox.Left + TheBox.Width, Y)
+                g.DrawLine(NewPen, DistX0, DistY0, DistX0, Y)
+            End Using
         End If
         NewPen.Dispose()
     End Sub
@@ -418,7 +429,9 @@ Partial Public Class SMCAAView
         If X1 > X2 Then Swap(X1, X2)
         If Y1 > Y2 Then Swap(Y1, Y2)
         Pen.DashStyle = Drawing2D.DashStyle.DashDotDot
-        CreateGraphics.DrawRectangle(Pen, X1, Y1, X2 - X1, Y2 - Y1)
+        Using g As Graphics = CreateGraphics()
+            g.DrawRectangle(Pen, X1, Y1, X2 - X1, Y2 - Y1)
+        End Using
         Pen.Dispose()
     End Sub
 
