@@ -117,6 +117,7 @@ Partial Public Class SMCAAView
                 gBox.DefMinY = raptorAdapter.GetGraphBottom(0, GraphType.ReturnLoss)
         End Select
 
+        RLMagTop = CSng(rVal(ExtractParameter(TraceData, "RL_MAG_TOP", , , "")))
         RLMagBot = CSng(rVal(ExtractParameter(TraceData, "RL_MAG_BOTTOM", ,, "")))
 
         If gBox.DefMaxY = 0 And gBox.DefMinY = 0 Then
@@ -469,11 +470,14 @@ Partial Public Class SMCAAView
     End Function
 
     Public Sub Preview2File(ByVal Filename As String, ByVal JPEGFile As String)
-        GetPreview(Filename)
+        Dim sPrevFile As String = CurrentFile
+        Dim previewImage As Image = GetPreview(Filename)
 
         ' The save comes before the reload, so the file holds the bitmap as GetPreview left it,
         ' including any warning text.
-        ctlBitmap.Save(JPEGFile)
+        If previewImage IsNot Nothing Then ctlBitmap.Save(JPEGFile)
+
+        CurrentFile = sPrevFile
 
         ' Reload the current file if there is one
         If CurrentFile > "" Then LoadFromFile(CurrentFile)
@@ -509,11 +513,12 @@ Partial Public Class SMCAAView
 
             GetPreview = Me.ctlBitmap
 
-            ' This is set back to 0 only on the successful load path.
+            ' This is set back to 0 on both load paths.
             iPreviewMode = drPrevType.drPreview ' Reset the preview mode for normal on screen loads
         Else
             ' Nothing is returned when the file fails to load, and no warning text is drawn.
             GetPreview = Nothing
+            iPreviewMode = drPrevType.drPreview ' Reset the preview mode for normal on screen loads
         End If
 
     End Function
