@@ -481,10 +481,10 @@ Partial Public Class SMCAAView
         TraceData = CreateDietPepsiLimitLines(TraceData)
 
 
-        ' A name without a dot gets "vna" appended with no dot, so "trace" becomes "tracevna" and
+        ' A name without a dot gets ".vna" appended, so "trace" becomes "trace.vna" and
         ' then takes the .vna branch below.
         If InStr(Filename, ".") = 0 Then
-            Filename = Filename & "vna"
+            Filename = Filename & ".vna"
         End If
         '####################################################################################################
         ' Open the filename indicated above 
