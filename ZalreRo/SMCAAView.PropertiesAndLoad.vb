@@ -87,7 +87,7 @@ Partial Public Class SMCAAView
                     Else
                         Dim iAv As Integer = -maesParams.AveragingState
                         Dim sAvg = ""
-                        If iAv = 0 Then sAvg = "ON" Else sAvg = "OFF"
+                        If iAv = 0 Then sAvg = "OFF" Else sAvg = "ON"
                         TraceInfo &= vbCrLf & "Averaging = " & sAvg
                     End If
                     TraceInfo &= vbCrLf & "Smoothing % = " & rVal(maesParams.SmoothingPercent)
