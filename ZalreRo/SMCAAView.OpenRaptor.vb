@@ -33,12 +33,12 @@ Partial Public Class SMCAAView
 
         IsSPHVnaMode = False
 
+        Dim PrefRegKey As Microsoft.Win32.RegistryKey = Nothing
         Try
-            Dim PrefRegKey As Microsoft.Win32.RegistryKey
             ' CreateSubKey makes sure the key exists, so the read-only OpenSubKey below does not
             ' return Nothing on first run. Any registry error is ignored and the current values
             ' are kept.
-            PrefRegKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\AMST\CurrentApp")
+            Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\AMST\CurrentApp").Close()
             PrefRegKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\AMST\CurrentApp", False)
 
             ' Names already set on the control win over the stored preferences.
@@ -54,6 +54,8 @@ Partial Public Class SMCAAView
 
             PrefRegKey.Close()
         Catch ex As Exception
+        Finally
+            If PrefRegKey IsNot Nothing Then PrefRegKey.Close()
         End Try
 
 
