@@ -35,6 +35,7 @@ Partial Public Class SMCAAView
         Try
             Dim regKey As Microsoft.Win32.RegistryKey
             regKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\AMST\CurrentApp")
+            regKey.Close()
             regKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\AMST\CurrentApp", False)
 
             ' Names already set are kept, but the marker type is always replaced. Any registry
