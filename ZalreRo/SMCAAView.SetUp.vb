@@ -85,7 +85,11 @@ Partial Public Class SMCAAView
         BackColor = cBackground
         ' BackColor is set first, so even a tiny control gets its background. The exit avoids
         ' creating a bitmap with zero or negative size, which the Bitmap constructor rejects.
-        If MyTarget.Width <= 10 Or MyTarget.Height <= 10 Then Exit Sub
+        If MyTarget.Width <= 10 Or MyTarget.Height <= 10 Then
+            Font2.Dispose()
+            Font1.Dispose()
+            Exit Sub
+        End If
 
         ctlBitmap = New Bitmap(MyTarget.Width, MyTarget.Height)
         ctlGraphics = Graphics.FromImage(ctlBitmap)
@@ -103,6 +107,7 @@ Partial Public Class SMCAAView
         If iPreviewMode = drPrevType.drRealTime Then
             ' Font1 is rebuilt because FontScale was changed to 2 above. The text height must be
             ' measured with the font that is actually used.
+            Font1.Dispose()
             Font1 = New Font("Arial", FontScale)
             iTextHent = ctlGraphics.MeasureString("Hy", Font1).Height
         Else
@@ -300,7 +305,9 @@ Partial Public Class SMCAAView
         ' Only preview copies the bitmap straight onto the control. Other modes leave the finished
         ' image in ctlBitmap.
         If iPreviewMode = drPrevType.drPreview Then
-            CreateGraphics().DrawImage(ctlBitmap, 0, 0)
+            Using g As Graphics = CreateGraphics()
+                g.DrawImage(ctlBitmap, 0, 0)
+            End Using
         End If
 
         Focus()
@@ -590,6 +597,7 @@ Partial Public Class SMCAAView
         Pen1.Dispose()
         Pen2.Dispose()
         Pen3.Dispose()
+        Br1.Dispose()
         Font1.Dispose()
 
     End Sub
