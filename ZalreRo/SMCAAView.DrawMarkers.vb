@@ -184,6 +184,7 @@ Partial Public Class SMCAAView
         If XRadius < YRadius Then YRadius = XRadius
         EffectiveRadius = MyData.SmithZoom * YRadius
         SmithScale = EffectiveRadius
+        Font1.Dispose()
     End Function
 
 #End Region
@@ -656,12 +657,12 @@ Partial Public Class SMCAAView
                             End If 'If X...
 
                         ElseIf (tempX < gBox.MinX) Then
-                            sText = "◄" & VB.Format(i + 1, "")
+                            sText = "◄Δ" & VB.Format(i + 1, "")
                             Y = gBox.Location.Top + i * (gBox.Location.Height - 10) / 6 + 5
                             ctlGraphics.DrawString(sText, TextDef, TextBrush2, gBox.Location.Left + 2, Y)
 
                         ElseIf (tempX > gBox.MaxX) Then
-                            sText = VB.Format(i + 1, "") & "►"
+                            sText = "Δ" & VB.Format(i + 1, "") & "►"
                             sx = ctlGraphics.MeasureString(sText, TextDef)
                             iTextWidth = sx.Width
                             Y = gBox.Location.Top + i * (gBox.Location.Height - 10) / 6 + 5
