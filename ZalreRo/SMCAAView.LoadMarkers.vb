@@ -121,7 +121,7 @@ Partial Public Class SMCAAView
             MyData.MarkerList(1).DeltaMarkers(m).State = Val(ExtractParameter(TDCh1, "MKR_REF_FLAGS" & mval + 1, -1, 1, "")) 'Marker status flags
             MyData.MarkerList(1).ProcessDeltaMarkerState(m)
             SetMarker2Freq(MyData.MarkerList(1).DeltaMarkers(m).Freq, m, MyData.iDrawComplexModeCH2, 1)
-            MyData.MarkerList(1).bDeltaActive = MyData.MarkerList(0).State(m).IsDelta And MyData.MarkerList(0).State(m).IsOn
+            MyData.MarkerList(1).bDeltaActive = MyData.MarkerList(1).State(m).IsDelta And MyData.MarkerList(1).State(m).IsOn
 
             MyData.OriginalActiveChannel = MyData.ActiveChannel
             ' In single display with channel 1 active, list 0 is reloaded from the MKR_CHAN1
@@ -167,7 +167,7 @@ Partial Public Class SMCAAView
             MyData.MarkerList(2).DeltaMarkers(m).State = Val(ExtractParameter(TDCh1, "MKR_REF_FLAGS" & mval + 1, -1, 1, "")) 'Marker status flags
             MyData.MarkerList(2).ProcessDeltaMarkerState(m)
             SetMarker2Freq(MyData.MarkerList(2).DeltaMarkers(m).Freq, m, MyData.iDrawComplexModeCH2, 1)
-            MyData.MarkerList(2).bDeltaActive = MyData.MarkerList(0).State(m).IsDelta And MyData.MarkerList(0).State(m).IsOn
+            MyData.MarkerList(2).bDeltaActive = MyData.MarkerList(2).State(m).IsDelta And MyData.MarkerList(2).State(m).IsOn
 
             MyData.MarkerList(3).Markers(m).Freq = rVal(ExtractParameter(TDCh1, "MKR_REF_FREQM" & mval, -1, iDataType, "")) / mFactor
             MyData.MarkerList(3).Markers(m).State = Val(ExtractParameter(TDCh1, "MKR_REF_FLAGS" & mval, -1, 1, "")) 'Marker status flags
@@ -180,7 +180,7 @@ Partial Public Class SMCAAView
             MyData.MarkerList(3).DeltaMarkers(m).State = Val(ExtractParameter(TDCh1, "MKR_REF_FLAGS" & mval + 1, -1, 1, "")) 'Marker status flags
             MyData.MarkerList(3).ProcessDeltaMarkerState(m)
             SetMarker2Freq(MyData.MarkerList(3).DeltaMarkers(m).Freq, m, MyData.iDrawComplexModeCH2, 1)
-            MyData.MarkerList(3).bDeltaActive = MyData.MarkerList(0).State(m).IsDelta And MyData.MarkerList(0).State(m).IsOn
+            MyData.MarkerList(3).bDeltaActive = MyData.MarkerList(3).State(m).IsDelta And MyData.MarkerList(3).State(m).IsOn
 
             m += 1
         Next
@@ -357,7 +357,7 @@ Partial Public Class SMCAAView
             MyData.MarkerList(1).DeltaMarkers(m).State = Val(ExtractParameter(TDCh1, "MKR_REF_FLAGS" & mval + 1, -1, 1, "")) 'Marker status flags
             MyData.MarkerList(1).ProcessDeltaMarkerState(m)
             SetMarker2Freq(MyData.MarkerList(1).DeltaMarkers(m).Freq, m, MyData.iDrawComplexModeCH2, 1)
-            MyData.MarkerList(1).bDeltaActive = MyData.MarkerList(0).State(m).IsDelta And MyData.MarkerList(0).State(m).IsOn
+            MyData.MarkerList(1).bDeltaActive = MyData.MarkerList(1).State(m).IsDelta And MyData.MarkerList(1).State(m).IsOn
 
             MyData.OriginalActiveChannel = MyData.ActiveChannel
             If Not isDietPepsiDualDisplay Then
@@ -400,7 +400,7 @@ Partial Public Class SMCAAView
             MyData.MarkerList(2).DeltaMarkers(m).State = Val(ExtractParameter(TDCh1, "MKR_REF_FLAGS" & mval + 1, -1, 1, "")) 'Marker status flags
             MyData.MarkerList(2).ProcessDeltaMarkerState(m)
             SetMarker2Freq(MyData.MarkerList(2).DeltaMarkers(m).Freq, m, MyData.iDrawComplexModeCH2, 1)
-            MyData.MarkerList(2).bDeltaActive = MyData.MarkerList(0).State(m).IsDelta And MyData.MarkerList(0).State(m).IsOn
+            MyData.MarkerList(2).bDeltaActive = MyData.MarkerList(2).State(m).IsDelta And MyData.MarkerList(2).State(m).IsOn
 
             MyData.MarkerList(3).Markers(m).Freq = rVal(ExtractParameter(TDCh1, "MKR_REF_FREQM" & mval, -1, iDataType, "")) / mFactor
             MyData.MarkerList(3).Markers(m).State = Val(ExtractParameter(TDCh1, "MKR_REF_FLAGS" & mval, -1, 1, "")) 'Marker status flags
@@ -413,7 +413,7 @@ Partial Public Class SMCAAView
             MyData.MarkerList(3).DeltaMarkers(m).State = Val(ExtractParameter(TDCh1, "MKR_REF_FLAGS" & mval + 1, -1, 1, "")) 'Marker status flags
             MyData.MarkerList(3).ProcessDeltaMarkerState(m)
             SetMarker2Freq(MyData.MarkerList(3).DeltaMarkers(m).Freq, m, MyData.iDrawComplexModeCH2, 1)
-            MyData.MarkerList(3).bDeltaActive = MyData.MarkerList(0).State(m).IsDelta And MyData.MarkerList(0).State(m).IsOn
+            MyData.MarkerList(3).bDeltaActive = MyData.MarkerList(3).State(m).IsDelta And MyData.MarkerList(3).State(m).IsOn
 
             m += 1
         Next
