@@ -29,6 +29,7 @@ Partial Public Class SMCAAView
         ' box; any rejected click clears the active marker and delta.
         If AppVersion < MarkerAppVersionCutoff Then
             If Not (bShowMarkerTable And BoxCount = 1) Then
+                tFont.Dispose()
                 MyData.ActiveMarker = -1
                 MyData.bDeltaActive = False
                 PickMarkerTable = False
@@ -36,6 +37,7 @@ Partial Public Class SMCAAView
             End If
         Else
             If Not bShowMarkerTable Then
+                tFont.Dispose()
                 MyData.ActiveMarker = -1
                 MyData.bDeltaActive = False
                 PickMarkerTable = False
@@ -411,15 +413,17 @@ Partial Public Class SMCAAView
                 Dim lineLabel As String
                 ' The "00.0" format pads to two integer digits with one decimal, e.g. 7.5 gives
                 ' "07.5".
-                lineLabel = GraphBoxes(0).LimitLines(0, 1, 0).ToString("00.0")
+                lineLabel = gBox.LimitLines(0, 1, 0).ToString("00.0")
                 If Not UpperLimitLineColor.IsEmpty Then
                     Dim aBrush As New SolidBrush(UpperLimitLineColor)
                     ctlGraphics.DrawString("Limit Line " & lineLabel, aFont, aBrush, x0 + 5, y0)
+                    aBrush.Dispose()
                 Else
                     ' Turquoise is used when no upper colour is set.
                     ctlGraphics.DrawString("Limit Line " & lineLabel, aFont, System.Drawing.Brushes.Turquoise, x0 + 5, y0)
 
                 End If
+                aFont.Dispose()
             End If
 
             ctlGraphics.Clip = OldClip
