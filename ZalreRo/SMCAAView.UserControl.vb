@@ -99,6 +99,7 @@ Partial Public Class SMCAAView
             AutoRedraw = True
             Exit Try
         Catch er As Exception
+            AutoRedraw = True
             MsgBox("Error loading requested file." & vbCrLf & er.Message, MsgBoxStyle.Critical, "File Error")
 
         End Try
@@ -236,6 +237,7 @@ Partial Public Class SMCAAView
             End If
 
             FileOpen(1, Overlay.Name, OpenMode.Input)
+            Try
             While Not EOF(1) And overlayAdapter Is Nothing
                 record = LineInput(1)
                 If UseApp Then
@@ -292,7 +294,9 @@ Partial Public Class SMCAAView
 
             LoadedOK = True
             Overlay.HaveData = LoadedOK
-            FileClose(1)
+            Finally
+                FileClose(1)
+            End Try
             Overlay.LogMag = LogMag
         End If
         Return LoadedOK
