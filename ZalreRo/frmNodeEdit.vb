@@ -7,8 +7,8 @@ Public Class frmNodeEdit
     Friend Shared EditNodePower As Single
 
     Public Sub LoadGrid()
-      txtFrequency.Text = Format(EditNodeFrequency, "")
-      txtPower.Text = Format(EditNodePower, "")
+      txtFrequency.Text = EditNodeFrequency.ToString(System.Globalization.CultureInfo.InvariantCulture)
+      txtPower.Text = EditNodePower.ToString(System.Globalization.CultureInfo.InvariantCulture)
     End Sub
 
     Private Sub txtFrequency_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtFrequency.KeyPress
