@@ -354,9 +354,9 @@ Public Module modPlots
                 Dim ss() As String
                 ss = Split(tData(tp), "=")
                 If UBound(ss) = 1 Then
-                    Target.DrawString(ss(0), MyFont, br, 6, RowTop)
+                    Target.DrawString(ss(0), MyFont, br, bBox.Left + 6, RowTop)
                     ' Values are right-aligned 6 pixels inside the width of each half.
-                    tx = (bBox.Width / 2 - 6 - Target.MeasureString(ss(1), MyFont).Width)
+                    tx = (bBox.Left + bBox.Width / 2 - 6 - Target.MeasureString(ss(1), MyFont).Width)
                     Target.DrawString(ss(1), MyFont, br, tx, RowTop)
                 End If
             End If
@@ -366,8 +366,8 @@ Public Module modPlots
                 Dim ss() As String
                 ss = Split(tData(ty), "=")
                 If UBound(ss) = 1 Then
-                    Target.DrawString(ss(0), MyFont, br, 6 + bBox.Width / 2, RowTop)
-                    tx = (2 * bBox.Width / 2 - 6 - Target.MeasureString(ss(1), MyFont).Width)
+                    Target.DrawString(ss(0), MyFont, br, bBox.Left + 6 + bBox.Width / 2, RowTop)
+                    tx = (bBox.Left + 2 * bBox.Width / 2 - 6 - Target.MeasureString(ss(1), MyFont).Width)
                     Target.DrawString(ss(1), MyFont, br, tx, RowTop)
                 End If
             End If
@@ -378,13 +378,15 @@ Public Module modPlots
         ' Vertical lines go at each half's left edge and midpoint, plus one at the right edge
         ' below; all start under the title row.
         For i = 0 To 1
-            tx = (i * bBox.Width / 2 + 2)
+            tx = (bBox.Left + i * bBox.Width / 2)
             Target.DrawLine(tPen, tx, bBox.Top + RowHeight, tx, RowTop)
-            tx = ((i + 0.5) * bBox.Width / 2)
+            tx = (bBox.Left + (i + 0.5) * bBox.Width / 2)
             Target.DrawLine(tPen, tx, bBox.Top + RowHeight, tx, RowTop)
         Next i
-        tx = bBox.Width + 2
+        tx = bBox.Left + bBox.Width
         Target.DrawLine(tPen, tx, bBox.Top + RowHeight, tx, RowTop)
+        tPen.Dispose()
+        br.Dispose()
     End Sub
 
     Public Sub ChangeSmoothingPercent(ByRef SPercent As Single, ByVal Increment As Integer)
@@ -440,6 +442,7 @@ Public Module modPlots
         GetTempFileName(Buffer, "XSUM", 0, tempFileName)
         p = InStr(tempFileName, vbNullChar)
         If p > 0 Then tempFileName = Left(tempFileName, p - 1)
+        If File.Exists(tempFileName) Then File.Delete(tempFileName)
         ' Always returns True.
         TestCheckSum = True
     End Function
@@ -572,8 +575,8 @@ Public Module modPlots
         Dim p As Integer, Part1 As String, Part2 As String
         Part2 = ""
         p = InStr(1, TraceData, sSectionName, vbTextCompare)
-        If p > 1 Then
-            'At least part of trace is before section, get it first
+        If p > 0 Then
+            'Get whatever part of trace is before section first
             Part1 = Left(TraceData, p - 1)
             'Now get whatever is after the section
             p = InStr(p + 1, TraceData, "#", vbTextCompare)
@@ -585,7 +588,7 @@ Public Module modPlots
         Else
             'Section not in TraceData so add it
             'There are no other sections after LIMITS so only add before the EOT
-            TraceData += vbCrLf & sSectionName & sSectionText
+            TraceData += vbCrLf & sSectionName & vbCrLf & sSectionText
         End If
     End Sub
 
