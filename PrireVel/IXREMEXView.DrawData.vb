@@ -16,8 +16,7 @@ Partial Public Class IXREMEXView
         Dim GraphBrush As New SolidBrush(cBackground)
 
         Dim x1, x2, y1, y2 As Single
-        ' i is Int16, so every point loop here overflows on traces longer than 32768 points.
-        Dim i As Int16
+        Dim i As Integer
 
         Dim OvrTrace(4) As Boolean
 
