@@ -178,14 +178,13 @@ Partial Public Class IXREMEXView
     ''' </summary>
     Private Function GetMarkerIndex(ByRef freqValue As Double) As Int32
 
-        Dim i As Int16
+        Dim i As Integer
 
         If MyX Is Nothing = True Then
             Return 0
         End If
 
-        ' Int16 limits MyX to 32767 samples before this overflows.
-        Dim lastIndex As Int16 = UBound(MyX)
+        Dim lastIndex As Integer = UBound(MyX)
         For i = 0 To lastIndex - 1
             If MyX(i) > freqValue Then Exit For
         Next i
