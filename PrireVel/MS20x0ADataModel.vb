@@ -318,7 +318,7 @@ Public Class MS20x0ADataModel : Inherits BaseDataModel
     ''' <param name="markerId">The marker Id.</param>
     ''' <param name="enable">True to enable and False to disable.</param>
     Public Overrides Sub EnableMarker(ByVal markerId As Integer, ByVal enable As Boolean)
-        Me(markerId, "MarkerState").value = "0"
+        Me(markerId, "MarkerState").value = If(enable, "1", "0")
     End Sub
 
     ''' <summary>
