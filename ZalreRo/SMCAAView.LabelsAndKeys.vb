@@ -462,21 +462,21 @@ Partial Public Class SMCAAView
                     ' Outside preview mode 0 the bitmap is redrawn but not copied to the screen
                     ' here.
                     If iPreviewMode = drPrevType.drPreview Then
-                        CreateGraphics.DrawImage(ctlBitmap, 0, 0)
+                        RedrawBitmap()
                     End If
                 Else
                     ' turns it black to follow the primary color scheme
                     globalTitleColor = cTextColor
                     DrawTitles(globalTitleColor, globalSubTitleColor)
                     If iPreviewMode = drPrevType.drPreview Then
-                        CreateGraphics.DrawImage(ctlBitmap, 0, 0)
+                        RedrawBitmap()
                     End If
                 End If
             ElseIf (e.Y >= titleBox.Y And e.Y <= titleBox.Y + titleBox.Height) Then
                 globalTitleColor = cTextColor
                 DrawTitles(globalTitleColor, globalSubTitleColor)
                 If iPreviewMode = drPrevType.drPreview Then
-                    CreateGraphics.DrawImage(ctlBitmap, 0, 0)
+                    RedrawBitmap()
                 End If
             End If
 
@@ -486,21 +486,21 @@ Partial Public Class SMCAAView
                     globalSubTitleColor = Color.CornflowerBlue
                     DrawTitles(globalTitleColor, globalSubTitleColor)
                     If iPreviewMode = drPrevType.drPreview Then
-                        CreateGraphics.DrawImage(ctlBitmap, 0, 0)
+                        RedrawBitmap()
                     End If
                 Else
                     ' turns it black to follow the primary color scheme
                     globalSubTitleColor = cTextColor
                     DrawTitles(globalTitleColor, globalSubTitleColor)
                     If iPreviewMode = drPrevType.drPreview Then
-                        CreateGraphics.DrawImage(ctlBitmap, 0, 0)
+                        RedrawBitmap()
                     End If
                 End If
             ElseIf (e.Y >= subTitleBox.Y And e.Y <= subTitleBox.Y + subTitleBox.Height) Then
                 globalSubTitleColor = cTextColor
                 DrawTitles(globalTitleColor, globalSubTitleColor)
                 If iPreviewMode = drPrevType.drPreview Then
-                    CreateGraphics.DrawImage(ctlBitmap, 0, 0)
+                    RedrawBitmap()
                 End If
             End If
         Else
@@ -510,7 +510,7 @@ Partial Public Class SMCAAView
                 globalSubTitleColor = cTextColor
                 DrawTitles(globalTitleColor, globalSubTitleColor)
                 If iPreviewMode = drPrevType.drPreview Then
-                    CreateGraphics.DrawImage(ctlBitmap, 0, 0)
+                    RedrawBitmap()
                 End If
             End If
         End If
@@ -619,12 +619,12 @@ Partial Public Class SMCAAView
                 ' begin zooming
                 If iMouseMode = MouseModes.Zoom And iType = BoxTypes.Linear Then
 
-                    CreateGraphics.DrawImage(ctlBitmap, 0, 0)
+                    RedrawBitmap()
                     ShowZoomLines(TheBox, mouseX, mouseY)
                     Exit Sub
                 ElseIf iMouseMode = MouseModes.Zoom And iType = BoxTypes.Smith Then
 
-                    CreateGraphics.DrawImage(ctlBitmap, 0, 0)
+                    RedrawBitmap()
                     ShowZoomLines(TheBox, mouseX, mouseY)
                     Exit Sub
                 End If
@@ -713,6 +713,12 @@ Partial Public Class SMCAAView
             End If
         End If
 
+    End Sub
+
+    Private Sub RedrawBitmap()
+        Using g As Graphics = CreateGraphics()
+            g.DrawImage(ctlBitmap, 0, 0)
+        End Using
     End Sub
 
 End Class
