@@ -52,6 +52,16 @@ Public Class IXREMEXViewCommandTests
         Dim w = Load(file)
         Assert.Equal(-35.0F, w.LimitLines(0, 1, 1))
         Assert.Equal(1050.0F, w.LimitLines(0, 0, 1))
+        ' With no line picked a node menu does nothing; an added third node is saved too.
+        w.ActiveLine = -1
+        Click(w, "menuHorzRight")
+        w.ActiveLine = 0
+        w.ActiveNode = 0
+        Click(w, "menuAddNode")
+        Assert.True(w.SaveFile(file))
+        Dim x = Load(file)
+        Assert.Equal(3, x.LimitNodeCount(0))
+        Assert.Equal(-35.0F, x.LimitLines(0, 1, 2))
         IO.File.Delete(file)
     End Sub
 
@@ -182,6 +192,11 @@ Public Class IXREMEXViewCommandTests
         Assert.Equal(1, v.GetTraceStatus() And 1)
         Assert.Equal("FMSPA", v.TraceExtension())
         Assert.False(v.GPSAvailable())
+        ' A trace longer than 32767 points is kept and drawn.
+        Dim xs = Enumerable.Range(0, 40000).Select(Function(i) 900.0 + i / 200.0).ToArray()
+        v.SetData(xs, xs.Select(Function(f) -50.0).ToArray())
+        Assert.True(v.HaveData)
+        Assert.NotNull(v.GetPicture())
         IO.File.WriteAllText(file, "# GPS" & vbCrLf & "GPS_FIX_AVAIL=1" & vbCrLf & "GPS_FIX_TIME=12:00" & vbCrLf &
             "GPS_FIX_LONGITUDE=13.4" & vbCrLf & "GPS_FIX_LATITUDE=52.5" & vbCrLf)
         v.LoadFromFile(file)

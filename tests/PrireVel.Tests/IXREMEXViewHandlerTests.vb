@@ -92,6 +92,11 @@ Public Class IXREMEXViewHandlerTests
             Assert.Equal(1040.0, v.Markers(0).Freq, 6)
             Assert.Equal(-53.5, v.Markers(0).Power, 6)
             Assert.False(panel.Visible)
+            ' A click on the lower part of a row (20 pixels each, under an 18-pixel header) picks that row.
+            Dim lower As New MouseEventArgs(MouseButtons.Left, 1, table.X + 10, table.Y + 35, 0)
+            table.HandleMouseDown(lower)
+            table.HandleMouseUp(lower)
+            Assert.Equal(0, CInt(table.ActiveMarker))
         End Using
         IO.File.Delete(file)
     End Sub

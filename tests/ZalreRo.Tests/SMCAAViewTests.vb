@@ -191,6 +191,9 @@ Public Class SMCAAViewTests
         Assert.Equal(1000.0F, box.MinX)
         Assert.Equal(3000.0F, box.MaxX)
         Assert.Equal(6.02, box.YData(0), 2)
+        ' A name without an extension is saved with ".vna".
+        view.SaveFile(IO.Path.Combine(dir, "trace"))
+        Assert.True(IO.File.Exists(IO.Path.Combine(dir, "trace.vna")))
     End Sub
 
     ''' <summary>SavePreset and LoadPreset, the members the marker preset menus call, through their file dialogs.</summary>
@@ -301,6 +304,7 @@ Public Class SMCAAViewTests
         ClickMenu("menuSaveDataFile")
         Assert.True(view.LoadFromFile(view.CurrentFileName))
         Assert.Equal(25.0F, view.LimitNodeX(0, 1))
+        Assert.Contains("Averaging = OFF", view.TraceInfo())
         view.LoadFromFile(WriteSmcaa())
         Dim box As SMCAAView.GraphBox = view.GraphBoxes(0)
         Click(MouseButtons.Left, box.Location.Left + 1, box.Location.Top + CInt((15 - box.MaxY) * box.Location.Height / (box.MinY - box.MaxY)))
@@ -409,6 +413,14 @@ Public Class SMCAAViewTests
         Using thumb As Image = Image.FromFile(png)
             Assert.Equal(New Size(220, 180), thumb.Size)
         End Using
+        ' A thumbnail of another file, or a preview of one that fails to load, leaves the view on its own file.
+        Dim other As String = IO.Path.Combine(dir, "other.smcaa")
+        IO.File.Copy(file, other)
+        view.Preview2File(other, png)
+        Assert.Equal(file, view.CurrentFileName)
+        Assert.Null(view.GetPreview(IO.Path.Combine(dir, "missing.smcaa")))
+        view.LoadFromFile(file)
+        Assert.Equal(view.Size, view.GetPicture().Size)
         Dim src As String = Regex.Match(report, "src=""([^""]+)""").Groups(1).Value
         Assert.True(IO.File.Exists(src), src)
         Assert.Contains("Measurement Parameters", report)
