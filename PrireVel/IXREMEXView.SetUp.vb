@@ -557,7 +557,7 @@ Partial Public Class IXREMEXView
                 ' A match counts only when the character before it is below a space, such as the
                 ' CR or LF ending the previous line. A name that is the tail of a longer name is
                 ' skipped.
-                If (Mid(fileContents, Current - 1, 1) < " ") Then
+                If Current = 1 OrElse (Mid(fileContents, Current - 1, 1) < " ") Then
                     Exit While
                 End If
                 Current = InStr(Current + 1, fileContents, (sPName & "="), vbTextCompare)
