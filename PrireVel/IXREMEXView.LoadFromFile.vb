@@ -232,19 +232,9 @@ Partial Public Class IXREMEXView
         ReDim Overlay.Y(Points)
         LoadOverlayData = False
         If Overlay.Name <> "" Then
-            ' Dir returns "" when the file is missing. The directory of the current file is
-            ' tried next, and if that also fails the result is False and HaveData is left
-            ' untouched.
-            If Dir(Overlay.Name) = "" Then
-                ' Try adding current path
-                Dim iLoc As Short = InStrRev(CurrentFileName, "\")
-                Dim Temp As String = Strings.Left(CurrentFileName, iLoc) + Overlay.Name
-                If Dir(Temp) = "" Then
-                    Exit Function
-                Else
-                    Overlay.Name = Temp
-                End If
-            End If
+            ' ResolveOverlayName has already tried the directory of the current file. If the
+            ' file is still missing the result is False and HaveData is left untouched.
+            If Dir(Overlay.Name) = "" Then Exit Function
             iFrequency = 0
             ' Divided by 1,000,000, so 2,400,000,000 becomes 2400.
             StartF = ixremexModel.GetSpectrumSetting("StartFrequency").value / 1000000
