@@ -263,9 +263,7 @@ Partial Public Class SMCAAView
                     SetUpControl()
                     Exit Sub
                 End If
-                Using g As Graphics = CreateGraphics()
-                    g.DrawImage(ctlBitmap, 0, 0) 'Redraw the control
-                End Using
+                RedrawBitmap() 'Redraw the control
             End If
         End With
     End Sub
