@@ -745,9 +745,7 @@ Partial Public Class IXREMEXView
             Call DrawMarkerTable()
         End If
         ' Copies the whole back bitmap onto the control surface.
-        Using g As Graphics = Me.CreateGraphics
-            g.DrawImage(ctlBitmap, 0, 0)
-        End Using
+        RedrawBitmap()
         PanelEntry.Visible = False
     End Sub
 

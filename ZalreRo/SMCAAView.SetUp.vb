@@ -305,9 +305,7 @@ Partial Public Class SMCAAView
         ' Only preview copies the bitmap straight onto the control. Other modes leave the finished
         ' image in ctlBitmap.
         If iPreviewMode = drPrevType.drPreview Then
-            Using g As Graphics = CreateGraphics()
-                g.DrawImage(ctlBitmap, 0, 0)
-            End Using
+            RedrawBitmap()
         End If
 
         Focus()
