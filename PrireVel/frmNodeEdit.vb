@@ -37,13 +37,7 @@ Public Class frmNodeEdit
             Me.Close()
         ElseIf e.KeyChar.Equals(KEY_RTN) Then
             ' Enter in either box commits both fields, as OK does.
-            If RelativeStatus = -1 Then
-                EditNodeFrequency = CenterFreqVal - Val(txtFrequency.Text)
-            Else
-                EditNodeFrequency = Val(txtFrequency.Text)
-            End If
-            EditNodePower = Val(txtPower.Text)
-            Me.Close()
+            bttnOk_Click(sender, e)
         End If
     End Sub
 
@@ -56,13 +50,7 @@ Public Class frmNodeEdit
         ElseIf e.KeyChar.Equals(KEY_ESC) Then
             Me.Close()
         ElseIf e.KeyChar.Equals(KEY_RTN) Then
-            If RelativeStatus = -1 Then
-                EditNodeFrequency = CenterFreqVal - Val(txtFrequency.Text)
-            Else
-                EditNodeFrequency = Val(txtFrequency.Text)
-            End If
-            EditNodePower = Val(txtPower.Text)
-            Me.Close()
+            bttnOk_Click(sender, e)
         End If
     End Sub
 
