@@ -72,7 +72,7 @@ Partial Public Class IXREMEXView
             For i = 0 To 4
                 OvrTrace(i) = Overlays(i).bShowOverlay
                 If OvrTrace(i) And Overlays(i).HaveData = False Then
-                    OvrTrace(0) = LoadOverlayData(Overlays(i))
+                    OvrTrace(i) = LoadOverlayData(Overlays(i))
                 End If
             Next
         End If

@@ -499,7 +499,7 @@ Partial Public Class IXREMEXView
                 Dim nMkr As Integer
                 Dim bDeltaRow As Boolean = False
                 For nMkr = 0 To 11 'marker 12
-                    If Markers(nMkr).id = i + 1 Then
+                    If Markers(nMkr).id = i + 1 AndAlso (Markers(nMkr).State And MarkerStates.DeltaRef) = 0 Then
                         bDeltaRow = False
                         Exit For
                     End If
@@ -622,7 +622,7 @@ Partial Public Class IXREMEXView
                             Markers(nMkr).Peak = Markers(iNewRefMkr).Peak
                             Markers(nMkr).Freq = Markers(iNewRefMkr).Freq
                             Markers(nMkr).Point = Markers(iNewRefMkr).Point
-                            Markers(nMkr).Power = 0
+                            Markers(nMkr).Power = Markers(iNewRefMkr).Power
                             Markers(nMkr).Trace = Markers(iNewRefMkr).Trace
                             Markers(nMkr).Valley = Markers(iNewRefMkr).Valley
                         End If
@@ -633,15 +633,16 @@ Partial Public Class IXREMEXView
                     If Markers(nMkr).Power = 9999 Then
                         PrintOnControl("- -", newfont, mForeBrush, CInt(DistSpace + 4.5 * C), R) '+1
                     Else
-                        ' Delta amplitudes use sDeltaUnits rather than sUnits.
-                        s = Format((Markers(nMkr).Power * iMul), "#0.00") & sDeltaUnits
+                        ' Delta amplitudes are the level less the reference's, in sDeltaUnits rather
+                        ' than sUnits.
+                        s = Format(((Markers(nMkr).Power - Markers(iNewRefMkr).Power) * iMul), "#0.00") & sDeltaUnits
                         PrintOnControl(s, newfont, mForeBrush, CInt(DistSpace + 4.5 * C), R) '+1
                     End If
                 End If
                 backpen.Width = 1
 
+                iTextRows = iTextRows + 1
             End If
-            iTextRows = iTextRows + 1
         Next
         mFont.Dispose()
         boldFont.Dispose()

@@ -222,6 +222,7 @@ Partial Public Class IXREMEXView
 
         iIndex = 0
         Overlay.Name = ResolveOverlayName(Overlay.Name)
+        If Overlay.Name = "" OrElse Dir(Overlay.Name) = "" Then Exit Function
         overlayModel = RaptorDataModel.CreateInstance(Overlay.Name)
 
         ' This is the last index, so the arrays below get DisplayPointCount entries.

@@ -124,8 +124,6 @@ Partial Public Class IXREMEXView
                 Console.WriteLine(refFreq)
                 Console.WriteLine(dData)
 
-                Markers(i).Point = GetMarkerIndex(Markers(i).Freq)
-
                 dData = rVal(ixremexModel("MarkerValue(" & markerid & ")").value)
 
                 Markers(i).id = i + 1
@@ -140,9 +138,10 @@ Partial Public Class IXREMEXView
                 End If
 
                 Markers(i).Freq = ixremexModel("MarkerPosition(" & markerid & ")").value() / 1000000
+                Markers(i).Point = GetMarkerIndex(Markers(i).Freq)
                 ' A delta marker's shown level is the reference level plus the delta result,
                 ' converted together in one step.
-                Markers(i).Power = ixremexModel.ConvertMarkerUnits(FreqStr, refMarkerValue + resultValue, iUnits, Impedance)
+                Markers(i).Power = ixremexModel.ConvertMarkerUnits(FreqStr, refMarkerValue + dData, iUnits, Impedance)
 
                 Markers(i).State = CreateMarkerStateFlag(i)
 
@@ -154,6 +153,7 @@ Partial Public Class IXREMEXView
 
                 Markers(i).refState = CInt(ixremexModel("MarkerState(" & markerid & ")").value)
                 Markers(i).Funct = CStr(ixremexModel("MarkerFunction(" & markerid & ")").value)
+                Markers(i).Mode = FreqStr
 
                 If ZeroSpan Then
                     Markers(i).Freq = rVal(ixremexModel("MarkerPositionZeroSpan(" & markerid & ")").value) / 1000000.0

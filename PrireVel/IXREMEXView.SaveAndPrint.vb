@@ -250,6 +250,18 @@ Partial Public Class IXREMEXView
                 CSVMode = SaveFileDialog.FilterIndex - 1
             End If
         End If
+        Dim saved As Boolean = False
+        If Filename.Length > 0 Then
+            Try
+                saved = SaveFile(Filename) AndAlso TraceData <> Txt
+            Catch ex As Exception
+                MsgBox("There was an error creating the export file." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, "Export CSV")
+            End Try
+        End If
+        ' For a CSV or text name SaveFile leaves the CSV it wrote in TraceData, comma-separated. Its
+        ' commas become "=" so that the separators chosen below replace them, and the file is
+        ' written again.
+        TraceData = Replace(TraceData, ",", "=")
         ' Spaces before "=" are dropped so no separator is preceded by a space.
         TraceData = Replace(TraceData, " =", "=")
         Select Case CSVMode
@@ -262,14 +274,7 @@ Partial Public Class IXREMEXView
         End Select
         ' A comma is put before each "MHz".
         TraceData = Replace(TraceData, "MHz", ",MHz")
-        If Filename.Length > 0 Then
-            Try
-                SaveFile(Filename)
-            Catch ex As Exception
-                MsgBox("There was an error creating the export file." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, "Export CSV")
-            End Try
-        End If
-
+        If saved Then File.WriteAllText(Filename, TraceData)
         TraceData = Txt
     End Sub
 

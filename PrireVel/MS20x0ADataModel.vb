@@ -788,10 +788,11 @@ Public Class MS20x0ADataModel : Inherits BaseDataModel
 
     Public Overrides Sub SetLimitObject(value As Object, Optional type As Integer = 0)
 
-        ' An empty limits array is replaced by one with three slots (upper bound 2, indices 0 to
-        ' 2). Slots that are not assigned stay Nothing.
-        If GetRootNodeAsType(Of FMSpa.Rendalor).Application.Modes.Mode.Limits.Length = 0 Then
+        ' A limits array without a second slot is replaced by one with three slots (upper bound
+        ' 2, indices 0 to 2) that keeps its entries. Slots that are not assigned stay Nothing.
+        If GetRootNodeAsType(Of FMSpa.Rendalor).Application.Modes.Mode.Limits.Length < 2 Then
             Dim ad(2) As FMSpa.RendalorApplicationModesModeLimit
+            GetRootNodeAsType(Of FMSpa.Rendalor).Application.Modes.Mode.Limits.CopyTo(ad, 0)
             GetRootNodeAsType(Of FMSpa.Rendalor).Application.Modes.Mode.Limits = ad
         End If
 

@@ -62,7 +62,13 @@ Public Class IXREMEXViewCommandTests
         Dim x = Load(file)
         Assert.Equal(3, x.LimitNodeCount(0))
         Assert.Equal(-35.0F, x.LimitLines(0, 1, 2))
-        IO.File.Delete(file)
+        ' An MS20x0A file holding one limit entry gets a second for the lower line.
+        Dim one = Samples.WriteMS20x0A(Samples.TempFile("fmspa"))
+        IO.File.WriteAllText(one, IO.File.ReadAllText(one).Replace("<Limit state=""OFF""><Lower><Data/></Lower></Limit>", ""))
+        Checksum.Tools.ResetChecksum(one, Checksum.ChecksumCalculator.PrivateKey)
+        Assert.True(Load(one).SaveFile(one))
+        Assert.Equal(2, Load(one).LimitNodeCount(0))
+        IO.File.Delete(file) : IO.File.Delete(one)
     End Sub
 
     ' A drag in zoom mode narrows the scale and Undo Zoom restores it; the display
@@ -93,7 +99,8 @@ Public Class IXREMEXViewCommandTests
         IO.File.Delete(file)
     End Sub
 
-    ' An overlay file is drawn over the trace; title and note come back after a save.
+    ' An overlay file is drawn over the trace, also beside a shown overlay whose file is missing;
+    ' title and note come back after a save.
     <Fact>
     Public Sub OverlayTitleAndNoteAreShownAndSaved()
         Dim file = Samples.WriteMS276xA(Samples.TempFile("ixremex"))
@@ -102,6 +109,7 @@ Public Class IXREMEXViewCommandTests
         Dim v = Load(file)
         Dim overlays As ZalreRo.modPlots.OverlayStructure() = Member(v, "Overlays")
         overlays(0).Name = other
+        overlays(1).Name = Samples.TempFile("ixremex")
         v.ToggleOverlays()
         Dim b As Bitmap = v.GetPicture(), n = 0
         For x = 0 To b.Width - 1
@@ -133,6 +141,8 @@ Public Class IXREMEXViewCommandTests
         Dim csv = Path.ChangeExtension(file, "csv"), jpg = Path.ChangeExtension(file, "jpg")
         v.ExportCSV(csv, 0)
         Assert.Contains("MarkerPosition,1000000000", IO.File.ReadAllText(csv))
+        v.ExportCSV(csv, 1)
+        Assert.Contains("MarkerValue;-55,5", IO.File.ReadAllText(csv))
         v.SavePicture(jpg, True, True, False, 90)
         Using img = Image.FromFile(jpg)
             Assert.True(img.Height > 600, img.Height.ToString())
@@ -179,6 +189,29 @@ Public Class IXREMEXViewCommandTests
         Assert.False(v.Locked)
         Assert.Equal(-70.0, v.TracePower(0)(0))
         IO.File.Delete(file) : IO.File.Delete(preset) : IO.File.Delete(limits)
+    End Sub
+
+    ' A delta marker is read at its own position, and its level above 1000 is scaled like its
+    ' reference's. The report's compressed marker table gives it the row after its reference;
+    ' without a position it takes its reference's there.
+    <Fact>
+    Public Sub DeltaMarkerIsReadAndReported()
+        Dim file = Samples.WriteMS2710xA(Samples.TempFile("ixremex"))
+        Dim parts = IO.File.ReadAllText(file).Split({"<Marker>"}, StringSplitOptions.None)
+        parts(3) = parts(3).Replace("OFF""/><Setting id=""MarkerReference"" value=""0", "DELT""/><Setting id=""MarkerReference"" value=""1").
+            Replace("-55.5", "5000").Replace("1000000000", "1200000000").Replace("MarkerState"" value=""0", "MarkerState"" value=""1")
+        IO.File.WriteAllText(file, String.Join("<Marker>", parts))
+        Dim v = Load(file)
+        Assert.Equal(10.0F, v.Markers(2).Point)
+        Assert.Equal(-50.5, v.Markers(2).Power, 3)
+        v.bCompressMarkerTable = True
+        v.Markers(2).Point = -1
+        v.SavePicture(Path.ChangeExtension(file, "jpg"), False, False, False, 90)
+        Assert.Equal(2, v.VisibleMarkerRows(1))
+        Assert.Equal(1000.0, v.Markers(2).Freq, 3)
+        Assert.Equal(-55.5, v.Markers(2).Power, 3)
+        Assert.Equal("DELT", v.Markers(2).Mode)
+        IO.File.Delete(file) : IO.File.Delete(Path.ChangeExtension(file, "jpg"))
     End Sub
 
     ' The values the host asks for: trace points, trace bits, type and the GPS fix of
