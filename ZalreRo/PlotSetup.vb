@@ -626,12 +626,14 @@ Public Class PlotSetup
         iTemp -= chkSmith.Checked
         iTemp -= chkMilliRho.Checked
         iTemp -= chkPhase.Checked
+        iTemp -= chkMag.Checked
         iTemp -= chkCL.Checked
         iTemp -= chkGroupDelay.Checked
         iTemp -= chkDTFRL.Checked
         iTemp -= chkDTFSWR.Checked
         iTemp -= chk2Gain.Checked
         iTemp -= chk2Phase.Checked
+        iTemp -= chk2Mag.Checked
         iTemp -= chk2GroupDelay.Checked
 
         ' These tests use the numeric order of DrawModes. Modes below 11 count as S11 sweeps,

@@ -162,7 +162,7 @@ Public Sub LoadLimitLinePreset()
                     ExportOptions.Delimiter = ","
                 Case 1
                     ExportOptions.Delimiter = ";"
-                Case 3
+                Case 2, 3
                     ExportOptions.Delimiter = vbTab
             End Select
 
@@ -181,10 +181,11 @@ Public Sub LoadLimitLinePreset()
     Public Function RaptorSaveFile(Filename As String, CSVMode As Integer) As Boolean
         If (IsRaptor) Then
 
-            ' The extension picks the format: .s2p, .csv, or the native file for anything else.
+            ' The extension picks the format: .s2p, .csv or .txt, or the native file for anything
+            ' else.
             If IsS2PSelected(Filename) Then
                 Exports2p(Filename)
-            ElseIf IsCSVSelected(Filename) Then
+            ElseIf IsCSVSelected(Filename) OrElse System.IO.Path.GetExtension(Filename) = ".txt" Then
                 Return RaptorExportCSV(Filename, CSVMode)
             Else
                 Return SaveFileRaptorCAA(Filename)

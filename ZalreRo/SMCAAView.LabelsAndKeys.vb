@@ -85,21 +85,24 @@ Partial Public Class SMCAAView
 
         ' Labels step upward from ScaleMax and stop one step short of ScaleMin. For example,
         ' ScaleMax -40 and ScaleMin 0 give YStep 4 and labels -40 to -4. Because the step is made
-        ' positive, no label is drawn when ScaleMax exceeds ScaleMin.
-        For CurValue = ScaleMax To ScaleMin - YStep Step YStep
+        ' positive, no label is drawn when ScaleMax exceeds ScaleMin. A range too narrow for a step
+        ' (below 0.05) gets no labels.
+        If YStep > 0 Then
+            For CurValue = ScaleMax To ScaleMin - YStep Step YStep
 
-            yData = CurValue
-            pY0 = MyBox.Top + (CurValue - ScaleMax) / (ScaleMin - ScaleMax) * gBox.Location.Height
-            ' Text sits half a line below its tick position.
-            pY0 = CSng(pY0 + fnt.Height / 2)
+                yData = CurValue
+                pY0 = MyBox.Top + (CurValue - ScaleMax) / (ScaleMin - ScaleMax) * gBox.Location.Height
+                ' Text sits half a line below its tick position.
+                pY0 = CSng(pY0 + fnt.Height / 2)
 
-            yTick = Format(CurValue, sVal)
-            ' Tick text is right-aligned 3 px inside the box's right edge.
-            pX = CShort(MyBox.Left + MyBox.Width - 3 - ctlGraphics.MeasureString(yTick, fnt).Width)
+                yTick = Format(CurValue, sVal)
+                ' Tick text is right-aligned 3 px inside the box's right edge.
+                pX = CShort(MyBox.Left + MyBox.Width - 3 - ctlGraphics.MeasureString(yTick, fnt).Width)
 
 
-            ctlGraphics.DrawString(yTick, fnt, Myb, CSng(pX), pY0)
-        Next CurValue
+                ctlGraphics.DrawString(yTick, fnt, Myb, CSng(pX), pY0)
+            Next CurValue
+        End If
 
         ' display units label
         yLbl = "S11 (" & YUnits(gBox.GraphType) & ")"

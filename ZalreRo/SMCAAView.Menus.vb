@@ -174,7 +174,7 @@ Partial Public Class SMCAAView
             SaveFileDialog.FilterIndex = 1
             SaveFileDialog.OverwritePrompt = True
 
-            SaveFileDialog.ShowDialog()
+            If SaveFileDialog.ShowDialog() <> DialogResult.OK Then Return False
             Filename = SaveFileDialog.FileName
         End If
 

@@ -192,9 +192,12 @@ Partial Public Class SMCAAView
             MyData.Span = TEMP2 - TEMP
 
             DataObj.ZeroSpan = pt = 0
+            For ii As Integer = 0 To lastPointIndex
+                DataObj.Freq(ii) = DataObj.StartFreq + pt * ii
+            Next
         Else
-            ' Only this branch fills Freq point by point. Older files keep only the start value
-            ' and the span.
+            ' Freq is filled point by point from the start value and the step, as for older files
+            ' above.
             TEMP = rVal(ExtractParameter(TraceData, "FREQ_START"))
 
 
@@ -299,83 +302,80 @@ Partial Public Class SMCAAView
                         ' Fields are split on commas with optional spaces, or on runs of spaces.
                         ' For example, "1000000, -500000 2000000" gives three fields.
                         VNAData = System.Text.RegularExpressions.Regex.Split(s.Trim(), "[\s]*,[\s]*|[\s][\s]*")
-                        If AppVersion >= 5 Then
+                        ' Only rows with at most 15 fields are treated as data. Values are
+                        ' stored as millionths, so 500000 reads as 0.5.
+                        If UBound(VNAData) < 15 Then
 
-                            ' Only rows with at most 15 fields are treated as data. Values are
-                            ' stored as millionths, so 500000 reads as 0.5.
-                            If UBound(VNAData) < 15 Then
-
-                                If (DataObj.S11Valid = True) Then
-                                    TEMP = Val(VNAData(0))
-                                    If phase_is_degreesInFile Then
-                                        If TEMP <> 1 Then
-                                            ' prior to vna 5.30 phase was in degree and amplitude was in dBs
-                                            TEMP = Val(VNAData(0)) / 1000000.0
-                                        End If
-                                    Else
+                            If (DataObj.S11Valid = True) Then
+                                TEMP = Val(VNAData(0))
+                                If phase_is_degreesInFile Then
+                                    If TEMP <> 1 Then
+                                        ' prior to vna 5.30 phase was in degree and amplitude was in dBs
                                         TEMP = Val(VNAData(0)) / 1000000.0
                                     End If
-                                    TEMP2 = Val(VNAData(1)) / 1000000.0
-                                    SS11Sum = SS11Sum + TEMP + TEMP2
-
-                                    ' The flag is written from each point. Once one point is out
-                                    ' of range, this parameter skips every later row.
-                                    DataObj.S11Valid = (System.Math.Abs(TEMP) < 1.0E+9) Or (System.Math.Abs(TEMP2) < 1.0E+9)
-                                    DataObj.S11Real(j) = TEMP
-                                    DataObj.S11Img(j) = TEMP2
-
-                                    Dim totalLoss As Double = CDbl(Math.Sqrt(((TEMP ^ 2) + (TEMP2 ^ 2))))
-                                    ' The loss is -10·log10 of the S11 magnitude. A magnitude of
-                                    ' 0.1 gives 10 dB. Values below -120 are held at -120.
-                                    totalLoss = -10 * Math.Log10(totalLoss)
-                                    If totalLoss < -120 Then
-                                        totalLoss = -120
-                                    End If
-                                    If totalLoss > CableLossMax Then
-                                        CableLossMax = totalLoss
-                                    End If
-                                    If totalLoss < CableLossMin Then
-                                        CableLossMin = totalLoss
-                                    End If
-                                End If
-
-                                If DataObj.S21Valid = True Then
-                                    ' Rows with fewer than 10 fields hold S21 in fields 2 and 3.
-                                    ' Longer rows hold it in fields 4 and 5.
-                                    If UBound(VNAData) < 9 Then
-
-                                        TEMP = Val(VNAData(2)) / 1000000.0
-                                        TEMP2 = Val(VNAData(3)) / 1000000.0
-                                    Else
-
-                                        TEMP = Val(VNAData(4)) / 1000000.0
-                                        TEMP2 = Val(VNAData(5)) / 1000000.0
-
-                                    End If
-
-                                    SS21Sum = SS21Sum + TEMP + TEMP2
-
-                                    DataObj.S21Valid = (System.Math.Abs(TEMP) < 1.0E+9) Or (System.Math.Abs(TEMP2) < 1.0E+9)
-                                    DataObj.S21Real(j) = TEMP
-                                    DataObj.S21Img(j) = TEMP2
-
-
-                                End If
-
-
-                                ' Needs at least 7 fields. The distance modes in AddChannel plot
-                                ' this magnitude instead of S11Real.
-                                If UBound(VNAData) > 5 Then
-                                    DataObj.S11iRhoMag(j) = Math.Sqrt(Val(VNAData(4)) / 1000000.0 * Val(VNAData(4)) / 1000000.0 + Val(VNAData(5)) / 1000000.0 * Val(VNAData(5) / 1000000.0))
                                 Else
-                                    DataObj.S11iRhoMag(j) = 0
+                                    TEMP = Val(VNAData(0)) / 1000000.0
+                                End If
+                                TEMP2 = Val(VNAData(1)) / 1000000.0
+                                SS11Sum = SS11Sum + TEMP + TEMP2
+
+                                ' The flag is written from each point. Once one point is out
+                                ' of range, this parameter skips every later row.
+                                DataObj.S11Valid = (System.Math.Abs(TEMP) < 1.0E+9) Or (System.Math.Abs(TEMP2) < 1.0E+9)
+                                DataObj.S11Real(j) = TEMP
+                                DataObj.S11Img(j) = TEMP2
+
+                                Dim totalLoss As Double = CDbl(Math.Sqrt(((TEMP ^ 2) + (TEMP2 ^ 2))))
+                                ' The loss is -10·log10 of the S11 magnitude. A magnitude of
+                                ' 0.1 gives 10 dB. Values below -120 are held at -120.
+                                totalLoss = -10 * Math.Log10(totalLoss)
+                                If totalLoss < -120 Then
+                                    totalLoss = -120
+                                End If
+                                If totalLoss > CableLossMax Then
+                                    CableLossMax = totalLoss
+                                End If
+                                If totalLoss < CableLossMin Then
+                                    CableLossMin = totalLoss
+                                End If
+                            End If
+
+                            If DataObj.S21Valid = True Then
+                                ' Rows with fewer than 10 fields hold S21 in fields 2 and 3.
+                                ' Longer rows hold it in fields 4 and 5.
+                                If UBound(VNAData) < 9 Then
+
+                                    TEMP = Val(VNAData(2)) / 1000000.0
+                                    TEMP2 = Val(VNAData(3)) / 1000000.0
+                                Else
+
+                                    TEMP = Val(VNAData(4)) / 1000000.0
+                                    TEMP2 = Val(VNAData(5)) / 1000000.0
+
                                 End If
 
-                                j = j + 1
-                                ' Stops after lastPointIndex + 1 points so the arrays sized above are not
-                                ' overrun.
-                                If j > lastPointIndex Then Exit While
+                                SS21Sum = SS21Sum + TEMP + TEMP2
+
+                                DataObj.S21Valid = (System.Math.Abs(TEMP) < 1.0E+9) Or (System.Math.Abs(TEMP2) < 1.0E+9)
+                                DataObj.S21Real(j) = TEMP
+                                DataObj.S21Img(j) = TEMP2
+
+
                             End If
+
+
+                            ' Needs at least 7 fields. The distance modes in AddChannel plot
+                            ' this magnitude instead of S11Real.
+                            If UBound(VNAData) > 5 Then
+                                DataObj.S11iRhoMag(j) = Math.Sqrt(Val(VNAData(4)) / 1000000.0 * Val(VNAData(4)) / 1000000.0 + Val(VNAData(5)) / 1000000.0 * Val(VNAData(5) / 1000000.0))
+                            Else
+                                DataObj.S11iRhoMag(j) = 0
+                            End If
+
+                            j = j + 1
+                            ' Stops after lastPointIndex + 1 points so the arrays sized above are not
+                            ' overrun.
+                            If j > lastPointIndex Then Exit While
                         End If
 
 

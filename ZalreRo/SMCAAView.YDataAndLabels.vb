@@ -385,9 +385,9 @@ Partial Public Class SMCAAView
                     RealPart = Real(j) * Factor
                     ImaginaryPart = Img(j) * Factor
 
-                    ' Atan2 takes (y, x), so Real is the y argument here and Img the x argument.
-                    ' The angle is in degrees.
-                    barg(j) = radConv * Atan2(RealPart, ImaginaryPart)
+                    ' Atan2 takes (y, x), so Img is the y argument and Real the x argument. The
+                    ' angle is in degrees.
+                    barg(j) = radConv * Atan2(ImaginaryPart, RealPart)
                 Next j
 
                 Dif(0) = barg(0)
@@ -412,7 +412,7 @@ Partial Public Class SMCAAView
                 ' computed value. This needs aperture of at least 1 and below nPoints / 2.
                 For j = 0 To CShort(aperture - 1)
                     GD(j) = GD(CInt(aperture))
-                    GD(CInt(nPoints - aperture + j)) = GD(CInt(nPoints - aperture))
+                    GD(CInt(nPoints - aperture + j)) = GD(CInt(nPoints - aperture - 1))
                 Next j
 
                 For j = 0 To nPoints - 1

@@ -85,11 +85,11 @@ Public Class SMCAAViewTests
     End Function
 
     ''' <summary>Writes a version 5 legacy key=value file: return loss from 1 to 3 GHz, S11 rows in millionths.</summary>
-    Private Function WriteVna() As String
-        Dim sb As New StringBuilder("APP_VER=V5.20" & vbCrLf & "ACTIVE_MEASUREMENT=4" & vbCrLf & "UI_DATA_POINTS=11" & vbCrLf & "FREQ_START=1000" & vbCrLf &
+    Private Function WriteVna(Optional version As String = "V5.20", Optional rowEnd As String = ",0,0,0") As String
+        Dim sb As New StringBuilder("APP_VER=" & version & vbCrLf & "ACTIVE_MEASUREMENT=4" & vbCrLf & "UI_DATA_POINTS=11" & vbCrLf & "FREQ_START=1000" & vbCrLf &
             "FREQ_STOP=3000" & vbCrLf & "RL_MAG_TOP=30" & vbCrLf & "RL_MAG_BOTTOM=0" & vbCrLf & "<RENDALOR>" & vbCrLf & "<APP_DATA>" & vbCrLf)
         For i As Integer = 0 To 10
-            sb.Append(500000 - 45000 * i & ",0,0,0" & vbCrLf)
+            sb.Append(500000 - 45000 * i & rowEnd & vbCrLf)
         Next
         Dim file As String = IO.Path.Combine(dir, "feeder.vna")
         IO.File.WriteAllText(file, sb.Append("</APP_DATA>" & vbCrLf).ToString())
@@ -194,6 +194,15 @@ Public Class SMCAAViewTests
         ' A name without an extension is saved with ".vna".
         view.SaveFile(IO.Path.Combine(dir, "trace"))
         Assert.True(IO.File.Exists(IO.Path.Combine(dir, "trace.vna")))
+        ' A file from before version 5 has its rows and frequencies read too. Its dual overlay is
+        ' flat, so its scale, from the overlay as the file gives none, gets no labels.
+        file = WriteVna("V4.00", ",0,500000,0,0")
+        IO.File.WriteAllText(file, IO.File.ReadAllText(file).Replace("RL_MAG_TOP=30", "RL_MAG_TOP=0").Replace("<APP_DATA>", "MEASUREMENT=3" & vbCrLf & "DISPLAY_CHANNELS=4" & vbCrLf &
+            "DUAL_OVERLAY=1" & vbCrLf & "<APP_DATA>" & vbCrLf & "# START TRACE A DATA"))
+        modPlots.SetCheckSum(file)
+        Assert.True(view.LoadFromFile(file))
+        Assert.Equal(6.02, view.GraphBoxes(0).YData(0), 2)
+        Assert.Equal(3000.0F, view.GraphBoxes(0).MaxX)
     End Sub
 
     ''' <summary>SavePreset and LoadPreset, the members the marker preset menus call, through their file dialogs.</summary>
@@ -358,6 +367,26 @@ Public Class SMCAAViewTests
         Assert.True(view.GraphBoxes(0).bShowLowerLimit)
     End Sub
 
+    ' A group delay graph added in PlotSetup: a phase falling 36 degrees a point, wrapping at
+    ' -180, is a flat, positive delay.
+    <Fact>
+    Public Sub GroupDelayOfFallingPhaseIsPositive()
+        Dim bytes As New List(Of Byte)
+        For i As Integer = 0 To 10
+            bytes.AddRange(BitConverter.GetBytes(0.5F * CSng(Math.Cos(-0.2 * Math.PI * i))))
+            bytes.AddRange(BitConverter.GetBytes(0.5F * CSng(Math.Sin(-0.2 * Math.PI * i))))
+        Next
+        view.LoadFromFile(WriteSmcaa(Function(x) x.Replace(TracePoints(), Convert.ToBase64String(bytes.ToArray()))))
+        AnswerDialog(Function(f) TypeOf f Is PlotSetup,
+                     Sub(dlg)
+                         CType(dlg.Controls.Find("chkGroupDelay", True)(0), CheckBox).Checked = True
+                         dlg.AcceptButton.PerformClick()
+                     End Sub)
+        view.ShowEditDialog()
+        Dim gd As Double() = view.GraphBoxes.First(Function(b) b.GraphType = modPlots.DrawModes.GroupDelay).YData
+        Assert.True(gd.All(Function(d) d > 0 AndAlso Math.Abs(d - gd(5)) < 0.01), String.Join(" ", gd))
+    End Sub
+
     ' In zoom mode a drag narrows the box; Undo Zoom brings back the file's scale.
     <Fact>
     Public Sub DragZoomsAndUndoZoomRestores()
@@ -376,13 +405,18 @@ Public Class SMCAAViewTests
         Assert.Equal(30.0F, view.GraphBoxes(0).MaxY)
     End Sub
 
-    ' CSV, Touchstone and .dat exports, and the file's text on the clipboard.
+    ' CSV, tab-delimited text, Touchstone and .dat exports, and the file's text on the
+    ' clipboard. A cancelled Touchstone dialog writes nothing.
     <Fact>
     Public Sub ExportsCsvS2pDatAndCopiesToClipboard()
         view.LoadFromFile(WriteSmcaa())
         Dim f As Func(Of String, String) = Function(ext) IO.Path.Combine(dir, "feeder" & ext)
 
+        AnswerDialog(Function(d) d.AcceptButton IsNot Nothing, Sub(dlg) dlg.Close())
+        ClickMenu("MenuExports2p")
+        Assert.Empty(Directory.GetFiles(dir, "*.s2p"))
         view.ExportCSV(f(".csv"))
+        view.ExportCSV(f(".txt"), 2)
         view.ExportCSV(f(".s2p"))
         AnswerFileDialog(f(".dat"))
         ClickMenu("menuSaveFile")
@@ -390,6 +424,7 @@ Public Class SMCAAViewTests
 
         Assert.Contains("1000", IO.File.ReadAllText(f(".csv")))
         Assert.Contains("Limit", IO.File.ReadAllLines(f(".csv")))
+        Assert.Contains("Model" & vbTab & "S331L", IO.File.ReadAllText(f(".txt")))
         Assert.Contains("# MHz S", IO.File.ReadAllText(f(".s2p")))
         Assert.StartsWith("FREQ_START=1000000000", IO.File.ReadAllText(f(".dat")))
         Assert.Equal(IO.File.ReadAllText(view.CurrentFileName), Clipboard.GetText())
@@ -427,19 +462,28 @@ Public Class SMCAAViewTests
     End Sub
 
     ' PlotSetup sets the return-loss scale and smoothing and adds a VSWR graph for the
-    ' file's one trace; a click on the title edits it.
+    ' file's one trace, and counts a ticked magnitude graph among the four; a click on the
+    ' title edits it.
     <Fact>
     Public Sub PlotSetupAndTitleEditing()
         view.LoadFromFile(WriteSmcaa())
+        Dim phaseOpen As Boolean = True
         AnswerDialog(Function(f) TypeOf f Is PlotSetup,
                      Sub(dlg)
                          dlg.Controls.Find("txtRLTop", True)(0).Text = "40"
                          CType(dlg.Controls.Find("chkSmoothing", True)(0), CheckBox).Checked = True
-                         CType(dlg.Controls.Find("chkVSWR", True)(0), CheckBox).Checked = True
+                         Dim chk As Func(Of String, CheckBox) = Function(name) CType(dlg.Controls.Find(name, True)(0), CheckBox)
+                         chk("chkMag").Checked = True
+                         chk("chkSmith").Checked = True
+                         Raise("Click", EventArgs.Empty, chk("chkVSWR"))
+                         phaseOpen = chk("chkPhase").Enabled
+                         chk("chkMag").Checked = False
+                         chk("chkSmith").Checked = False
                          dlg.AcceptButton.PerformClick()
                      End Sub)
         view.ShowEditDialog()
 
+        Assert.False(phaseOpen)
         Assert.Equal(modPlots.DrawModes.VSWR, view.GraphBoxes(0).GraphType)
         Assert.Equal(2.0F, view.GraphBoxes(0).MaxY)
         Assert.Equal(40.0F, view.GraphBoxes(1).MaxY)
