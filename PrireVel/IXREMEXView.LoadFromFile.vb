@@ -222,20 +222,19 @@ Partial Public Class IXREMEXView
 
         iIndex = 0
         Overlay.Name = ResolveOverlayName(Overlay.Name)
-        If Overlay.Name = "" OrElse Dir(Overlay.Name) = "" Then Exit Function
-        overlayModel = RaptorDataModel.CreateInstance(Overlay.Name)
-
-        ' This is the last index, so the arrays below get DisplayPointCount entries.
-        Points = overlayModel.GetSpectrumSetting("DisplayPointCount").value - 1
-        unitSelect = 0
-        RefOffset = ixremexModel.GetSpectrumSetting("DisplayReferenceLevelOffset").value
-        ReDim Overlay.X(Points)
-        ReDim Overlay.Y(Points)
         LoadOverlayData = False
         If Overlay.Name <> "" Then
             ' ResolveOverlayName has already tried the directory of the current file. If the
             ' file is still missing the result is False and HaveData is left untouched.
             If Dir(Overlay.Name) = "" Then Exit Function
+            overlayModel = RaptorDataModel.CreateInstance(Overlay.Name)
+
+            ' This is the last index, so the arrays below get DisplayPointCount entries.
+            Points = overlayModel.GetSpectrumSetting("DisplayPointCount").value - 1
+            unitSelect = 0
+            RefOffset = ixremexModel.GetSpectrumSetting("DisplayReferenceLevelOffset").value
+            ReDim Overlay.X(Points)
+            ReDim Overlay.Y(Points)
             iFrequency = 0
             ' Divided by 1,000,000, so 2,400,000,000 becomes 2400.
             StartF = ixremexModel.GetSpectrumSetting("StartFrequency").value / 1000000
