@@ -192,12 +192,7 @@ Partial Public Class SMCAAView
             MyData.Span = TEMP2 - TEMP
 
             DataObj.ZeroSpan = pt = 0
-            For ii As Integer = 0 To lastPointIndex
-                DataObj.Freq(ii) = DataObj.StartFreq + pt * ii
-            Next
         Else
-            ' Freq is filled point by point from the start value and the step, as for older files
-            ' above.
             TEMP = rVal(ExtractParameter(TraceData, "FREQ_START"))
 
 
@@ -213,12 +208,12 @@ Partial Public Class SMCAAView
             DataObj.ZeroSpan = pt = 0
             ReDim DataObj.Freq(lastPointIndex)
 
-            Dim ii As Integer
-            For ii = 0 To lastPointIndex
-                DataObj.Freq(ii) = DataObj.StartFreq + pt * ii
-            Next
-
         End If
+        ' Every version fills Freq point by point from the start value and the step.
+        Dim ii As Integer
+        For ii = 0 To lastPointIndex
+            DataObj.Freq(ii) = DataObj.StartFreq + pt * ii
+        Next
 
         ' The distance axis is built for every mode. A failure here leaves the distance fields
         ' unchanged and loading continues.
