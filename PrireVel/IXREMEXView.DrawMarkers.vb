@@ -261,12 +261,13 @@ Partial Public Class IXREMEXView
                     Dim NPts As Integer = ixremexModel.GetSpectrumSetting("DisplayPointCount").value - 1
                     Dim freqPerPt As Double = (myWaveform(NPts) - myWaveform(0)) / NPts
                     Dim curPtX As Double = (Value - myWaveform(0)) / freqPerPt
-                    Dim curPt As Integer = Math.Floor(curPtX)
+                    Dim curPt As Integer = Math.Min(Math.Floor(curPtX), NPts - 1)
                     Dim xError As Double = curPtX - curPt
                     ' Linear interpolation between the two trace points that bracket Value,
                     ' assuming evenly spaced frequencies. With 501 display points (NPts = 500)
                     ' from 1 MHz to 2 MHz, freqPerPt is 2 kHz; Value 1.0031 MHz gives curPtX 1.55,
-                    ' curPt 1 and xError 0.55, so Power = P(1)*0.45 + P(2)*0.55.
+                    ' curPt 1 and xError 0.55, so Power = P(1)*0.45 + P(2)*0.55. At the last
+                    ' frequency curPt stays at NPts - 1 with xError 1, so P(NPts) is taken.
                     M.Power = TracePower(M.Trace)(curPt) * (1 - xError) + TracePower(M.Trace)(curPt + 1) * xError
 
                 End If

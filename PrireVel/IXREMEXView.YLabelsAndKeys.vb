@@ -607,7 +607,7 @@ Partial Public Class IXREMEXView
                 Point = Markers(ActiveMarker).Point
                 If Point >= 0 And Point <= UBound(MyY) Then
                     If bMarker1asReference Then
-                        Markers(0).Power = MyY(Markers(0).Point) - Markers(0).Power
+                        Markers(0).Power = MyY(Markers(0).Point)
                         Markers(1).Power = MyY(Markers(1).Point) - Markers(0).Power
                         Markers(2).Power = MyY(Markers(2).Point) - Markers(0).Power
                         Markers(3).Power = MyY(Markers(3).Point) - Markers(0).Power

@@ -765,6 +765,12 @@ Public Class MS20x0ADataModel : Inherits BaseDataModel
                 Else
                     Return Nothing
                 End If
+            Case MeasurementMode.AMFM
+                If _amfmSetting.ContainsKey(settingId) Then
+                    Return _amfmSetting(settingId).Val
+                Else
+                    Return Nothing
+                End If
 
             Case MeasurementMode.EMF
                 If _emfSettings.ContainsKey(settingId) Then
@@ -875,7 +881,7 @@ Public Class MS20x0ADataModel : Inherits BaseDataModel
 
         ' Files whose extension is not exactly ".fmspa" (case-sensitive, so ".FMSPA" also counts)
         ' are reported valid without any checksum check.
-        If fileName.Substring(fileName.LastIndexOf(".")) <> ".fmspa" Then
+        If System.IO.Path.GetExtension(fileName) <> ".fmspa" Then
             Return True
         End If
 
@@ -938,6 +944,8 @@ Public Class MS20x0ADataModel : Inherits BaseDataModel
                 Return GetRootNodeAsType(Of FMSpa.Rendalor).Application.Modes.Mode.ChannelPower.MeasurementData IsNot Nothing
             Case MeasurementMode.SEM
                 Return GetRootNodeAsType(Of FMSpa.Rendalor).Application.Modes.Mode.SEM.MeasurementData IsNot Nothing
+            Case MeasurementMode.CI
+                Return GetRootNodeAsType(Of FMSpa.Rendalor).Application.Modes.Mode.CINT.MeasurementData IsNot Nothing
             Case MeasurementMode.AMFM
                 Return GetRootNodeAsType(Of FMSpa.Rendalor).Application.Modes.Mode.Amfm.MeasurementData IsNot Nothing
             Case MeasurementMode.EMF

@@ -116,8 +116,11 @@ Public Class PlotSetup
     Private Sub bttnOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bttnOk.Click
         Dim icount As Integer
 
-        ' Fields are assigned as each text converts, so a text that fails to convert stops here
-        ' with the earlier fields already changed.
+        ' A box that does not hold a number gets the focus and the dialog stays open, with no
+        ' field changed.
+        For Each Box As TextBox In {txtFreqMin, txtFreqMax, txtFreqCenter, txtSpan, txtAmpMax, txtAmpMin, txtUpperLimit, txtLowerLimit, txtSmoothing}
+            If Not IsNumeric(Box.Text) Then Box.Focus() : Exit Sub
+        Next
         nFreqMin = CDbl(txtFreqMin.Text)
         nFreqMax = CDbl(txtFreqMax.Text)
         nFreqCenter = CDbl(txtFreqCenter.Text)
@@ -356,7 +359,8 @@ Public Class PlotSetup
     Private Sub txtSpan_TextChanged(sender As Object, e As EventArgs) Handles txtSpan.TextChanged
         ' Writing "0" raises this handler again, which then finds a non-empty text.
         If (txtSpan.Text = "") Then txtSpan.Text = CStr(0)
-        nFreqSpan = CDbl(txtSpan.Text)
+        ' A text that is not yet a number, such as a lone sign, counts as 0.
+        Double.TryParse(txtSpan.Text, nFreqSpan)
         txtFreqMax.Text = Format(CDbl(txtFreqCenter.Text) + (nFreqSpan / 2.0), "0.000000")
         nFreqMax = CDbl(txtFreqMax.Text)
         txtFreqMin.Text = Format(CDbl(txtFreqCenter.Text) - (nFreqSpan / 2.0), "0.000000")

@@ -199,7 +199,7 @@ Partial Public Class SMCAAView
             ' Marker numbers are 1-based, from 1 to MarkerUbound + 1, and map to index number - 1.
             ' Out of range, the getter returns False and the setter does nothing.
             If MarkerNumber > 0 And MarkerNumber <= (MarkerUbound + 1) Then
-                SetMarkerState = MyData.Markers(MarkerNumber - 1).State
+                SetMarkerState = (MyData.Markers(MarkerNumber - 1).State And MKR_FLAG_ON_OFF)
             End If
         End Get
         Set(Value As Boolean)

@@ -273,7 +273,9 @@ Partial Public Class SMCAAView
             If DistUnits = DistanceUnits.Time Then
                 M = CSng(rVal(ExtractParameter(TraceData, "PROP_VEL", 3, 0.001, "")))
                 If M <= 0 Then M = 1.0
-                ConvertBackTextEntryScaleFreq = CDbl(Format(Freq / (0.299792458 * M), Tmp))
+                ' The entry handler has already turned the time into distance with the velocity
+                ' factor, so the value is kept as it is.
+                ConvertBackTextEntryScaleFreq = CDbl(Format(Freq, Tmp))
                 ScaledFeqUnits = " ns"
             ElseIf DistUnits = DistanceUnits.Feet Then
                 Dim Temp As String

@@ -216,7 +216,7 @@ Partial Public Class SMCAAView
         If iHold > 0 Then
             iHold2 = InStr(iHold, TraceData, vbCrLf)
 
-            sHold = TraceData.Substring(0, iHold - 1) & TraceData.Substring(iHold2 + 2)
+            sHold = TraceData.Substring(0, iHold - 1) & TraceData.Substring(iHold2 + 1)
 
             Return sHold
         Else
@@ -314,7 +314,7 @@ Partial Public Class SMCAAView
         If btWhich <> BoxTypes.Linear Then
             Exit Sub
         End If
-        If GraphBoxes(MyData.ActiveChannel).ActiveNode < GraphBoxes(MyData.ActiveChannel).LimitNodeCount(GraphBoxes(MyData.ActiveChannel).ActiveLine) - 1 And GraphBoxes(MyData.ActiveChannel).ActiveLine >= 0 Then
+        If GraphBoxes(MyData.ActiveChannel).ActiveLine >= 0 AndAlso GraphBoxes(MyData.ActiveChannel).ActiveNode >= 0 AndAlso GraphBoxes(MyData.ActiveChannel).ActiveNode < GraphBoxes(MyData.ActiveChannel).LimitNodeCount(GraphBoxes(MyData.ActiveChannel).ActiveLine) - 1 Then
             ' Copies the next node's power, so the segment to the right becomes horizontal. This
             ' needs a node after the active one.
             GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 1, GraphBoxes(MyData.ActiveChannel).ActiveNode) = GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 1, GraphBoxes(MyData.ActiveChannel).ActiveNode + 1)
@@ -339,7 +339,7 @@ Partial Public Class SMCAAView
         If btWhich <> BoxTypes.Linear Then
             Exit Sub
         End If
-        If GraphBoxes(MyData.ActiveChannel).ActiveNode < GraphBoxes(MyData.ActiveChannel).LimitNodeCount(GraphBoxes(MyData.ActiveChannel).ActiveLine) - 1 And GraphBoxes(MyData.ActiveChannel).ActiveLine >= 0 Then
+        If GraphBoxes(MyData.ActiveChannel).ActiveLine >= 0 AndAlso GraphBoxes(MyData.ActiveChannel).ActiveNode >= 0 AndAlso GraphBoxes(MyData.ActiveChannel).ActiveNode < GraphBoxes(MyData.ActiveChannel).LimitNodeCount(GraphBoxes(MyData.ActiveChannel).ActiveLine) - 1 Then
             ' Copies the next node's frequency, so the segment to the right becomes vertical.
             GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 0, GraphBoxes(MyData.ActiveChannel).ActiveNode) = GraphBoxes(MyData.ActiveChannel).LimitLines(GraphBoxes(MyData.ActiveChannel).ActiveLine, 0, GraphBoxes(MyData.ActiveChannel).ActiveNode + 1)
             SetUpControl()

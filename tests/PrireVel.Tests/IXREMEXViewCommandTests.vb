@@ -88,12 +88,22 @@ Public Class IXREMEXViewCommandTests
         Assert.True(minX > 900, minX.ToString())
         Click(v, "menuUndoZoom")
         Assert.Equal(900.0, CDbl(Member(v, "MinX")), 6)
+        ' A lone sign in the span box is taken; OK with an empty box keeps the dialog open.
+        Dim keptOpen As Boolean
         Answer(Function(f) TypeOf f Is PlotSetup,
                Sub(dlg)
+                   Dim span As Control = dlg.Controls.Find("txtSpan", True)(0), ampMax As Control = dlg.Controls.Find("txtAmpMax", True)(0)
+                   Dim typed As String() = {span.Text, ampMax.Text}
+                   span.Text = "-"
+                   ampMax.Text = ""
+                   CType(dlg.Controls.Find("bttnOk", True)(0), Button).PerformClick()
+                   keptOpen = dlg.Visible
+                   span.Text = typed(0) : ampMax.Text = typed(1)
                    CType(dlg.Controls.Find("cmboScaleMode", True)(0), ComboBox).SelectedIndex = 3
                    CType(dlg.Controls.Find("bttnOk", True)(0), Button).PerformClick()
                End Sub)
         Click(v, "menuDisplayOptions")
+        Assert.True(keptOpen)
         Assert.Equal(-60.5 + 107, v.TracePower(0)(0), 1)
         Assert.Equal("dBuV", Member(v, "sUnits"))
         IO.File.Delete(file)
@@ -211,6 +221,12 @@ Public Class IXREMEXViewCommandTests
         Assert.Equal(1000.0, v.Markers(2).Freq, 3)
         Assert.Equal(-55.5, v.Markers(2).Power, 3)
         Assert.Equal("DELT", v.Markers(2).Mode)
+        ' With marker 1 as the reference, a marker key leaves marker 1 at its trace level.
+        Click(v, "menuMarkersRefMarker1")
+        For i = 1 To 2
+            GetType(IXREMEXView).GetMethod("ProcessCmdKey", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(v, {New Message(), Keys.Home})
+            Assert.Equal(-60.5, v.Markers(0).Power, 3)
+        Next
         IO.File.Delete(file) : IO.File.Delete(Path.ChangeExtension(file, "jpg"))
     End Sub
 
@@ -219,7 +235,15 @@ Public Class IXREMEXViewCommandTests
     <Fact>
     Public Sub ValueQueries()
         Dim file = Samples.WriteMS20x0A(Samples.TempFile("fmspa"))
+        IO.File.WriteAllText(file, IO.File.ReadAllText(file).Replace("<SEM><Settings/></SEM>", "<SEM><Settings/></SEM><Amfm><Settings><Setting id=""AmfmDemodType"" value=""FM""/></Settings></Amfm>" &
+            "<CINT><Settings/><MeasurementData carrier=""-20""/></CINT>"))
+        Checksum.Tools.ResetChecksum(file, Checksum.ChecksumCalculator.PrivateKey)
         Dim v = Load(file)
+        ' The model serves each mode's settings and data, and takes a name without an extension.
+        Dim model As BaseDataModel = Member(v, "ixremexModel")
+        Assert.Equal("FM", model.GetModeSetting(MeasurementMode.AMFM, "AmfmDemodType").value)
+        Assert.True(model.HasMeasurementData(MeasurementMode.CI))
+        Assert.True(model.ValidateChecksum("noextension"))
         Assert.Equal(1100.0, v.TraceFreq(0)(10), 6)
         Assert.Equal(-50.5, v.TracePower(0)(10), 6)
         Assert.Equal(1, v.GetTraceStatus() And 1)

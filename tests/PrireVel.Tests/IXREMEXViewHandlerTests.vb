@@ -92,6 +92,12 @@ Public Class IXREMEXViewHandlerTests
             Assert.Equal(1040.0, v.Markers(0).Freq, 6)
             Assert.Equal(-53.5, v.Markers(0).Power, 6)
             Assert.False(panel.Visible)
+            ' Without snapping, the last frequency takes the last point's level.
+            v.bSnaptoPoint = False
+            Raise(v, "DoubleClick", New MouseEventArgs(MouseButtons.Left, 2, table.X + 10, table.Y + 25, 0))
+            box.Text = "1100"
+            Raise(box, "KeyPress", New KeyPressEventArgs(ChrW(13)))
+            Assert.Equal(-50.5, v.Markers(0).Power, 6)
             ' A click on the lower part of a row (20 pixels each, under an 18-pixel header) picks that row.
             Dim lower As New MouseEventArgs(MouseButtons.Left, 1, table.X + 10, table.Y + 35, 0)
             table.HandleMouseDown(lower)

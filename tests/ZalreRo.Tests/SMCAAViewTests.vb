@@ -194,6 +194,12 @@ Public Class SMCAAViewTests
         ' A name without an extension is saved with ".vna".
         view.SaveFile(IO.Path.Combine(dir, "trace"))
         Assert.True(IO.File.Exists(IO.Path.Combine(dir, "trace.vna")))
+        ' Another name is written without the checksum line, here the first, and the next line is whole.
+        Dim text As String = IO.File.ReadAllText(file), sum As Match = Regex.Match(text, "CHECKSUM=\d+\r\n")
+        IO.File.WriteAllText(file, sum.Value & text.Remove(sum.Index, sum.Length))
+        Assert.True(view.LoadFromFile(file))
+        view.SaveFile(IO.Path.Combine(dir, "trace.dat"))
+        Assert.StartsWith("APP_VER=V5.20", IO.File.ReadAllText(IO.Path.Combine(dir, "trace.dat")))
         ' A file from before version 5 has its rows and frequencies read too. Its dual overlay is
         ' flat, so its scale, from the overlay as the file gives none, gets no labels.
         file = WriteVna("V4.00", ",0,500000,0,0")
@@ -288,6 +294,23 @@ Public Class SMCAAViewTests
         entry.Text = "-400"
         Raise("KeyPress", New KeyPressEventArgs(ChrW(13)), entry)
         Assert.Equal(view.SetMarker(1) - 400, view.SetDeltaMarker(1), 2)
+
+        ' A marker turned on and then cleared reads as off.
+        view.SetMarkerState(2) = True
+        GetType(SMCAAView).GetMethod("ClearMarkers", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(view, {Nothing})
+        Assert.False(view.SetMarkerState(2))
+
+        ' On a distance graph shown in time, 10 ns typed is shown as 10 ns.
+        Dim file As String = WriteVna()
+        IO.File.WriteAllText(file, IO.File.ReadAllText(file).Replace("ACTIVE_MEASUREMENT=4", "ACTIVE_MEASUREMENT=9" & vbCrLf & "DIST_UNITS=2" & vbCrLf & "DIST_STOP=10"))
+        modPlots.SetCheckSum(file)
+        view.LoadFromFile(file)
+        view.ShowMarkerTable = True
+        Raise("MouseDown", New MouseEventArgs(MouseButtons.Left, 1, view.MFreqLeft + 2, view.MFreqTop + 2, 0))
+        Raise("KeyPress", New KeyPressEventArgs("1"c))
+        entry.Text = "10"
+        Raise("KeyPress", New KeyPressEventArgs(ChrW(13)), entry)
+        Assert.Equal("10.0 ns", GetType(SMCAAView).GetMethod("ScaleFreq", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(view, {view.SetMarker(1), modPlots.DrawModes.DistRL, 1}))
     End Sub
 
     <Fact>
@@ -349,6 +372,11 @@ Public Class SMCAAViewTests
         Dim box As SMCAAView.GraphBox = view.GraphBoxes(0)
         Assert.True(box.bShowUpperLimit)
         Assert.Equal(3, view.NodeCount(0))
+        ' With no node picked, the level menus change nothing.
+        Click(MouseButtons.Left, box.Location.Left + box.Location.Width \ 2, box.Location.Top + box.Location.Height - 2)
+        ClickMenu("menuHorzRight")
+        ClickMenu("menuVertRight")
+        Assert.Equal(10.0F, view.LimitNodeY(0, 0))
         Click(MouseButtons.Left, box.Location.Left + 1, box.Location.Top + CInt((10 - box.MaxY) * box.Location.Height / (box.MinY - box.MaxY)))
 
         ClickMenu("menuAddNode")
