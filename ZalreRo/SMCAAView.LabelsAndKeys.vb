@@ -262,7 +262,6 @@ Partial Public Class SMCAAView
 
         Dim FmtStr As String
         Dim Tmp As String
-        Dim M As Single
 
         FmtStr = "000000000"
 
@@ -271,8 +270,6 @@ Partial Public Class SMCAAView
 
         If GType = DrawModes.DistRL Or GType = DrawModes.DistSWR Then
             If DistUnits = DistanceUnits.Time Then
-                M = CSng(rVal(ExtractParameter(TraceData, "PROP_VEL", 3, 0.001, "")))
-                If M <= 0 Then M = 1.0
                 ' The entry handler has already turned the time into distance with the velocity
                 ' factor, so the value is kept as it is.
                 ConvertBackTextEntryScaleFreq = CDbl(Format(Freq, Tmp))
